@@ -1,0 +1,31 @@
+''' <summary>
+''' Carries the row and column of a cell. Both are fixed at construction and read-only, so handlers
+''' cannot redirect them.
+''' </summary>
+Public Class AfterEditEventArgs
+    Inherits System.EventArgs
+    '------------------------------------------------------------------------------
+    Private R As Integer
+    Private C As Integer
+    '------------------------------------------------------------------------------
+    '------------------------------------------------------------------------------
+
+    Public Sub New(ByVal Row As Integer, ByVal Col As Integer)
+        R = Row
+        C = Col
+    End Sub
+
+    Public ReadOnly Property Row() As Integer
+        Get
+            Return R
+        End Get
+    End Property
+
+    Public ReadOnly Property Col() As Integer
+        Get
+            Return C
+        End Get
+    End Property
+
+
+End Class

@@ -1,0 +1,848 @@
+Imports System.IO
+Imports System.Xml
+
+Partial Public Class grdView
+    Inherits Control
+
+#Region "Load and Save"
+
+    Public Sub OpenFile(ByVal FileName As String)
+        Dim i, j, k, RowRead, ColRead, n As Integer
+        If _isEditing AndAlso Not CommitEdit(_currentCell.Width, _currentCell.Height, True) Then Exit Sub
+        If Trim(FileName) = "" Then Exit Sub
+        Dim FreezeCalced As Boolean = _autoRedraw
+        Dim Doc As XmlDocument = New XmlDocument()
+        Doc.XmlResolver = Nothing
+        Dim tmp As XmlElement, tmp0 As XmlElement, tmp1 As XmlElement, AllN As XmlElement
+        Try
+            Doc.Load(FileName)
+        Catch ex As XmlException
+            Exit Sub
+        End Try
+        AllN = Doc.DocumentElement
+        tmp = AllN.SelectSingleNode("Document")
+        If tmp Is Nothing Then Exit Sub
+        tmp0 = tmp.SelectSingleNode("GUID")
+        If tmp0 Is Nothing Then Exit Sub
+        If tmp0.InnerText <> "ddcd5ea2-9d4c-4e1e-947f-10def8295c6d" Then Exit Sub
+
+        DetachDataSourceEvents()
+        _autoRedraw = False
+        IsVirtualMode = False
+        _dataSource = Nothing
+        dataMemberCopy = ""
+        _currencyManager = Nothing
+        _editActive = False
+        ' Read the XML document.
+        tmp = AllN.SelectSingleNode("Grid")
+
+        'Read Font
+        Dim xtFontStyle As FontStyle = FontStyle.Regular
+        tmp0 = tmp.SelectSingleNode("Font")
+        If tmp0.HasAttribute("Bold") Then xtFontStyle = xtFontStyle Or FontStyle.Bold
+        If tmp0.HasAttribute("Italic") Then xtFontStyle = xtFontStyle Or FontStyle.Italic
+        If tmp0.HasAttribute("Underline") Then xtFontStyle = xtFontStyle Or FontStyle.Underline
+        If tmp0.HasAttribute("Strikethrough") Then xtFontStyle = xtFontStyle Or FontStyle.Strikeout
+        _cellFont = New Font(tmp0.GetAttribute("Name"), CType(tmp0.GetAttribute("Size"), Single), xtFontStyle)
+        tmp0 = tmp.SelectSingleNode("RowCount")
+        If tmp0 Is Nothing Then _rowCount = defaultRowCount Else _rowCount = CInt(tmp0.InnerText)
+        tmp0 = tmp.SelectSingleNode("ColCount")
+        If tmp0 Is Nothing Then _columnCount = defaultColumnCount Else _columnCount = CInt(tmp0.InnerText)
+        tmp0 = tmp.SelectSingleNode("FixedRows")
+        If tmp0 Is Nothing Then _firstRow = fixedRowCount2 Else _firstRow = CInt(tmp0.InnerText)
+        tmp0 = tmp.SelectSingleNode("FixedCols")
+        If tmp0 Is Nothing Then _firstColumn = fixedColumnCount2 Else _firstColumn = CInt(tmp0.InnerText)
+        tmp0 = tmp.SelectSingleNode("FrozenRows")
+        If tmp0 Is Nothing Then _fixedRowCount = topOffset Else _fixedRowCount = CInt(tmp0.InnerText)
+        tmp0 = tmp.SelectSingleNode("FrozenCols")
+        If tmp0 Is Nothing Then _fixedColumnCount = leftOffset Else _fixedColumnCount = CInt(tmp0.InnerText)
+        tmp0 = tmp.SelectSingleNode("Editable")
+        If tmp0 Is Nothing Then _hasLockedCells = allowResize Else _hasLockedCells = CBool(tmp0.InnerText)
+        tmp0 = tmp.SelectSingleNode("AllowUserResizing")
+        If tmp0 Is Nothing Then
+            ResizeBehavior = resizeMode
+        Else
+            Select Case tmp0.InnerText
+                Case "None" : ResizeBehavior = RenteTia.ResizeMode.None
+                Case "Columns" : ResizeBehavior = RenteTia.ResizeMode.Columns
+                Case "Rows" : ResizeBehavior = RenteTia.ResizeMode.Rows
+                Case "Both" : ResizeBehavior = RenteTia.ResizeMode.Both
+                Case "BothUniform" : ResizeBehavior = RenteTia.ResizeMode.BothUniform
+            End Select
+        End If
+        tmp0 = tmp.SelectSingleNode("AllowBigSelection")
+        If tmp0 Is Nothing Then _extendToLastRow = allowSelection Else _extendToLastRow = CBool(tmp0.InnerText)
+        tmp0 = tmp.SelectSingleNode("AllowSelection")
+        If tmp0 Is Nothing Then _multiSelect = allowRowSelect Else _multiSelect = CBool(tmp0.InnerText)
+        tmp0 = tmp.SelectSingleNode("SelectionMode")
+        If tmp0 Is Nothing Then
+            _selectionMode = selectionMode2
+        Else
+            Select Case tmp0.InnerText
+                Case "Free" : _selectionMode = RenteTia.SelectionMode.Free
+                Case "ByRow" : _selectionMode = RenteTia.SelectionMode.ByRow
+                Case "ByColumn" : _selectionMode = RenteTia.SelectionMode.ByColumn
+                Case "ListBox" : _selectionMode = RenteTia.SelectionMode.ListBox
+            End Select
+        End If
+        tmp0 = tmp.SelectSingleNode("UseBackColorAlternate")
+        If tmp0 Is Nothing Then UseBackColorAlternate = hideSelection Else UseBackColorAlternate = CBool(tmp0.InnerText)
+        tmp0 = tmp.SelectSingleNode("BackColor")
+        If tmp0 Is Nothing Then _cellBackColor = backColor Else _cellBackColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
+        tmp0 = tmp.SelectSingleNode("BackColorAlternate")
+        If tmp0 Is Nothing Then fillColorCopy = fillColor2 Else fillColorCopy = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
+        tmp0 = tmp.SelectSingleNode("BackColorBkg")
+        If tmp0 Is Nothing Then workspaceColorCopy = workspaceColor Else workspaceColorCopy = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
+        tmp0 = tmp.SelectSingleNode("BackColorFrozen")
+        If tmp0 Is Nothing Then altForeColorCopy = altForeColor Else altForeColorCopy = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
+        tmp0 = tmp.SelectSingleNode("BackColorSel")
+        If tmp0 Is Nothing Then selectionBackColorCopy = selectionBackColor Else selectionBackColorCopy = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
+        tmp0 = tmp.SelectSingleNode("ForeColor")
+        If tmp0 Is Nothing Then _cellForeColor = textColor Else _cellForeColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
+        tmp0 = tmp.SelectSingleNode("ForeColorFixed")
+        If tmp0 Is Nothing Then altBackColorCopy = altBackColor Else altBackColorCopy = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
+        tmp0 = tmp.SelectSingleNode("ForeColorFrozen")
+        If tmp0 Is Nothing Then headerBackColorCopy = headerBackColor Else headerBackColorCopy = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
+        tmp0 = tmp.SelectSingleNode("ForeColorSel")
+        If tmp0 Is Nothing Then selectionForeColorCopy = selectionForeColor Else selectionForeColorCopy = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
+        tmp0 = tmp.SelectSingleNode("GridColor")
+        If tmp0 Is Nothing Then gridLineColorCopy = gridLineColor Else gridLineColorCopy = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
+        tmp0 = tmp.SelectSingleNode("GridLines")
+        If tmp0 Is Nothing Then
+            GridLinesMode = gridLines
+        Else
+            Select Case tmp0.InnerText
+                Case "None" : GridLinesMode = RenteTia.GridLines.None
+                Case "Horizontal" : GridLinesMode = RenteTia.GridLines.Horizontal
+                Case "Vertical" : GridLinesMode = RenteTia.GridLines.Vertical
+                Case "Both" : GridLinesMode = RenteTia.GridLines.Both
+            End Select
+        End If
+        tmp0 = tmp.SelectSingleNode("ScrollBars")
+        If tmp0 Is Nothing Then
+            _scrollBars = scrollBarMode
+        Else
+            Select Case tmp0.InnerText
+                Case "None" : _scrollBars = RenteTia.ScrollBars.None
+                Case "Horizontal" : _scrollBars = RenteTia.ScrollBars.Horizontal
+                Case "Vertical" : _scrollBars = RenteTia.ScrollBars.Vertical
+                Case "Both" : _scrollBars = RenteTia.ScrollBars.Both
+            End Select
+        End If
+        tmp0 = tmp.SelectSingleNode("CacheIncrement")
+        If tmp0 Is Nothing Then _growthStep = defaultColumnWidth2 Else _growthStep = CInt(tmp0.InnerText)
+        tmp0 = tmp.SelectSingleNode("DefaultRowHeight")
+        If tmp0 Is Nothing Then _defaultRowHeight = defaultRowHeight2 Else _defaultRowHeight = CInt(tmp0.InnerText)
+        tmp0 = tmp.SelectSingleNode("DefaultColWidth")
+        If tmp0 Is Nothing Then _defaultColumnWidth = defaultHeaderWidth Else _defaultColumnWidth = CInt(tmp0.InnerText)
+        tmp0 = tmp.SelectSingleNode("BorderStyle")
+        If tmp0 Is Nothing Then
+            _borderStyle = borderStyle2
+        Else
+            Select Case tmp0.InnerText
+                Case "None" : _borderStyle = GridBorderStyle.None
+                Case "FixedSingle" : _borderStyle = GridBorderStyle.FixedSingle
+                Case "Fixed3D" : _borderStyle = GridBorderStyle.Fixed3D
+            End Select
+        End If
+        tmp0 = tmp.SelectSingleNode("FocusRect")
+        If tmp0 Is Nothing Then
+            _focusRectMode = focusRectMode2
+        Else
+            Select Case tmp0.InnerText
+                Case "None" : _focusRectMode = FocusRectMode.None
+                Case "ByCell" : _focusRectMode = FocusRectMode.ByCell
+                Case "ByRow" : _focusRectMode = FocusRectMode.ByRow
+            End Select
+        End If
+        tmp0 = tmp.SelectSingleNode("HighLight")
+        If tmp0 Is Nothing Then
+            _highlightMode = highlightMode2
+        Else
+            Select Case tmp0.InnerText
+                Case "Never" : _highlightMode = HighLightMode.Never
+                Case "Always" : _highlightMode = HighLightMode.Always
+            End Select
+        End If
+        tmp0 = tmp.SelectSingleNode("ScrollBarStyle")
+        If tmp0 Is Nothing Then
+            ScrollBarStyleMode = scrollBarStyle
+        Else
+            Select Case tmp0.InnerText
+                Case "Classic" : ScrollBarStyleMode = RenteTia.ScrollBarStyle.Classic
+                Case "Flat" : ScrollBarStyleMode = RenteTia.ScrollBarStyle.Flat
+                Case "Themed" : ScrollBarStyleMode = RenteTia.ScrollBarStyle.Themed
+            End Select
+        End If
+        tmp0 = tmp.SelectSingleNode("SheetBorder")
+        If tmp0 Is Nothing Then SheetBorder = sortingEnabled Else SheetBorder = CBool(tmp0.InnerText)
+        tmp0 = tmp.SelectSingleNode("SheetBorderColor")
+        If tmp0 Is Nothing Then shadowColorAltCopy = shadowColor Else shadowColorAltCopy = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
+        tmp0 = tmp.SelectSingleNode("PicturesOver")
+        If tmp0 Is Nothing Then PicturesOver = showTooltips Else PicturesOver = CBool(tmp0.InnerText)
+        tmp0 = tmp.SelectSingleNode("ShowComboButton")
+        If tmp0 Is Nothing Then
+            _comboButtonMode = showComboButton
+        Else
+            Select Case tmp0.InnerText
+                Case "Focus" : _comboButtonMode = RenteTia.ShowComboButton.Focus
+                Case "Editing" : _comboButtonMode = RenteTia.ShowComboButton.Editing
+                Case "MouseMove" : _comboButtonMode = RenteTia.ShowComboButton.MouseMove
+            End Select
+        End If
+        tmp0 = tmp.SelectSingleNode("EnterKeyBehavior")
+        If tmp0 Is Nothing Then
+            _enterKeyBehavior = enterKeyBehavior2
+        Else
+            Select Case tmp0.InnerText
+                Case "NextCol" : _enterKeyBehavior = RenteTia.EnterKeyBehavior.NextCol
+                Case "NextRow" : _enterKeyBehavior = RenteTia.EnterKeyBehavior.NextRow
+                Case "EnterKeyDefault" : _enterKeyBehavior = RenteTia.EnterKeyBehavior.EnterKeyDefault
+            End Select
+        End If
+        tmp0 = tmp.SelectSingleNode("TabKeyBehavior")
+        If tmp0 Is Nothing Then
+            _tabKeyBehavior = tabKeyBehavior2
+        Else
+            Select Case tmp0.InnerText
+                Case "NextCol" : _tabKeyBehavior = RenteTia.TabKeyBehavior.NextCol
+                Case "NextRow" : _tabKeyBehavior = RenteTia.TabKeyBehavior.NextRow
+            End Select
+        End If
+        tmp0 = tmp.SelectSingleNode("ExtendLastCol")
+        If tmp0 Is Nothing Then ExtendLastCol = wrapCells Else ExtendLastCol = CBool(tmp0.InnerText)
+        tmp0 = tmp.SelectSingleNode("Ellipsis")
+        If tmp0 Is Nothing Then Ellipsis = allowMultiLine Else Ellipsis = CBool(tmp0.InnerText)
+        tmp0 = tmp.SelectSingleNode("WrapText")
+        If tmp0 Is Nothing Then WrapText = dirtyFlag Else WrapText = CBool(tmp0.InnerText)
+        tmp0 = tmp.SelectSingleNode("DateFormat")
+        If tmp0 Is Nothing Then
+            _defaultDateFormat = dateFormat
+        Else
+            Select Case tmp0.InnerText
+                Case "MDY" : _defaultDateFormat = RenteTia.DateFormat.MDY
+                Case "YMD" : _defaultDateFormat = RenteTia.DateFormat.YMD
+                Case "DMY" : _defaultDateFormat = RenteTia.DateFormat.DMY
+            End Select
+        End If
+        tmp0 = tmp.SelectSingleNode("ShowHeaderAutoText")
+        If tmp0 Is Nothing Then
+            HeaderAutoTextMode = headerAutoText
+        Else
+            Select Case tmp0.InnerText
+                Case "None" : HeaderAutoTextMode = RenteTia.HeaderAutoText.None
+                Case "RowHeader" : HeaderAutoTextMode = RenteTia.HeaderAutoText.RowHeader
+                Case "ColHeader" : HeaderAutoTextMode = RenteTia.HeaderAutoText.ColHeader
+                Case "Both" : HeaderAutoTextMode = RenteTia.HeaderAutoText.Both
+            End Select
+        End If
+        tmp0 = tmp.SelectSingleNode("HighlightHeaders")
+        If tmp0 Is Nothing Then HighlightHeaders = autoSizeColumns Else HighlightHeaders = CBool(tmp0.InnerText)
+        tmp0 = tmp.SelectSingleNode("ShowRowErrors")
+        If tmp0 Is Nothing Then ShowRowHeaders = showGridTooltips Else ShowRowHeaders = CBool(tmp0.InnerText)
+        tmp0 = tmp.SelectSingleNode("ShowCellErrors")
+        If tmp0 Is Nothing Then ShowErrorIndicators = hoverEnabled Else ShowErrorIndicators = CBool(tmp0.InnerText)
+        tmp0 = tmp.SelectSingleNode("ShowCellToolTips")
+        If tmp0 Is Nothing Then ShowToolTips = keyboardNavigation Else ShowToolTips = CBool(tmp0.InnerText)
+        tmp0 = tmp.SelectSingleNode("ShowCommentIndicator")
+        If tmp0 Is Nothing Then ShowCommentIndicators = editOnEnter Else ShowCommentIndicators = CBool(tmp0.InnerText)
+        tmp0 = tmp.SelectSingleNode("ShowResizeTips")
+        If tmp0 Is Nothing Then IsNotifyingResize = tabWrap Else IsNotifyingResize = CBool(tmp0.InnerText)
+        tmp0 = tmp.SelectSingleNode("AllowUserSort")
+        If tmp0 Is Nothing Then _autoSortEnabled = printEnabled Else _autoSortEnabled = CBool(tmp0.InnerText)
+        tmp0 = tmp.SelectSingleNode("AutoGenerateColumns")
+        If tmp0 Is Nothing Then _autoGenerateColumns = columnHeadersVisible Else _autoGenerateColumns = CBool(tmp0.InnerText)
+        tmp0 = tmp.SelectSingleNode("AllowUserToAddRows")
+        If tmp0 Is Nothing Then _allowAddRowsDefault = hideFocusRect Else _allowAddRowsDefault = CBool(tmp0.InnerText)
+        tmp0 = tmp.SelectSingleNode("AllowUserToDeleteRows")
+        If tmp0 Is Nothing Then _allowDeleteRowsDefault = hideEditorBorder Else _allowDeleteRowsDefault = CBool(tmp0.InnerText)
+        tmp0 = tmp.SelectSingleNode("AutoClipboard")
+        If tmp0 Is Nothing Then _autoClipboardEnabled = editOnKeyPress Else _autoClipboardEnabled = CBool(tmp0.InnerText)
+        tmp0 = tmp.SelectSingleNode("ShowSortIndicator")
+        If tmp0 Is Nothing Then _showSortIndicatorValue = cellMergeEnabled Else _showSortIndicatorValue = CBool(tmp0.InnerText)
+        tmp0 = tmp.SelectSingleNode("CommentIndicatorColor")
+        If tmp0 Is Nothing Then _commentIndicatorColorValue = Color.Red Else _commentIndicatorColorValue = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
+        tmp0 = tmp.SelectSingleNode("CommentIndicatorSize")
+        If tmp0 Is Nothing Then CommentIndicatorSize3 = 5 Else CommentIndicatorSize3 = CInt(tmp0.InnerText)
+        tmp0 = tmp.SelectSingleNode("DateSeparator")
+        If tmp0 Is Nothing Then
+            _dateSeparator = RenteTia.DateSeparator.Dash
+        Else
+            Select Case tmp0.InnerText
+                Case "Dash" : _dateSeparator = RenteTia.DateSeparator.Dash
+                Case "Slash" : _dateSeparator = RenteTia.DateSeparator.Slash
+                Case "Dot" : _dateSeparator = RenteTia.DateSeparator.Dot
+                Case "System" : _dateSeparator = RenteTia.DateSeparator.System
+            End Select
+        End If
+        ApplyDateSeparator()
+        tmp0 = tmp.SelectSingleNode("DecimalSeparator")
+        If tmp0 Is Nothing Then
+            _decimalSeparator = RenteTia.DecimalSeparator.Dot
+        Else
+            Select Case tmp0.InnerText
+                Case "Dot" : _decimalSeparator = RenteTia.DecimalSeparator.Dot
+                Case "Comma" : _decimalSeparator = RenteTia.DecimalSeparator.Comma
+                Case "System" : _decimalSeparator = RenteTia.DecimalSeparator.System
+            End Select
+        End If
+        ApplyDecimalSeparator()
+        tmp0 = tmp.SelectSingleNode("LanguageConfig")
+        If tmp0 Is Nothing Then _languageConfigPath = "" Else _languageConfigPath = tmp0.InnerText
+        tmp0 = tmp.SelectSingleNode("ShowRowHeaderImage")
+        If tmp0 Is Nothing Then UseLargeIndicators = sortEnabled Else UseLargeIndicators = CBool(tmp0.InnerText)
+        tmp0 = tmp.SelectSingleNode("AllowUserReorder")
+        If tmp0 Is Nothing Then
+            ReorderMode2 = reorderMode
+        Else
+            Select Case tmp0.InnerText
+                Case "None" : ReorderMode2 = RenteTia.ReorderMode.None
+                Case "Rows" : ReorderMode2 = RenteTia.ReorderMode.Rows
+                Case "Columns" : ReorderMode2 = RenteTia.ReorderMode.Columns
+                Case "Both" : ReorderMode2 = RenteTia.ReorderMode.Both
+            End Select
+        End If
+        tmp0 = tmp.SelectSingleNode("ButtonLocked")
+        If tmp0 Is Nothing Then ButtonLocked = printRowHeaders Else ButtonLocked = CBool(tmp0.InnerText)
+        tmp0 = tmp.SelectSingleNode("ThemeStyle")
+        If tmp0 Is Nothing Then
+            _themeStyleValue = themeStyle
+        Else
+            Select Case tmp0.InnerText
+                Case "Flat" : _themeStyleValue = RenteTia.ThemeStyle.Flat
+                Case "Light3D" : _themeStyleValue = RenteTia.ThemeStyle.Light3D
+                Case "Windows" : _themeStyleValue = RenteTia.ThemeStyle.Windows
+                Case "Office" : _themeStyleValue = RenteTia.ThemeStyle.Office
+            End Select
+        End If
+        tmp0 = tmp.SelectSingleNode("ThemeColor")
+        If tmp0 Is Nothing Then
+            _themeColor = themeColor2
+        Else
+            Select Case tmp0.InnerText
+                Case "Blue" : _themeColor = RenteTia.ThemeColor.Blue
+                Case "Silver" : _themeColor = RenteTia.ThemeColor.Silver
+                Case "Olive" : _themeColor = RenteTia.ThemeColor.Olive
+                Case "Visual2005" : _themeColor = RenteTia.ThemeColor.Visual2005
+                Case "CustomColor" : _themeColor = RenteTia.ThemeColor.CustomColor
+            End Select
+        End If
+        tmp0 = tmp.SelectSingleNode("ThemeCustomColorFrom")
+        If tmp0 Is Nothing Then _fillColor = zebraBackColor Else _fillColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
+        tmp0 = tmp.SelectSingleNode("ThemeCustomColorTo")
+        If tmp0 Is Nothing Then _borderColor = zebraBorderColor Else _borderColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
+        tmp0 = tmp.SelectSingleNode("OwnerDraw")
+        If tmp0 Is Nothing Then _ownerDrawEnabled = suspendDrawing Else _ownerDrawEnabled = CBool(tmp0.InnerText)
+        tmp0 = tmp.SelectSingleNode("ShowContextMenu")
+        If tmp0 Is Nothing Then _showContextMenuValue = rowHeadersVisible Else _showContextMenuValue = CBool(tmp0.InnerText)
+        tmp0 = tmp.SelectSingleNode("ApplySelectionToImage")
+        If tmp0 Is Nothing Then _applySelectionToImageValue = autoResizeColumns Else _applySelectionToImageValue = CBool(tmp0.InnerText)
+        ' Read the window information
+        tmp0 = tmp.SelectSingleNode("Window")
+        _scrollTopRow = CInt(tmp0.GetAttribute("TopRow"))
+        _scrollLeftColumn = CInt(tmp0.GetAttribute("LeftCol"))
+        ' Read the active cell information
+        tmp0 = tmp.SelectSingleNode("ActiveCell")
+        RowRead = CInt(tmp0.GetAttribute("Row"))
+        ColRead = CInt(tmp0.GetAttribute("Col"))
+        'Read Page Setup
+        tmp = AllN.SelectSingleNode("PageSetup")
+        If Not (tmp Is Nothing) Then
+            tmp0 = tmp.SelectSingleNode("Landscape")
+            If tmp0 Is Nothing Then _landscape = False Else _landscape = True
+            tmp0 = tmp.SelectSingleNode("PaperSize")
+            _paperSize.RawKind = CInt(tmp0.InnerText)
+            If tmp0.HasAttribute("Width") Then _paperSize.Width = CInt(tmp0.GetAttribute("Width"))
+            If tmp0.HasAttribute("Height") Then _paperSize.Height = CInt(tmp0.GetAttribute("Height"))
+            tmp0 = tmp.SelectSingleNode("Zoom")
+            If tmp0 Is Nothing Then _printScale = 100 Else _printScale = CInt(tmp0.InnerText)
+            tmp0 = tmp.SelectSingleNode("FitPaper")
+            If tmp0 Is Nothing Then _autoScale = False Else _autoScale = True
+            tmp0 = tmp.SelectSingleNode("DocumentName")
+            If tmp0 Is Nothing Then _documentName = "RenteTia Document" Else _documentName = tmp0.InnerText
+            tmp0 = tmp.SelectSingleNode("FirstPageNumber")
+            If tmp0 Is Nothing Then _printFooterHeight = 1 Else _printFooterHeight = CInt(tmp0.InnerText)
+            tmp0 = tmp.SelectSingleNode("BlackAndWhite")
+            If tmp0 Is Nothing Then _allowColumnResize = False Else _allowColumnResize = True
+            tmp0 = tmp.SelectSingleNode("CenterHorizontally")
+            If tmp0 Is Nothing Then _printGridLines = False Else _printGridLines = True
+            tmp0 = tmp.SelectSingleNode("CenterVertically")
+            If tmp0 Is Nothing Then _printHeaders = False Else _printHeaders = True
+            tmp0 = tmp.SelectSingleNode("PrintFixedRow")
+            If tmp0 Is Nothing Then _printCenterHorizontally = False Else _printCenterHorizontally = True
+            tmp0 = tmp.SelectSingleNode("PrintFixedColumn")
+            If tmp0 Is Nothing Then _printCenterVertically = False Else _printCenterVertically = True
+            tmp0 = tmp.SelectSingleNode("PrintGridlines")
+            If tmp0 Is Nothing Then _printBlackAndWhite = False Else _printBlackAndWhite = True
+            tmp0 = tmp.SelectSingleNode("LeftMargin")
+            If tmp0 Is Nothing Then _leftMargin = 2 Else _leftMargin = CSng(tmp0.InnerText)
+            tmp0 = tmp.SelectSingleNode("TopMargin")
+            If tmp0 Is Nothing Then _topMargin = 3 Else _topMargin = CSng(tmp0.InnerText)
+            tmp0 = tmp.SelectSingleNode("RightMargin")
+            If tmp0 Is Nothing Then _rightMargin = 2 Else _rightMargin = CSng(tmp0.InnerText)
+            tmp0 = tmp.SelectSingleNode("BottomMargin")
+            If tmp0 Is Nothing Then _bottomMargin = 3 Else _bottomMargin = CSng(tmp0.InnerText)
+            tmp0 = tmp.SelectSingleNode("HeaderMargin")
+            If tmp0 Is Nothing Then _headerMargin = 2 Else _headerMargin = CSng(tmp0.InnerText)
+            tmp0 = tmp.SelectSingleNode("FooterMargin")
+            If tmp0 Is Nothing Then _footerMargin = 2 Else _footerMargin = CSng(tmp0.InnerText)
+            tmp0 = tmp.SelectSingleNode("PrintTitleRows")
+            If tmp0 Is Nothing Then _extraColumns = 0 Else _extraColumns = CInt(tmp0.InnerText)
+            tmp0 = tmp.SelectSingleNode("PrintTitleColumns")
+            If tmp0 Is Nothing Then _extraRows = 0 Else _extraRows = CInt(tmp0.InnerText)
+            tmp0 = tmp.SelectSingleNode("PrintRowsFrom")
+            If tmp0 Is Nothing Then _fixedColumns = 0 Else _fixedColumns = CInt(tmp0.InnerText)
+            tmp0 = tmp.SelectSingleNode("PrintRowsTo")
+            If tmp0 Is Nothing Then _fixedRows = 0 Else _fixedRows = CInt(tmp0.InnerText)
+            tmp0 = tmp.SelectSingleNode("PrintColumnsFrom")
+            If tmp0 Is Nothing Then _rowRangeStart = 0 Else _rowRangeStart = CInt(tmp0.InnerText)
+            tmp0 = tmp.SelectSingleNode("PrintColumnsTo")
+            If tmp0 Is Nothing Then _rowRangeEnd = 0 Else _rowRangeEnd = CInt(tmp0.InnerText)
+            tmp0 = tmp.SelectSingleNode("LeftHeader")
+            If tmp0 Is Nothing Then _leftHeaderText = "" Else _leftHeaderText = tmp0.InnerText
+            tmp0 = tmp.SelectSingleNode("CenterHeader")
+            If tmp0 Is Nothing Then _centerHeaderText = "" Else _centerHeaderText = tmp0.InnerText
+            tmp0 = tmp.SelectSingleNode("RightHeader")
+            If tmp0 Is Nothing Then _rightHeaderText = "" Else _rightHeaderText = tmp0.InnerText
+            tmp0 = tmp.SelectSingleNode("LeftFooter")
+            If tmp0 Is Nothing Then _leftFooterText = "" Else _leftFooterText = tmp0.InnerText
+            tmp0 = tmp.SelectSingleNode("CenterFooter")
+            If tmp0 Is Nothing Then _centerFooterText = "" Else _centerFooterText = tmp0.InnerText
+            tmp0 = tmp.SelectSingleNode("RightFooter")
+            If tmp0 Is Nothing Then _rightFooterText = "" Else _rightFooterText = tmp0.InnerText
+            Dim ms As MemoryStream
+            tmp0 = tmp.SelectSingleNode("LeftHeaderImage")
+            If tmp0 Is Nothing Then
+                _leftHeaderImage = Nothing
+            Else
+                ms = New MemoryStream(Convert.FromBase64String(tmp0.InnerText))
+                _leftHeaderImage = New Bitmap(ms)
+                ms.Close()
+            End If
+            tmp0 = tmp.SelectSingleNode("CenterHeaderImage")
+            If tmp0 Is Nothing Then
+                _centerHeaderImage = Nothing
+            Else
+                ms = New MemoryStream(Convert.FromBase64String(tmp0.InnerText))
+                _centerHeaderImage = New Bitmap(ms)
+                ms.Close()
+            End If
+            tmp0 = tmp.SelectSingleNode("RightHeaderImage")
+            If tmp0 Is Nothing Then
+                _rightHeaderImage = Nothing
+            Else
+                ms = New MemoryStream(Convert.FromBase64String(tmp0.InnerText))
+                _rightHeaderImage = New Bitmap(ms)
+                ms.Close()
+            End If
+            tmp0 = tmp.SelectSingleNode("LeftFooterImage")
+            If tmp0 Is Nothing Then
+                _leftFooterImage = Nothing
+            Else
+                ms = New MemoryStream(Convert.FromBase64String(tmp0.InnerText))
+                _leftFooterImage = New Bitmap(ms)
+                ms.Close()
+            End If
+            tmp0 = tmp.SelectSingleNode("CenterFooterImage")
+            If tmp0 Is Nothing Then
+                _centerFooterImage = Nothing
+            Else
+                ms = New MemoryStream(Convert.FromBase64String(tmp0.InnerText))
+                _centerFooterImage = New Bitmap(ms)
+                ms.Close()
+            End If
+            tmp0 = tmp.SelectSingleNode("RightFooterImage")
+            If tmp0 Is Nothing Then
+                _rightFooterImage = Nothing
+            Else
+                ms = New MemoryStream(Convert.FromBase64String(tmp0.InnerText))
+                _rightFooterImage = New Bitmap(ms)
+                ms.Close()
+            End If
+            xtFontStyle = FontStyle.Regular
+            tmp0 = tmp.SelectSingleNode("LeftHeaderFont")
+            If tmp0.HasAttribute("Bold") Then xtFontStyle = xtFontStyle Or FontStyle.Bold
+            If tmp0.HasAttribute("Italic") Then xtFontStyle = xtFontStyle Or FontStyle.Italic
+            If tmp0.HasAttribute("Underline") Then xtFontStyle = xtFontStyle Or FontStyle.Underline
+            If tmp0.HasAttribute("Strikethrough") Then xtFontStyle = xtFontStyle Or FontStyle.Strikeout
+            _leftHeaderFont = New Font(tmp0.GetAttribute("Name"), CType(tmp0.GetAttribute("Size"), Single), xtFontStyle)
+            xtFontStyle = FontStyle.Regular
+            tmp0 = tmp.SelectSingleNode("CenterHeaderFont")
+            If tmp0.HasAttribute("Bold") Then xtFontStyle = xtFontStyle Or FontStyle.Bold
+            If tmp0.HasAttribute("Italic") Then xtFontStyle = xtFontStyle Or FontStyle.Italic
+            If tmp0.HasAttribute("Underline") Then xtFontStyle = xtFontStyle Or FontStyle.Underline
+            If tmp0.HasAttribute("Strikethrough") Then xtFontStyle = xtFontStyle Or FontStyle.Strikeout
+            _centerHeaderFont = New Font(tmp0.GetAttribute("Name"), CType(tmp0.GetAttribute("Size"), Single), xtFontStyle)
+            xtFontStyle = FontStyle.Regular
+            tmp0 = tmp.SelectSingleNode("RightHeaderFont")
+            If tmp0.HasAttribute("Bold") Then xtFontStyle = xtFontStyle Or FontStyle.Bold
+            If tmp0.HasAttribute("Italic") Then xtFontStyle = xtFontStyle Or FontStyle.Italic
+            If tmp0.HasAttribute("Underline") Then xtFontStyle = xtFontStyle Or FontStyle.Underline
+            If tmp0.HasAttribute("Strikethrough") Then xtFontStyle = xtFontStyle Or FontStyle.Strikeout
+            _rightHeaderFont = New Font(tmp0.GetAttribute("Name"), CType(tmp0.GetAttribute("Size"), Single), xtFontStyle)
+            xtFontStyle = FontStyle.Regular
+            tmp0 = tmp.SelectSingleNode("LeftFooterFont")
+            If tmp0.HasAttribute("Bold") Then xtFontStyle = xtFontStyle Or FontStyle.Bold
+            If tmp0.HasAttribute("Italic") Then xtFontStyle = xtFontStyle Or FontStyle.Italic
+            If tmp0.HasAttribute("Underline") Then xtFontStyle = xtFontStyle Or FontStyle.Underline
+            If tmp0.HasAttribute("Strikethrough") Then xtFontStyle = xtFontStyle Or FontStyle.Strikeout
+            _leftFooterFont = New Font(tmp0.GetAttribute("Name"), CType(tmp0.GetAttribute("Size"), Single), xtFontStyle)
+            xtFontStyle = FontStyle.Regular
+            tmp0 = tmp.SelectSingleNode("CenterFooterFont")
+            If tmp0.HasAttribute("Bold") Then xtFontStyle = xtFontStyle Or FontStyle.Bold
+            If tmp0.HasAttribute("Italic") Then xtFontStyle = xtFontStyle Or FontStyle.Italic
+            If tmp0.HasAttribute("Underline") Then xtFontStyle = xtFontStyle Or FontStyle.Underline
+            If tmp0.HasAttribute("Strikethrough") Then xtFontStyle = xtFontStyle Or FontStyle.Strikeout
+            _centerFooterFont = New Font(tmp0.GetAttribute("Name"), CType(tmp0.GetAttribute("Size"), Single), xtFontStyle)
+            xtFontStyle = FontStyle.Regular
+            tmp0 = tmp.SelectSingleNode("RightFooterFont")
+            If tmp0.HasAttribute("Bold") Then xtFontStyle = xtFontStyle Or FontStyle.Bold
+            If tmp0.HasAttribute("Italic") Then xtFontStyle = xtFontStyle Or FontStyle.Italic
+            If tmp0.HasAttribute("Underline") Then xtFontStyle = xtFontStyle Or FontStyle.Underline
+            If tmp0.HasAttribute("Strikethrough") Then xtFontStyle = xtFontStyle Or FontStyle.Strikeout
+            _rightFooterFont = New Font(tmp0.GetAttribute("Name"), CType(tmp0.GetAttribute("Size"), Single), xtFontStyle)
+
+        End If
+
+        ' Formats
+        tmp = AllN.SelectSingleNode("Formats")
+        n = CInt(tmp.GetAttribute("TTL"))
+        k = CInt(tmp.GetAttribute("DEF"))
+        ReDim _cellFormats(0 To n)
+        For Each tmp0 In tmp.ChildNodes
+            With _cellFormats(CInt(tmp0.GetAttribute("ID")))
+                Select Case tmp0.SelectSingleNode("Alignment").InnerText
+                    Case "LeftTop" : .TextAlign = TextAlignment.LeftTop
+                    Case "LeftCenter" : .TextAlign = TextAlignment.LeftCenter
+                    Case "LeftBottom" : .TextAlign = TextAlignment.LeftBottom
+                    Case "CenterTop" : .TextAlign = TextAlignment.CenterTop
+                    Case "CenterCenter" : .TextAlign = TextAlignment.CenterCenter
+                    Case "CenterBottom" : .TextAlign = TextAlignment.CenterBottom
+                    Case "RightTop" : .TextAlign = TextAlignment.RightTop
+                    Case "RightCenter" : .TextAlign = TextAlignment.RightCenter
+                    Case "RightBottom" : .TextAlign = TextAlignment.RightBottom
+                End Select
+                Select Case tmp0.SelectSingleNode("PictureAlignment").InnerText
+                    Case "LeftTop" : .PictureAlign = PictureAlignment.LeftTop
+                    Case "LeftCenter" : .PictureAlign = PictureAlignment.LeftCenter
+                    Case "LeftBottom" : .PictureAlign = PictureAlignment.LeftBottom
+                    Case "CenterTop" : .PictureAlign = PictureAlignment.CenterTop
+                    Case "CenterCenter" : .PictureAlign = PictureAlignment.CenterCenter
+                    Case "CenterBottom" : .PictureAlign = PictureAlignment.CenterBottom
+                    Case "RightTop" : .PictureAlign = PictureAlignment.RightTop
+                    Case "RightCenter" : .PictureAlign = PictureAlignment.RightCenter
+                    Case "RightBottom" : .PictureAlign = PictureAlignment.RightBottom
+                    Case "Stretch" : .PictureAlign = PictureAlignment.Stretch
+                End Select
+                .BackColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.SelectSingleNode("BackColor").InnerText, "#", ""), 16))
+                .ForeColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.SelectSingleNode("ForeColor").InnerText, "#", ""), 16))
+                xtFontStyle = FontStyle.Regular
+                tmp1 = tmp0.SelectSingleNode("Font")
+                If tmp1.HasAttribute("Bold") Then xtFontStyle = xtFontStyle Or FontStyle.Bold
+                If tmp1.HasAttribute("Italic") Then xtFontStyle = xtFontStyle Or FontStyle.Italic
+                If tmp1.HasAttribute("Underline") Then xtFontStyle = xtFontStyle Or FontStyle.Underline
+                If tmp1.HasAttribute("Strikethrough") Then xtFontStyle = xtFontStyle Or FontStyle.Strikeout
+                .CellFont = New Font(tmp1.GetAttribute("Name"), CType(tmp1.GetAttribute("Size"), Single), xtFontStyle)
+                Select Case tmp0.SelectSingleNode("EditMask").InnerText
+                    Case "Any" : .EditMask = EditMask.Any
+                    Case "Numeric" : .EditMask = EditMask.Numeric
+                    Case "PositiveNumeric" : .EditMask = EditMask.PositiveNumeric
+                    Case "Integers" : .EditMask = EditMask.Integers
+                    Case "PositiveIntegers" : .EditMask = EditMask.PositiveIntegers
+                    Case "Letter" : .EditMask = EditMask.Letter
+                    Case "LetterNumeric" : .EditMask = EditMask.LetterNumeric
+                    Case "Upper" : .EditMask = EditMask.Upper
+                    Case "UpperNumeric" : .EditMask = EditMask.UpperNumeric
+                    Case "Lower" : .EditMask = EditMask.Lower
+                    Case "LowerNumeric" : .EditMask = EditMask.LowerNumeric
+                    Case "ChqNo" : .EditMask = EditMask.ChqNo
+                End Select
+                Select Case tmp0.SelectSingleNode("CellType").InnerText
+                    Case "TextBox" : .Kind = RenteTia.CellType.TextBox
+                    Case "Button" : .Kind = RenteTia.CellType.Button
+                    Case "Calendar" : .Kind = RenteTia.CellType.Calendar
+                    Case "CheckBox" : .Kind = RenteTia.CellType.CheckBox
+                    Case "ComboBox" : .Kind = RenteTia.CellType.ComboBox
+                    Case "HyperLink" : .Kind = RenteTia.CellType.HyperLink
+                End Select
+                .Format = tmp0.SelectSingleNode("FormatString").InnerText
+                .Digits = CShort(tmp0.SelectSingleNode("DecimalLength").InnerText)
+                .DecimalPlaces = CInt(tmp0.SelectSingleNode("MaxLength").InnerText)
+                .WordWrap = CBool(tmp0.SelectSingleNode("WrapText").InnerText)
+                .IsReadOnly = CBool(tmp0.SelectSingleNode("Locked").InnerText)
+                .BorderWeight = CInt(tmp0.SelectSingleNode("RefCount").InnerText)
+            End With
+        Next
+
+        ' Merge Cells 
+        tmp = AllN.SelectSingleNode("MergeCells")
+        ReDim _mergedRanges(0 To 0)
+        If Not tmp Is Nothing Then
+            n = CInt(tmp.GetAttribute("TTL"))
+            ReDim _mergedRanges(0 To n)
+            For Each tmp0 In tmp.ChildNodes
+                With _mergedRanges(CInt(tmp0.GetAttribute("ID")))
+                    .range.StartRow = CInt(tmp0.GetAttribute("FirstRow"))
+                    .range.StartColumn = CInt(tmp0.GetAttribute("FirstCol"))
+                    .range.EndRow = CInt(tmp0.GetAttribute("LastRow"))
+                    .range.EndColumn = CInt(tmp0.GetAttribute("LastCol"))
+                    .IsAnchored = True
+                End With
+            Next
+        End If
+
+        ' Cell Borders 
+        tmp = AllN.SelectSingleNode("Borders")
+        ReDim CellStyles(0 To 0)
+        ResetBorders()
+        If Not tmp Is Nothing Then
+            n = CInt(tmp.GetAttribute("TTL"))
+            ReDim CellStyles(0 To n)
+            For Each tmp0 In tmp.ChildNodes
+                With CellStyles(CInt(tmp0.GetAttribute("ID")))
+                    If tmp0.HasAttribute("Left") Then
+                        Select Case tmp0.GetAttribute("Left")
+                            Case "Thin" : .TopStyle = LineStyle.Thin
+                            Case "Thick" : .TopStyle = LineStyle.Thick
+                            Case "Dot" : .TopStyle = LineStyle.Dot
+                        End Select
+                    End If
+                    If tmp0.HasAttribute("LeftColor") Then .TopColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.GetAttribute("LeftColor"), "#", ""), 16)) Else .TopColor = cornerColor
+                    If tmp0.HasAttribute("Top") Then
+                        Select Case tmp0.GetAttribute("Top")
+                            Case "Thin" : .BottomStyle = LineStyle.Thin
+                            Case "Thick" : .BottomStyle = LineStyle.Thick
+                            Case "Dot" : .BottomStyle = LineStyle.Dot
+                        End Select
+                    End If
+                    If tmp0.HasAttribute("TopColor") Then .BottomColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.GetAttribute("TopColor"), "#", ""), 16)) Else .BottomColor = cornerColor
+                    If tmp0.HasAttribute("Right") Then
+                        Select Case tmp0.GetAttribute("Right")
+                            Case "Thin" : .LeftStyle = LineStyle.Thin
+                            Case "Thick" : .LeftStyle = LineStyle.Thick
+                            Case "Dot" : .LeftStyle = LineStyle.Dot
+                        End Select
+                    End If
+                    If tmp0.HasAttribute("RightColor") Then .LeftColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.GetAttribute("RightColor"), "#", ""), 16)) Else .LeftColor = cornerColor
+                    If tmp0.HasAttribute("Bottom") Then
+                        Select Case tmp0.GetAttribute("Bottom")
+                            Case "Thin" : .RightStyle = LineStyle.Thin
+                            Case "Thick" : .RightStyle = LineStyle.Thick
+                            Case "Dot" : .RightStyle = LineStyle.Dot
+                        End Select
+                    End If
+                    If tmp0.HasAttribute("BottomColor") Then .RightColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.GetAttribute("BottomColor"), "#", ""), 16)) Else .RightColor = cornerColor
+                    If tmp0.HasAttribute("DiagonalUp") Then
+                        Select Case tmp0.GetAttribute("DiagonalUp")
+                            Case "Thin" : .InnerHorizontalStyle = LineStyle.Thin
+                            Case "Thick" : .InnerHorizontalStyle = LineStyle.Thick
+                            Case "Dot" : .InnerHorizontalStyle = LineStyle.Dot
+                        End Select
+                    End If
+                    If tmp0.HasAttribute("DiagonalUpColor") Then .HorizontalColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.GetAttribute("DiagonalUpColor"), "#", ""), 16)) Else .HorizontalColor = cornerColor
+                    If tmp0.HasAttribute("DiagonalDown") Then
+                        Select Case tmp0.GetAttribute("DiagonalDown")
+                            Case "Thin" : .InnerVerticalStyle = LineStyle.Thin
+                            Case "Thick" : .InnerVerticalStyle = LineStyle.Thick
+                            Case "Dot" : .InnerVerticalStyle = LineStyle.Dot
+                        End Select
+                    End If
+                    If tmp0.HasAttribute("DiagonalDownColor") Then .VerticalColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.GetAttribute("DiagonalDownColor"), "#", ""), 16)) Else .VerticalColor = cornerColor
+                    .Weight = CInt(tmp0.GetAttribute("RefCount"))
+                End With
+            Next
+        End If
+
+        _allocatedRows = _rowCount + _growthStep
+        ReDim _columns(0 To _columnCount)
+        ReDim _columnOrder(0 To _columnCount)
+        ReDim _rows(0 To _allocatedRows)
+        ReDim _rowOrder(0 To _allocatedRows)
+        For j = 0 To _columnCount - 1
+            _columnOrder(j) = j
+            _columns(j).Height = _defaultColumnWidth
+            _columns(j).Alignment = TextAlignment.CenterCenter
+            _columns(j).Index = -1
+            _columns(_columnOrder(j)).Level = -1
+            _columns(_columnOrder(j)).BackColor = _cellBackColor
+            _columns(_columnOrder(j)).ForeColor = _cellForeColor
+            _columns(_columnOrder(j)).CellFont = CType(_cellFont.Clone, Font)
+            _columns(_columnOrder(j)).TextAlign = _defaultTextAlignment
+            _columns(_columnOrder(j)).PictureAlign = _defaultPictureAlignment
+            _columns(_columnOrder(j)).EditMask = _defaultEditMask
+            _columns(_columnOrder(j)).Format = _defaultFormat
+            _columns(_columnOrder(j)).DecimalPlaces = _defaultIndent
+            _columns(_columnOrder(j)).Digits = _defaultBorder
+            _columns(_columnOrder(j)).WordWrap = _defaultWordWrap
+            _columns(_columnOrder(j)).Indent = -1
+        Next
+        For i = 0 To _rowCount - 1
+            _rowOrder(i) = i
+            _rows(i).Width = _defaultRowHeight
+            ReDim _rows(i).CellDetails(0 To _columnCount)
+            For j = 0 To _columnCount - 1
+                _rows(i).CellDetails(j).Padding = k
+                _rows(i).CellDetails(j).Offset = -1
+                _rows(i).CellDetails(j).Indent = -1
+            Next
+        Next
+
+        ' Rows
+        tmp = AllN.SelectSingleNode("Rows")
+        If Not tmp Is Nothing Then
+            For Each tmp0 In tmp.ChildNodes
+                With _rows(CInt(tmp0.InnerText))
+                    If tmp0.HasAttribute("Height") Then .Width = CInt(tmp0.GetAttribute("Height"))
+                    If tmp0.HasAttribute("Hidden") Then .IsHidden = True
+                    If tmp0.HasAttribute("Locked") Then .IsMerged = True
+                    If tmp0.HasAttribute("ErrorText") Then .Caption = tmp0.GetAttribute("ErrorText")
+                    If tmp0.HasAttribute("Tag") Then .Description = tmp0.GetAttribute("Tag")
+                End With
+            Next
+        End If
+
+        ' Cols
+        tmp = AllN.SelectSingleNode("Columns")
+        If Not tmp Is Nothing Then
+            For Each tmp0 In tmp.ChildNodes
+                With _columns(CInt(tmp0.GetAttribute("Col")))
+                    .Height = CInt(tmp0.SelectSingleNode("Width").InnerText)
+                    .IsHidden = CBool(tmp0.SelectSingleNode("Hidden").InnerText)
+                    Select Case tmp0.SelectSingleNode("FixedAlignment").InnerText
+                        Case "LeftTop" : .Alignment = TextAlignment.LeftTop
+                        Case "LeftCenter" : .Alignment = TextAlignment.LeftCenter
+                        Case "LeftBottom" : .Alignment = TextAlignment.LeftBottom
+                        Case "CenterTop" : .Alignment = TextAlignment.CenterTop
+                        Case "CenterCenter" : .Alignment = TextAlignment.CenterCenter
+                        Case "CenterBottom" : .Alignment = TextAlignment.CenterBottom
+                        Case "RightTop" : .Alignment = TextAlignment.RightTop
+                        Case "RightCenter" : .Alignment = TextAlignment.RightCenter
+                        Case "RightBottom" : .Alignment = TextAlignment.RightBottom
+                    End Select
+                    .Index = CInt(tmp0.SelectSingleNode("ComboID").InnerText)
+                    Select Case tmp0.SelectSingleNode("DateStyle").InnerText
+                        Case "flexDate" : .DateStyle = DateStyle.flexDate
+                        Case "flexTime" : .DateStyle = DateStyle.flexTime
+                        Case "flexDateTime" : .DateStyle = DateStyle.flexDateTime
+                    End Select
+                    .IsMerged = CBool(tmp0.SelectSingleNode("Locked").InnerText)
+                    Select Case tmp0.SelectSingleNode("SortType").InnerText
+                        Case "ByString" : .SortType = SortType.ByString
+                        Case "ByStringNoCase" : .SortType = SortType.ByStringNoCase
+                        Case "ByBoolean" : .SortType = SortType.ByBoolean
+                        Case "ByDate" : .SortType = SortType.ByDate
+                        Case "ByNumeric" : .SortType = SortType.ByNumeric
+                    End Select
+                    If Not tmp0.SelectSingleNode("Name") Is Nothing Then .Tip = tmp0.SelectSingleNode("Name").InnerText
+                    If Not tmp0.SelectSingleNode("ButtonLocked") Is Nothing Then .IsLocked = CBool(tmp0.SelectSingleNode("ButtonLocked").InnerText)
+                End With
+            Next
+        End If
+
+        NextComboIndex = 1
+        ' ComboBoxes
+        tmp = AllN.SelectSingleNode("ComboBoxes")
+        If Not tmp Is Nothing Then
+            For Each tmp0 In tmp.ChildNodes
+                Dim sKey As String = tmp0.GetAttribute("ID")
+                If Not _editorControls.Contains(sKey) Then
+                    Dim tmplist As DropDownComboBox
+                    tmplist = New DropDownComboBox()
+                    tmplist.Index = CInt(sKey) : tmplist.Visible = False : tmplist.IsVisible = False
+                    tmplist.BackColor = Color.White : tmplist.ForeColor = Color.Black
+                    AddHandler tmplist.KeyDown, AddressOf OnMaskEditorKeyDown
+                    AddHandler tmplist.KeyPress, AddressOf OnMaskEditorKeyPress
+                    AddHandler tmplist.TextChanged, AddressOf OnMaskEditorValueChanging
+                    AddHandler tmplist.KeyUp, AddressOf OnMaskEditorKeyUp
+                    AddHandler tmplist.DropDown, AddressOf OnComboDropDown
+                    AddHandler tmplist.DropDownClosed, AddressOf OnComboDropDownClosed
+                    AddHandler tmplist.SelectedValueChanged, AddressOf OnComboSelectedValueChanged
+                    AddHandler tmplist.SelectedIndexChanged, AddressOf OnComboSelectedIndexChanged
+                    _editorControls.Add(tmplist, sKey)
+                    Me.Controls.Add(tmplist)
+                End If
+                CType(_editorControls(sKey), DropDownComboBox).AutoComplete = CBool(tmp0.GetAttribute("AutoComplete"))
+                If tmp0.GetAttribute("DropDownStyle") = "DropDown" Then CType(_editorControls(sKey), DropDownComboBox).DropDownStyle = DropDownStyle.DropDown Else CType(_editorControls(sKey), DropDownComboBox).DropDownStyle = DropDownStyle.DropDownList
+                CType(_editorControls(sKey), DropDownComboBox).DropDownWidth = CInt(tmp0.GetAttribute("DropDownWidth"))
+                CType(_editorControls(sKey), DropDownComboBox).MaxDropDownItems = CInt(tmp0.GetAttribute("MaxDropDownItems"))
+                CType(_editorControls(sKey), DropDownComboBox).Sorted = CBool(tmp0.GetAttribute("Sorted"))
+                CType(_editorControls(sKey), DropDownComboBox).Clear()
+                For Each tmp1 In tmp0.ChildNodes
+                    CType(_editorControls(sKey), DropDownComboBox).AddItem(tmp1.InnerText, -1)
+                Next
+                If CType(sKey, Integer) >= NextComboIndex Then NextComboIndex = CType(sKey, Integer) + 1
+            Next
+        End If
+
+        ' Images
+        Try
+            If Not _imageList Is Nothing Then
+                _imageList.Images.Clear()
+                tmp = AllN.SelectSingleNode("Images")
+                If Not tmp Is Nothing Then
+                    For Each tmp0 In tmp.ChildNodes
+                        Dim ms As MemoryStream
+                        ms = New MemoryStream(Convert.FromBase64String(tmp0.InnerText))
+                        _imageList.Images.Add(New Bitmap(ms), Color.Black)
+                        ms.Close()
+                    Next
+                End If
+            End If
+        Catch ex As Exception
+        End Try
+
+        ' Cells
+        tmp = AllN.SelectSingleNode("Cells")
+        If Not tmp Is Nothing Then
+            For Each tmp0 In tmp.ChildNodes
+                With _rows(CInt(tmp0.GetAttribute("Row"))).CellDetails(CInt(tmp0.GetAttribute("Col")))
+                    If Len(tmp0.InnerText) > 0 Then .Caption = tmp0.InnerText
+                    If tmp0.HasAttribute("Format") Then .Padding = CInt(tmp0.GetAttribute("Format"))
+                    If tmp0.HasAttribute("Image") Then .Indent = CInt(tmp0.GetAttribute("Image"))
+                    If tmp0.HasAttribute("Merge") Then .Offset = CInt(tmp0.GetAttribute("Merge"))
+                    If tmp0.HasAttribute("Border") Then .Spacing = CInt(tmp0.GetAttribute("Border"))
+                    If tmp0.HasAttribute("ErrorText") Then .Prefix = tmp0.GetAttribute("ErrorText")
+                    If tmp0.HasAttribute("ToolTipText") Then .Suffix = tmp0.GetAttribute("ToolTipText")
+                    If tmp0.HasAttribute("CommentText") Then .Format = tmp0.GetAttribute("CommentText")
+                    If tmp0.HasAttribute("Tag") Then .Description = tmp0.GetAttribute("Tag")
+                End With
+            Next
+        End If
+
+        ' Read the sort indicators
+        tmp = AllN.SelectSingleNode("Grid")
+        tmp0 = tmp.SelectSingleNode("SortIndicator1")
+        If tmp0 Is Nothing Then
+            _cursorState.MinWidth = _emptyIndex
+            _cursorState.MinSize.Width = _emptyIndex : _cursorState.MinSize.Height = _emptyIndex
+        Else
+            _cursorState.MinWidth = CInt(tmp0.InnerText)
+            If tmp0.GetAttribute("Order") = "Ascending" Then Me._columns(_columnOrder(_cursorState.MinWidth)).SortOrder = SortOrder.Ascending Else Me._columns(_columnOrder(_cursorState.MinWidth)).SortOrder = SortOrder.Descending
+            _cursorState.MinSize.Width = CInt(tmp0.GetAttribute("Row"))
+            _cursorState.MinSize.Height = CInt(tmp0.GetAttribute("Col"))
+        End If
+        tmp0 = tmp.SelectSingleNode("SortIndicator2")
+        If tmp0 Is Nothing Then
+            _cursorState.MinHeight = _emptyIndex
+            _cursorState.MaxSize.Width = _emptyIndex : _cursorState.MaxSize.Height = _emptyIndex
+        Else
+            _cursorState.MinHeight = CInt(tmp0.InnerText)
+            If tmp0.GetAttribute("Order") = "Ascending" Then Me._columns(_columnOrder(_cursorState.MinHeight)).SortOrder = SortOrder.Ascending Else Me._columns(_columnOrder(_cursorState.MinHeight)).SortOrder = SortOrder.Descending
+            _cursorState.MaxSize.Width = CInt(tmp0.GetAttribute("Row"))
+            _cursorState.MaxSize.Height = CInt(tmp0.GetAttribute("Col"))
+        End If
+
+        UpdateScrollBars()
+        If VerticalScrollEnabled Then ScrollRowToOffset(_scrollTopRow)
+        If HorizontalScrollEnabled Then ScrollColumnToOffset(_scrollLeftColumn)
+        _currentRow = RowRead : _currentColumn = ColRead
+        RestoreScrollPosition(_currentRow, _currentColumn)
+
+        _autoRedraw = FreezeCalced
+        If _autoRedraw Then
+            RedrawSelection(True)
+        End If
+    End Sub
+#End Region
+
+End Class
