@@ -133,13 +133,13 @@ Partial Friend Class DateEntryControl : Inherits UserControl
             Case DateFormat.YMD
                 FirstSegmentBox.Text = Format$(Year(parsed), "0000")
                 SecondSegmentBox.Text = Format$(Month(parsed), "00")
-                ThirdSegmentBox.Text = Format$(Day(parsed), "00")
+                ThirdSegmentBox.Text = Format$(DateAndTime.Day(parsed), "00")
             Case DateFormat.MDY
                 FirstSegmentBox.Text = Format$(Month(parsed), "00")
-                SecondSegmentBox.Text = Format$(Day(parsed), "00")
+                SecondSegmentBox.Text = Format$(DateAndTime.Day(parsed), "00")
                 ThirdSegmentBox.Text = Format$(Year(parsed), "0000")
             Case DateFormat.DMY
-                FirstSegmentBox.Text = Format$(Day(parsed), "00")
+                FirstSegmentBox.Text = Format$(DateAndTime.Day(parsed), "00")
                 SecondSegmentBox.Text = Format$(Month(parsed), "00")
                 ThirdSegmentBox.Text = Format$(Year(parsed), "0000")
         End Select

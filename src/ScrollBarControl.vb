@@ -913,6 +913,39 @@ Partial Friend Class ScrollBarControl
         Invalidate()
     End Sub
 
+    ''' <summary>
+    ''' Lays out the two arrow buttons at the ends and, between them, the track when the thumb fits
+    ''' there, else a plain border. A button is as long as the bar is thick, shorter when the bar
+    ''' cannot hold both, and has no length when ShowButtons is off.
+    ''' </summary>
+    Private Sub InitialPosition()
+        Dim lThick As Integer
+        Dim lLength As Integer
+        Dim lBtn As Integer
+
+        If m_Orientation = sbOrientationCts.Vertical Then
+            lThick = ClientSize.Width
+            lLength = ClientSize.Height
+        Else
+            lThick = ClientSize.Height
+            lLength = ClientSize.Width
+        End If
+        lBtn = IIf(m_ShowButtons, Math.Min(lThick, lLength \ 2), 0)
+
+        If m_Orientation = sbOrientationCts.Vertical Then
+            rcCmdBtnLT = New Rectangle(0, 0, lThick, lBtn)
+            rcCmdBtnBR = New Rectangle(0, lLength - lBtn, lThick, lBtn)
+            rcBorder = Rectangle.FromLTRB(0, rcCmdBtnLT.Bottom, lThick, rcCmdBtnBR.Top)
+        Else
+            rcCmdBtnLT = New Rectangle(0, 0, lBtn, lThick)
+            rcCmdBtnBR = New Rectangle(lLength - lBtn, 0, lBtn, lThick)
+            rcBorder = Rectangle.FromLTRB(rcCmdBtnLT.Right, 0, rcCmdBtnBR.Left, lThick)
+        End If
+
+        m_bShowCmdButtons = (lLength - 2 * lBtn) >= MIN_THUMB_SIZE
+        bCmdBrdShown = Not m_bShowCmdButtons AndAlso lLength > 2 * lBtn
+    End Sub
+
     Private Sub InitialGripper()
         If m_bShowCmdButtons Then
             Select Case m_Orientation
