@@ -217,8 +217,8 @@ Partial Friend Class ScrollBarControl
     Private m_Style As sbStyleCts
     Private m_ShowButtons As Boolean
 
-    Private Sub ScrollBarControl_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
-        ' Any timers still running for this window are stopped when it is disposed.
+    Private Sub ScrollBarControl_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.HandleDestroyed
+        ' Any timers still running for this window are stopped when its window is destroyed.
         KillTimer(TIMER_CHECK_HOTTRACK)
         KillTimer(TIMER_CHECK_DELAY)
         KillTimer(TIMER_CHECK_FREQ)

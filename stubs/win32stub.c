@@ -1,0 +1,225 @@
+/* win32stub.c: a stand-in for the Windows DLLs (user32, gdi32, imm32, kernel32) on Linux/Mono.
+ * RenteTia.dll.config sends each library name declared in modWin32API (src/renteTiaModule.vb)
+ * here; the build compiles it with gcc into libwin32stub.so beside RenteTia.dll. It holds only
+ * the functions the code calls, under their exact entry point names (the "A" aliases are ANSI).
+ * Timers, mouse capture and reparenting are handed on to Mono's Windows Forms driver
+ * (System.Windows.Forms.XplatUI) through Mono's embedding API. Plain computations are real.
+ * Drawing straight on a device context is a renderer's work: those calls draw nothing and
+ * return what the callers expect. VB Integer is int, IntPtr is intptr_t, ByRef is a pointer. */
+#include <langinfo.h>
+#include <pthread.h>
+#include <stdint.h>
+#include <string.h>
+#include <time.h>
+#include <mono/jit/jit.h>
+#include <mono/metadata/threads.h>
+
+typedef struct { int left, top, right, bottom; } RECT;
+
+/* Calls the static System.Windows.Forms.XplatUI.<name> with argc arguments; NULL if it is
+ * not there. Exceptions are caught and dropped. */
+static MonoObject *xplatui(const char *name, int argc, void **args)
+{
+    MonoImage *image = mono_image_loaded("System.Windows.Forms");
+    MonoClass *klass = image ? mono_class_from_name(image, "System.Windows.Forms", "XplatUI") : NULL;
+    MonoMethod *method = klass ? mono_class_get_method_from_name(klass, name, argc) : NULL;
+    MonoObject *exc = NULL, *ret = method ? mono_runtime_invoke(method, NULL, args, &exc) : NULL;
+    return exc ? NULL : ret;
+}
+
+/* kernel32 */
+int GetTickCount(void)
+{
+    struct timespec ts;
+    clock_gettime(CLOCK_MONOTONIC, &ts);
+    return (int)(uint32_t)(ts.tv_sec * 1000 + ts.tv_nsec / 1000000);
+}
+
+/* LOCALE_SDECIMAL (14) and LOCALE_SDATE (29) of the process locale. Returns the length with
+ * the terminating null, and copies the text when cch is large enough. */
+int GetLocaleInfoA(int locale, int lctype, char *data, int cch)
+{
+    const char *s = NULL, *fmt;
+    char sep[2] = "";
+    
+    if (lctype == 14)
+        s = nl_langinfo(RADIXCHAR);
+    else if (lctype == 29) {
+        for (fmt = nl_langinfo(D_FMT); *fmt && !sep[0]; fmt++)
+            if (*fmt == '%' && fmt[1]) fmt++;
+            else sep[0] = *fmt;
+        s = sep;
+    }
+    if (!s || !*s) return 0;
+    if (cch == 0) return (int)strlen(s) + 1;
+    if (cch < (int)strlen(s) + 1) return 0;
+    strcpy(data, s);
+    return (int)strlen(s) + 1;
+}
+
+/* user32: timers. Each SetTimer starts a thread that posts WM_TIMER (wParam = the id) to the
+ * window at the interval; SetTimer on the same window and id replaces it, KillTimer stops it. */
+#define MAX_TIMERS 64
+static struct { intptr_t hwnd; int id, ms, on; uint32_t gen; } timers[MAX_TIMERS];
+static pthread_mutex_t timer_lock = PTHREAD_MUTEX_INITIALIZER;
+
+static void *timer_thread(void *arg)
+{
+    int slot = (int)((uintptr_t)arg % MAX_TIMERS);
+    uint32_t gen = (uint32_t)((uintptr_t)arg / MAX_TIMERS);
+    MonoThread *thread = mono_thread_attach(mono_get_root_domain());
+    for (;;) {
+        struct timespec ts;
+        intptr_t hwnd, wparam, lparam = 0;
+        int msg = 275, live; /* WM_TIMER */
+        pthread_mutex_lock(&timer_lock);
+        ts.tv_sec = timers[slot].ms / 1000;
+        ts.tv_nsec = (long)(timers[slot].ms % 1000) * 1000000;
+        pthread_mutex_unlock(&timer_lock);
+        nanosleep(&ts, NULL);
+        pthread_mutex_lock(&timer_lock);
+        live = timers[slot].on && timers[slot].gen == gen;
+        hwnd = timers[slot].hwnd;
+        wparam = timers[slot].id;
+        pthread_mutex_unlock(&timer_lock);
+        if (!live) break;
+        void *args[] = { &hwnd, &msg, &wparam, &lparam };
+        xplatui("PostMessage", 4, args);
+    }
+    mono_thread_detach(thread);
+    return NULL;
+}
+
+int SetTimer(intptr_t hwnd, int id, int elapse, int timerfunc)
+{
+    int i, slot = -1;
+    pthread_t thread;
+    pthread_attr_t attr;
+    
+    pthread_mutex_lock(&timer_lock);
+    for (i = 0; i < MAX_TIMERS; i++) {
+        if (timers[i].on && timers[i].hwnd == hwnd && timers[i].id == id) { slot = i; break; }
+        if (!timers[i].on && slot < 0) slot = i;
+    }
+    if (slot >= 0) {
+        timers[slot].hwnd = hwnd;
+        timers[slot].id = id;
+        timers[slot].ms = elapse < 10 ? 10 : elapse; /* USER_TIMER_MINIMUM */
+        timers[slot].on = 1;
+        timers[slot].gen++;
+        pthread_attr_init(&attr);
+        pthread_attr_setdetachstate(&attr, PTHREAD_CREATE_DETACHED);
+        if (pthread_create(&thread, &attr, timer_thread,
+                           (void *)((uintptr_t)timers[slot].gen * MAX_TIMERS + slot)) != 0) {
+            timers[slot].on = 0;
+            slot = -1;
+        }
+        pthread_attr_destroy(&attr);
+    }
+    pthread_mutex_unlock(&timer_lock);
+    return slot < 0 ? 0 : (id ? id : 1);
+}
+
+int KillTimer(intptr_t hwnd, int id)
+{
+    int i, found = 0;
+    pthread_mutex_lock(&timer_lock);
+    for (i = 0; i < MAX_TIMERS; i++)
+        if (timers[i].on && timers[i].hwnd == hwnd && timers[i].id == id) { timers[i].on = 0; found = 1; }
+    pthread_mutex_unlock(&timer_lock);
+    return found;
+}
+
+/* user32: mouse capture and parents, through XplatUI's GrabInfo, GrabWindow, UngrabWindow and
+ * SetParent. */
+intptr_t GetCapture(void)
+{
+    intptr_t handle = 0;
+    MonoBoolean confined = 0;
+    int area[4] = { 0 };
+    void *args[] = { &handle, &confined, area };
+    xplatui("GrabInfo", 3, args);
+    return handle;
+}
+
+int SetCapture(intptr_t hwnd)
+{
+    intptr_t previous = GetCapture(), confine = 0;
+    void *args[] = { &hwnd, &confine };
+    xplatui("GrabWindow", 2, args);
+    return (int)previous;
+}
+
+int ReleaseCapture(void)
+{
+    intptr_t hwnd = GetCapture();
+    void *args[] = { &hwnd };
+    if (hwnd) xplatui("UngrabWindow", 1, args);
+    return 1;
+}
+
+/* Windows puts a window whose parent is 0 on the desktop. Mono's X11 driver keeps such a window
+ * under its unmapped FosterParent, where it cannot be seen, so it goes on to the root window,
+ * at the same place, through the driver's own XReparentWindow. */
+static void x11_to_root(intptr_t child)
+{
+    MonoImage *image = mono_image_loaded("System.Windows.Forms");
+    MonoClass *x11 = image ? mono_class_from_name(image, "System.Windows.Forms", "XplatUIX11") : NULL;
+    MonoClass *hwndclass = image ? mono_class_from_name(image, "System.Windows.Forms", "Hwnd") : NULL;
+    MonoMethod *find, *reparent;
+    MonoObject *hwnd, *exc = NULL;
+    intptr_t display = 0, root = 0, whole = 0;
+    int x = 0, y = 0;
+    if (!x11 || !hwndclass) return;
+    find = mono_class_get_method_from_name(hwndclass, "ObjectFromHandle", 1);
+    reparent = mono_class_get_method_from_name(x11, "XReparentWindow", 5);
+    void *findargs[] = { &child };
+    hwnd = find ? mono_runtime_invoke(find, NULL, findargs, &exc) : NULL;
+    if (!hwnd || exc || !reparent) return;
+    MonoVTable *vtable = mono_class_vtable(mono_domain_get(), x11);
+    mono_field_static_get_value(vtable, mono_class_get_field_from_name(x11, "DisplayHandle"), &display);
+    mono_field_static_get_value(vtable, mono_class_get_field_from_name(x11, "RootWindow"), &root);
+    mono_field_get_value(hwnd, mono_class_get_field_from_name(hwndclass, "whole_window"), &whole);
+    mono_field_get_value(hwnd, mono_class_get_field_from_name(hwndclass, "x"), &x);
+    mono_field_get_value(hwnd, mono_class_get_field_from_name(hwndclass, "y"), &y);
+    void *args[] = { &display, &whole, &root, &x, &y };
+    if (display && root && whole) mono_runtime_invoke(reparent, NULL, args, &exc);
+}
+
+int SetParent(intptr_t child, intptr_t parent)
+{
+    void *args[] = { &child, &parent };
+    MonoObject *previous = xplatui("SetParent", 2, args);
+    if (!parent) x11_to_root(child);
+    return previous ? (int)*(intptr_t *)mono_object_unbox(previous) : 0;
+}
+
+/* user32: window and class longs are kept by the driver; no earlier value is known. */
+int SetWindowLongA(intptr_t hwnd, int index, int value) { return 0; }
+int SetClassLongA(intptr_t hwnd, int index, int value) { return 0; }
+int GetClassLongA(intptr_t hwnd, int index) { return 0; }
+
+/* user32: rectangles */
+int SetRect(RECT *rc, int left, int top, int right, int bottom)
+{
+    if (!rc) return 0;
+    rc->left = left; rc->top = top; rc->right = right; rc->bottom = bottom;
+    return 1;
+}
+
+/* Drawing straight on a device context: a renderer's work, nothing is drawn here. */
+int DrawFocusRect(intptr_t hdc, RECT *rc) { return 1; }
+int ScrollDC(intptr_t hdc, int dx, int dy, RECT *scroll, RECT *clip, int rgn, RECT *update) { return 1; }
+int SetPixel(intptr_t hdc, int x, int y, int color) { return color; }
+int SetROP2(intptr_t hdc, int mode) { return 13; /* R2_COPYPEN */ }
+int GetDeviceCaps(intptr_t hdc, int index) { return 0; /* PHYSICALOFFSETX/Y */ }
+int SetMapMode(intptr_t hdc, int mode) { return 1; /* MM_TEXT */ }
+int SetWindowExtEx(intptr_t hdc, int x, int y, int *size) { return 1; }
+int SetViewportExtEx(intptr_t hdc, int x, int y, int *size) { return 1; }
+
+/* imm32: there is no input method here, so no input context and nothing composed. */
+intptr_t ImmGetContext(intptr_t hwnd) { return 0; }
+int ImmReleaseContext(intptr_t hwnd, intptr_t himc) { return 1; }
+intptr_t ImmAssociateContext(intptr_t hwnd, intptr_t himc) { return 0; }
+int ImmSetOpenStatus(intptr_t himc, int open) { return 1; }
+int ImmGetCompositionStringW(intptr_t himc, int index, uint16_t *buf, int len) { return 0; }
