@@ -21,10 +21,10 @@ Partial Public Class grdView
         Dim wordWrapOn As Boolean
         Dim paintArgs As CellPaintingEventArgs
         Dim cellForeColor, gridPenColor As Color
-        If _allowColumnResize OrElse _gridColor.Equals(_defaultGridColor) Then
+        If _allowColumnResize OrElse _gridLineColor.Equals(_defaultGridLineColor) Then
             gridPenColor = Color.Black
         Else
-            gridPenColor = _gridColor
+            gridPenColor = _gridLineColor
         End If
         Dim bottomLineColor, diagDownColor, diagUpColor, edgeColor, rightLineColor, topLineColor As Color
         Dim picAlign As PictureAlignment
@@ -104,7 +104,7 @@ Partial Public Class grdView
                 If (row - _firstRow) Mod 2 = 0 Then
                     cellBackColor = _cellBackColor
                 Else
-                    cellBackColor = _alternateBackColor
+                    cellBackColor = _cellBackColorAlt
                 End If
                 If _currencyManager Is Nothing Then
                     If row < _firstRow + _extraColumns OrElse col < _firstColumn + _extraRows Then
@@ -161,7 +161,7 @@ Partial Public Class grdView
             End If
         End If
 
-        g.SetClip(_clipBounds)
+        g.SetClip(_cellClip)
         g.FillRectangle(New SolidBrush(cellBackColor), _headerBounds)
 
         If String.IsNullOrEmpty(formatString) Then
@@ -231,7 +231,7 @@ Partial Public Class grdView
                     DrawCellImage(g, row, col, _headerBounds, imageIndex, picAlign, zoomFactor)
                 End If
 
-                If Not cellText Is Nothing AndAlso cellText.ToString.Length > 0 AndAlso _visibleBounds.Width > 0 AndAlso _visibleBounds.Height > 0 Then
+                If Not cellText Is Nothing AndAlso cellText.ToString.Length > 0 AndAlso _textClip.Width > 0 AndAlso _textClip.Height > 0 Then
                     cellFont = CType(IIf(_currencyManager Is Nothing, New Font(_cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Name, _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.SizeInPoints * zoomFactor, _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Style), New Font(_columns(_columnOrder(col)).CellFont.Name, _columns(_columnOrder(col)).CellFont.SizeInPoints * zoomFactor, _columns(_columnOrder(col)).CellFont.Style)), Font)
                     textFormat = New StringFormat
                     If wordWrapOn Then
@@ -277,10 +277,10 @@ Partial Public Class grdView
                                 _textBounds.Height = textSize.Height
                         End Select
 
-                        g.SetClip(_visibleBounds)
+                        g.SetClip(_textClip)
                         g.DrawString(cellText.ToString, cellFont, New SolidBrush(cellForeColor), _textBounds, textFormat)
                     Else
-                        If _showEllipsis Then
+                        If _ellipsis Then
                             Select Case textAlign
                                 Case TextAlignment.LeftTop
                                 Case TextAlignment.LeftCenter
@@ -369,7 +369,7 @@ Partial Public Class grdView
                             End Select
                         End If
 
-                        g.SetClip(_visibleBounds)
+                        g.SetClip(_textClip)
                         g.DrawString(cellText.ToString, cellFont, New SolidBrush(cellForeColor), _textBounds, textFormat)
                     End If
 
@@ -379,7 +379,7 @@ Partial Public Class grdView
             End If
         End If
 
-        g.SetClip(_clipBounds)
+        g.SetClip(_cellClip)
         If 4 * zoomFactor <= 2 Then
             thickWidth = 2
         ElseIf 4 * zoomFactor >= 4 Then
@@ -390,14 +390,14 @@ Partial Public Class grdView
 
         If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset = -1 Then
             If area = 3 OrElse area = 2 Then
-                For nextRow = row + 1 To _pageBounds(pageIndex).LastRow
+                For nextRow = row + 1 To _pageBounds(pageIndex).Bottom
                     If nextRow = _firstRow + _extraColumns Then
-                        nextRow = _pageBounds(pageIndex).FirstScrollRow
-                        If nextRow > _pageBounds(pageIndex).LastRow Then Exit For
+                        nextRow = _pageBounds(pageIndex).Top
+                        If nextRow > _pageBounds(pageIndex).Bottom Then Exit For
                     End If
                     If Not _rows(_rowOrder(nextRow)).IsHidden Then Exit For
                 Next nextRow
-                If nextRow > _pageBounds(pageIndex).LastRow Then nextRow = -1
+                If nextRow > _pageBounds(pageIndex).Bottom Then nextRow = -1
             Else
                 For nextRow = row + 1 To CInt(IIf(HasNewRow, _rowCount - 2, _rowCount - 1))
                     If Not _rows(_rowOrder(nextRow)).IsHidden Then Exit For
@@ -405,14 +405,14 @@ Partial Public Class grdView
                 If nextRow >= IIf(HasNewRow, _rowCount - 1, _rowCount) Then nextRow = -1
             End If
             If area = 3 OrElse area = 1 Then
-                For nextCol = col + 1 To _pageBounds(pageIndex).LastCol
+                For nextCol = col + 1 To _pageBounds(pageIndex).Right
                     If nextCol = _firstColumn + _extraRows Then
-                        nextCol = _pageBounds(pageIndex).FirstScrollCol
-                        If nextCol > _pageBounds(pageIndex).LastCol Then Exit For
+                        nextCol = _pageBounds(pageIndex).Left
+                        If nextCol > _pageBounds(pageIndex).Right Then Exit For
                     End If
                     If Not _columns(_columnOrder(nextCol)).IsHidden Then Exit For
                 Next nextCol
-                If nextCol > _pageBounds(pageIndex).LastCol Then nextCol = -1
+                If nextCol > _pageBounds(pageIndex).Right Then nextCol = -1
             Else
                 For nextCol = col + 1 To _columnCount - 1
                     If Not _columns(_columnOrder(nextCol)).IsHidden Then Exit For
@@ -443,7 +443,7 @@ Partial Public Class grdView
                     DrawDashedLine(g, _headerBounds.Left, _headerBounds.Bottom - 1, _headerBounds.Right, _headerBounds.Bottom - 1, bottomLineColor)
                 Case LineStyle.None
                     If _printBlackAndWhite Then
-                        If _gridLineMode = RenteTia.GridLines.Both OrElse _gridLineMode = RenteTia.GridLines.Horizontal Then g.DrawLine(New Pen(gridPenColor, 2), _headerBounds.Left, _headerBounds.Bottom, _headerBounds.Right, _headerBounds.Bottom)
+                        If _gridLines = RenteTia.GridLines.Both OrElse _gridLines = RenteTia.GridLines.Horizontal Then g.DrawLine(New Pen(gridPenColor, 2), _headerBounds.Left, _headerBounds.Bottom, _headerBounds.Right, _headerBounds.Bottom)
                     End If
             End Select
 
@@ -466,7 +466,7 @@ Partial Public Class grdView
                     DrawDashedLine(g, _headerBounds.Right - 1, _headerBounds.Top, _headerBounds.Right - 1, _headerBounds.Bottom, rightLineColor)
                 Case LineStyle.None
                     If _printBlackAndWhite Then
-                        If _gridLineMode = RenteTia.GridLines.Both OrElse _gridLineMode = RenteTia.GridLines.Vertical Then g.DrawLine(New Pen(gridPenColor, 2), _headerBounds.Right, _headerBounds.Top, _headerBounds.Right, _headerBounds.Bottom - bottomLineSize)
+                        If _gridLines = RenteTia.GridLines.Both OrElse _gridLines = RenteTia.GridLines.Vertical Then g.DrawLine(New Pen(gridPenColor, 2), _headerBounds.Right, _headerBounds.Top, _headerBounds.Right, _headerBounds.Bottom - bottomLineSize)
                     End If
             End Select
 
@@ -507,14 +507,14 @@ Partial Public Class grdView
             End If
         Else
             If area = 3 OrElse area = 2 Then
-                For nextRow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow + 1 To _pageBounds(pageIndex).LastRow
+                For nextRow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow + 1 To _pageBounds(pageIndex).Bottom
                     If nextRow = _firstRow + _extraColumns Then
-                        nextRow = _pageBounds(pageIndex).FirstScrollRow
-                        If nextRow > _pageBounds(pageIndex).LastRow Then Exit For
+                        nextRow = _pageBounds(pageIndex).Top
+                        If nextRow > _pageBounds(pageIndex).Bottom Then Exit For
                     End If
                     If Not _rows(_rowOrder(nextRow)).IsHidden Then Exit For
                 Next nextRow
-                If nextRow > _pageBounds(pageIndex).LastRow Then nextRow = -1
+                If nextRow > _pageBounds(pageIndex).Bottom Then nextRow = -1
             Else
                 For nextRow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow + 1 To CInt(IIf(HasNewRow, _rowCount - 2, _rowCount - 1))
                     If Not _rows(_rowOrder(nextRow)).IsHidden Then Exit For
@@ -522,14 +522,14 @@ Partial Public Class grdView
                 If nextRow >= IIf(HasNewRow, _rowCount - 1, _rowCount) Then nextRow = -1
             End If
             If area = 3 OrElse area = 1 Then
-                For nextCol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn + 1 To _pageBounds(pageIndex).LastCol
+                For nextCol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn + 1 To _pageBounds(pageIndex).Right
                     If nextCol = _firstColumn + _extraRows Then
-                        nextCol = _pageBounds(pageIndex).FirstScrollCol
-                        If nextCol > _pageBounds(pageIndex).LastCol Then Exit For
+                        nextCol = _pageBounds(pageIndex).Left
+                        If nextCol > _pageBounds(pageIndex).Right Then Exit For
                     End If
                     If Not _columns(_columnOrder(nextCol)).IsHidden Then Exit For
                 Next nextCol
-                If nextCol > _pageBounds(pageIndex).LastCol Then nextCol = -1
+                If nextCol > _pageBounds(pageIndex).Right Then nextCol = -1
             Else
                 For nextCol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn + 1 To _columnCount - 1
                     If Not _columns(_columnOrder(nextCol)).IsHidden Then Exit For
@@ -542,7 +542,7 @@ Partial Public Class grdView
                 prevCol = -1
                 lastCol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn
                 If area = 3 OrElse area = 1 Then
-                    If lastCol > _pageBounds(pageIndex).LastCol Then lastCol = _pageBounds(pageIndex).LastCol
+                    If lastCol > _pageBounds(pageIndex).Right Then lastCol = _pageBounds(pageIndex).Right
                 End If
                 For colIndex = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartColumn To lastCol
                     If Not _columns(_columnOrder(colIndex)).IsHidden AndAlso _columns(_columnOrder(colIndex)).Height <> 0 Then
@@ -592,7 +592,7 @@ Partial Public Class grdView
                                 DrawDashedLine(g, posX - colGap, _headerBounds.Bottom - 1, posX + _columns(_columnOrder(colIndex)).Height * zoomFactor, _headerBounds.Bottom - 1, bottomLineColor)
                             Case LineStyle.None
                                 If _printBlackAndWhite Then
-                                    If _gridLineMode = RenteTia.GridLines.Both OrElse _gridLineMode = RenteTia.GridLines.Horizontal Then g.DrawLine(New Pen(gridPenColor, 2), posX, _headerBounds.Bottom, posX + _columns(_columnOrder(colIndex)).Height * zoomFactor, _headerBounds.Bottom)
+                                    If _gridLines = RenteTia.GridLines.Both OrElse _gridLines = RenteTia.GridLines.Horizontal Then g.DrawLine(New Pen(gridPenColor, 2), posX, _headerBounds.Bottom, posX + _columns(_columnOrder(colIndex)).Height * zoomFactor, _headerBounds.Bottom)
                                 End If
                         End Select
                         posX += _columns(_columnOrder(colIndex)).Height * zoomFactor
@@ -624,7 +624,7 @@ Partial Public Class grdView
                             End Select
                         Else
                             If _printBlackAndWhite Then
-                                If _gridLineMode = RenteTia.GridLines.Both OrElse _gridLineMode = RenteTia.GridLines.Horizontal Then g.DrawLine(New Pen(gridPenColor, 2), posX, _headerBounds.Bottom, posX + _columns(_columnOrder(colIndex)).Height * zoomFactor, _headerBounds.Bottom)
+                                If _gridLines = RenteTia.GridLines.Both OrElse _gridLines = RenteTia.GridLines.Horizontal Then g.DrawLine(New Pen(gridPenColor, 2), posX, _headerBounds.Bottom, posX + _columns(_columnOrder(colIndex)).Height * zoomFactor, _headerBounds.Bottom)
                             End If
                         End If
                         posX += _columns(_columnOrder(colIndex)).Height * zoomFactor
@@ -637,7 +637,7 @@ Partial Public Class grdView
                 prevRow = -1
                 lastRow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow
                 If area = 3 OrElse area = 2 Then
-                    If lastRow > _pageBounds(pageIndex).LastRow Then lastRow = _pageBounds(pageIndex).LastRow
+                    If lastRow > _pageBounds(pageIndex).Bottom Then lastRow = _pageBounds(pageIndex).Bottom
                 End If
                 For rowIndex = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartRow To lastRow
                     If Not _rows(_rowOrder(rowIndex)).IsHidden AndAlso _rows(_rowOrder(rowIndex)).Width <> 0 Then
@@ -683,7 +683,7 @@ Partial Public Class grdView
                                 DrawDashedLine(g, _headerBounds.Right - 1, posY - rowGap, _headerBounds.Right - 1, posY + _rows(_rowOrder(rowIndex)).Width * zoomFactor, rightLineColor)
                             Case LineStyle.None
                                 If _printBlackAndWhite Then
-                                    If _gridLineMode = RenteTia.GridLines.Both OrElse _gridLineMode = RenteTia.GridLines.Vertical Then
+                                    If _gridLines = RenteTia.GridLines.Both OrElse _gridLines = RenteTia.GridLines.Vertical Then
                                         If rowIndex = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow Then
                                             g.DrawLine(New Pen(gridPenColor, 2), _headerBounds.Right, posY, _headerBounds.Right, posY + _rows(_rowOrder(rowIndex)).Width * zoomFactor - bottomLineSize)
                                         Else
@@ -718,7 +718,7 @@ Partial Public Class grdView
                             End Select
                         Else
                             If _printBlackAndWhite Then
-                                If _gridLineMode = RenteTia.GridLines.Both OrElse _gridLineMode = RenteTia.GridLines.Vertical Then g.DrawLine(New Pen(gridPenColor, 2), _headerBounds.Right, posY, _headerBounds.Right, posY + _rows(_rowOrder(rowIndex)).Width * zoomFactor)
+                                If _gridLines = RenteTia.GridLines.Both OrElse _gridLines = RenteTia.GridLines.Vertical Then g.DrawLine(New Pen(gridPenColor, 2), _headerBounds.Right, posY, _headerBounds.Right, posY + _rows(_rowOrder(rowIndex)).Width * zoomFactor)
                             End If
                         End If
                         posY += _rows(_rowOrder(rowIndex)).Width * zoomFactor
@@ -776,7 +776,7 @@ Partial Public Class grdView
                     End Select
                 Else
                     If _printBlackAndWhite Then
-                        If _gridLineMode = RenteTia.GridLines.Both OrElse _gridLineMode = RenteTia.GridLines.Vertical Then g.DrawLine(New Pen(gridPenColor, 2), _headerBounds.Left, _headerBounds.Top, _headerBounds.Left, _headerBounds.Bottom)
+                        If _gridLines = RenteTia.GridLines.Both OrElse _gridLines = RenteTia.GridLines.Vertical Then g.DrawLine(New Pen(gridPenColor, 2), _headerBounds.Left, _headerBounds.Top, _headerBounds.Left, _headerBounds.Bottom)
                     End If
                 End If
             Else
@@ -800,7 +800,7 @@ Partial Public Class grdView
                             End Select
                         Else
                             If _printBlackAndWhite Then
-                                If _gridLineMode = RenteTia.GridLines.Both OrElse _gridLineMode = RenteTia.GridLines.Vertical Then g.DrawLine(New Pen(gridPenColor, 2), _headerBounds.Left, posY, _headerBounds.Left, posY + _rows(_rowOrder(rowIndex)).Width * zoomFactor)
+                                If _gridLines = RenteTia.GridLines.Both OrElse _gridLines = RenteTia.GridLines.Vertical Then g.DrawLine(New Pen(gridPenColor, 2), _headerBounds.Left, posY, _headerBounds.Left, posY + _rows(_rowOrder(rowIndex)).Width * zoomFactor)
                             End If
                         End If
                         posY += _rows(_rowOrder(rowIndex)).Width * zoomFactor
@@ -827,7 +827,7 @@ Partial Public Class grdView
                     End Select
                 Else
                     If _printBlackAndWhite Then
-                        If _gridLineMode = RenteTia.GridLines.Both OrElse _gridLineMode = RenteTia.GridLines.Horizontal Then g.DrawLine(New Pen(gridPenColor, 2), _headerBounds.Left, _headerBounds.Top, _headerBounds.Right, _headerBounds.Top)
+                        If _gridLines = RenteTia.GridLines.Both OrElse _gridLines = RenteTia.GridLines.Horizontal Then g.DrawLine(New Pen(gridPenColor, 2), _headerBounds.Left, _headerBounds.Top, _headerBounds.Right, _headerBounds.Top)
                     End If
                 End If
             Else
@@ -851,7 +851,7 @@ Partial Public Class grdView
                             End Select
                         Else
                             If _printBlackAndWhite Then
-                                If _gridLineMode = RenteTia.GridLines.Both OrElse _gridLineMode = RenteTia.GridLines.Horizontal Then g.DrawLine(New Pen(gridPenColor, 2), posX, _headerBounds.Top, posX + _columns(_columnOrder(colIndex)).Height * zoomFactor, _headerBounds.Top)
+                                If _gridLines = RenteTia.GridLines.Both OrElse _gridLines = RenteTia.GridLines.Horizontal Then g.DrawLine(New Pen(gridPenColor, 2), posX, _headerBounds.Top, posX + _columns(_columnOrder(colIndex)).Height * zoomFactor, _headerBounds.Top)
                             End If
                         End If
                         posX += _columns(_columnOrder(colIndex)).Height * zoomFactor

@@ -43,7 +43,7 @@ Partial Public Class grdView
 			' leaves every border unchanged.
 			If Value < 0 OrElse Value > 3 Then
 				_errorCode = 600
-				_errorMessage = yr(_errorCode)
+				_errorMessage = GetErrorMessage(_errorCode)
 				RaiseEvent ErrorInfo(Me, New ErrorInfoEventArgs(_errorCode, _errorMessage))
 				Exit Property
 			End If
@@ -54,70 +54,70 @@ Partial Public Class grdView
 			Select Case border
 				Case CellBorders.Around
 					For aroundRow = startRow To endRow
-						ah(aroundRow, startCol, BorderEdge.Start, Value)
+						SetCellProperty(aroundRow, startCol, BorderEdge.Start, Value)
 						' The cell just outside the range shares this edge, so it is rewritten
 						' too. This happens only when its style entry already has a line on the
 						' checked side. The bound check keeps it within the visible columns.
 						If startCol > 0 Then
 							If CellStyles(_rows(_rowOrder(aroundRow)).CellDetails(_columnOrder(startCol - 1)).Spacing).LeftStyle <> LineStyle.None Then
-								ah(aroundRow, startCol - 1, BorderEdge.Body, Value)
+								SetCellProperty(aroundRow, startCol - 1, BorderEdge.Body, Value)
 							End If
 						End If
-						ah(aroundRow, endCol, BorderEdge.Body, Value)
+						SetCellProperty(aroundRow, endCol, BorderEdge.Body, Value)
 						If endCol < Me._columnCount - 1 Then
 							If CellStyles(_rows(_rowOrder(aroundRow)).CellDetails(_columnOrder(endCol + 1)).Spacing).TopStyle <> LineStyle.None Then
-								ah(aroundRow, endCol + 1, BorderEdge.Start, Value)
+								SetCellProperty(aroundRow, endCol + 1, BorderEdge.Start, Value)
 							End If
 						End If
 					Next
 					' Top and bottom edges follow the same pattern by rows, bounded by _rowCount.
 					For aroundCol = startCol To endCol
-						ah(startRow, aroundCol, BorderEdge.Header, Value)
+						SetCellProperty(startRow, aroundCol, BorderEdge.Header, Value)
 						If startRow > 0 Then
 							If CellStyles(_rows(_rowOrder(startRow - 1)).CellDetails(_columnOrder(aroundCol)).Spacing).RightStyle <> LineStyle.None Then
-								ah(startRow - 1, aroundCol, BorderEdge.Footer, Value)
+								SetCellProperty(startRow - 1, aroundCol, BorderEdge.Footer, Value)
 							End If
 						End If
-						ah(endRow, aroundCol, BorderEdge.Footer, Value)
+						SetCellProperty(endRow, aroundCol, BorderEdge.Footer, Value)
 						If endRow < Me._rowCount - 1 Then
 							If CellStyles(_rows(_rowOrder(endRow + 1)).CellDetails(_columnOrder(aroundCol)).Spacing).BottomStyle <> LineStyle.None Then
-								ah(endRow + 1, aroundCol, BorderEdge.Header, Value)
+								SetCellProperty(endRow + 1, aroundCol, BorderEdge.Header, Value)
 							End If
 						End If
 					Next
 				Case CellBorders.Left
 					For leftRow = startRow To endRow
-						ah(leftRow, startCol, BorderEdge.Start, Value)
+						SetCellProperty(leftRow, startCol, BorderEdge.Start, Value)
 						If startCol > 0 Then
 							If CellStyles(_rows(_rowOrder(leftRow)).CellDetails(_columnOrder(startCol - 1)).Spacing).LeftStyle <> LineStyle.None Then
-								ah(leftRow, startCol - 1, BorderEdge.Body, Value)
+								SetCellProperty(leftRow, startCol - 1, BorderEdge.Body, Value)
 							End If
 						End If
 					Next
 				Case CellBorders.Top
 					For topCol = startCol To endCol
-						ah(startRow, topCol, BorderEdge.Header, Value)
+						SetCellProperty(startRow, topCol, BorderEdge.Header, Value)
 						If startRow > 0 Then
 							If CellStyles(_rows(_rowOrder(startRow - 1)).CellDetails(_columnOrder(topCol)).Spacing).RightStyle <> LineStyle.None Then
-								ah(startRow - 1, topCol, BorderEdge.Footer, Value)
+								SetCellProperty(startRow - 1, topCol, BorderEdge.Footer, Value)
 							End If
 						End If
 					Next
 				Case CellBorders.Right
 					For rightRow = startRow To endRow
-						ah(rightRow, endCol, BorderEdge.Body, Value)
+						SetCellProperty(rightRow, endCol, BorderEdge.Body, Value)
 						If endCol < Me._columnCount - 1 Then
 							If CellStyles(_rows(_rowOrder(rightRow)).CellDetails(_columnOrder(endCol + 1)).Spacing).TopStyle <> LineStyle.None Then
-								ah(rightRow, endCol + 1, BorderEdge.Start, Value)
+								SetCellProperty(rightRow, endCol + 1, BorderEdge.Start, Value)
 							End If
 						End If
 					Next
 				Case CellBorders.Bottom
 					For bottomCol = startCol To endCol
-						ah(endRow, bottomCol, BorderEdge.Footer, Value)
+						SetCellProperty(endRow, bottomCol, BorderEdge.Footer, Value)
 						If endRow < Me._rowCount - 1 Then
 							If CellStyles(_rows(_rowOrder(endRow + 1)).CellDetails(_columnOrder(bottomCol)).Spacing).BottomStyle <> LineStyle.None Then
-								ah(endRow + 1, bottomCol, BorderEdge.Header, Value)
+								SetCellProperty(endRow + 1, bottomCol, BorderEdge.Header, Value)
 							End If
 						End If
 					Next
@@ -126,13 +126,13 @@ Partial Public Class grdView
 				Case CellBorders.DiagonalUp
 					For diagUpRow = startRow To endRow
 						For diagUpCol = startCol To endCol
-							ah(diagUpRow, diagUpCol, BorderEdge.Total, Value)
+							SetCellProperty(diagUpRow, diagUpCol, BorderEdge.Total, Value)
 						Next
 					Next
 				Case CellBorders.DiagonalDown
 					For diagDownRow = startRow To endRow
 						For diagDownCol = startCol To endCol
-							ah(diagDownRow, diagDownCol, BorderEdge.Flush, Value)
+							SetCellProperty(diagDownRow, diagDownCol, BorderEdge.Flush, Value)
 						Next
 					Next
 				Case CellBorders.Inside
@@ -143,7 +143,7 @@ Partial Public Class grdView
 						For insideCol = startCol To endCol
 							'first do horizontal borders
 							If _rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol)).Offset = -1 Then
-								ah(insideRow, insideCol, BorderEdge.Footer, Value)
+								SetCellProperty(insideRow, insideCol, BorderEdge.Footer, Value)
 							Else
 								' A merged cell gets its Footer on its last row only when the
 								' merge starts at or after startRow and ends before endRow.
@@ -151,18 +151,18 @@ Partial Public Class grdView
 								' line under row 3, set once per covered row with the same value.
 								' A merge over rows 4 to 6 is skipped.
 								If _mergedRanges(_rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol)).Offset).Range.StartRow >= startRow And _mergedRanges(_rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol)).Offset).Range.EndRow < endRow Then
-									ah(_mergedRanges(_rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol)).Offset).Range.EndRow, insideCol, BorderEdge.Footer, Value)
+									SetCellProperty(_mergedRanges(_rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol)).Offset).Range.EndRow, insideCol, BorderEdge.Footer, Value)
 								End If
 							End If
 
 							If _rows(_rowOrder(insideRow + 1)).CellDetails(_columnOrder(insideCol)).Offset = -1 Then
-								ah(insideRow + 1, insideCol, BorderEdge.Header, Value)
+								SetCellProperty(insideRow + 1, insideCol, BorderEdge.Header, Value)
 							Else
 								' Mirror of the Footer rule: the Header goes on the merge's first
 								' row only when that row is below startRow and the merge ends by
 								' endRow.
 								If _mergedRanges(_rows(_rowOrder(insideRow + 1)).CellDetails(_columnOrder(insideCol)).Offset).Range.StartRow > startRow And _mergedRanges(_rows(_rowOrder(insideRow + 1)).CellDetails(_columnOrder(insideCol)).Offset).Range.EndRow <= endRow Then
-									ah(_mergedRanges(_rows(_rowOrder(insideRow + 1)).CellDetails(_columnOrder(insideCol)).Offset).Range.StartRow, insideCol, BorderEdge.Header, Value)
+									SetCellProperty(_mergedRanges(_rows(_rowOrder(insideRow + 1)).CellDetails(_columnOrder(insideCol)).Offset).Range.StartRow, insideCol, BorderEdge.Header, Value)
 								End If
 							End If
 
@@ -173,23 +173,23 @@ Partial Public Class grdView
 						For insideRow = startRow To endRow
 							'first do vertical borders
 							If _rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol)).Offset = -1 Then
-								ah(insideRow, insideCol, BorderEdge.Body, Value)
+								SetCellProperty(insideRow, insideCol, BorderEdge.Body, Value)
 							Else
 								' Same rule by columns: a merged cell gets its Body edge at its
 								' EndColumn only when the merge starts at or after startCol and
 								' ends before endCol.
 								If _mergedRanges(_rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol)).Offset).Range.StartColumn >= startCol And _mergedRanges(_rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol)).Offset).Range.EndColumn < endCol Then
-									ah(insideRow, _mergedRanges(_rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol)).Offset).Range.EndColumn, BorderEdge.Body, Value)
+									SetCellProperty(insideRow, _mergedRanges(_rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol)).Offset).Range.EndColumn, BorderEdge.Body, Value)
 								End If
 							End If
 
 							If _rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol + 1)).Offset = -1 Then
-								ah(insideRow, insideCol + 1, BorderEdge.Start, Value)
+								SetCellProperty(insideRow, insideCol + 1, BorderEdge.Start, Value)
 							Else
 								' The Start edge goes on the merge's first column only when that
 								' column is right of startCol and the merge ends by endCol.
 								If _mergedRanges(_rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol + 1)).Offset).Range.StartColumn > startCol And _mergedRanges(_rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol + 1)).Offset).Range.EndColumn <= endCol Then
-									ah(insideRow, _mergedRanges(_rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol + 1)).Offset).Range.StartColumn, BorderEdge.Start, Value)
+									SetCellProperty(insideRow, _mergedRanges(_rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol + 1)).Offset).Range.StartColumn, BorderEdge.Start, Value)
 								End If
 							End If
 
@@ -203,18 +203,18 @@ Partial Public Class grdView
 					For vertCol = startCol To endCol - 1
 						For vertRow = startRow To endRow
 							If _rows(_rowOrder(vertRow)).CellDetails(_columnOrder(vertCol)).Offset = -1 Then
-								ah(vertRow, vertCol, BorderEdge.Body, Value)
+								SetCellProperty(vertRow, vertCol, BorderEdge.Body, Value)
 							Else
 								If _mergedRanges(_rows(_rowOrder(vertRow)).CellDetails(_columnOrder(vertCol)).Offset).Range.StartColumn >= startCol And _mergedRanges(_rows(_rowOrder(vertRow)).CellDetails(_columnOrder(vertCol)).Offset).Range.EndColumn < endCol Then
-									ah(vertRow, _mergedRanges(_rows(_rowOrder(vertRow)).CellDetails(_columnOrder(vertCol)).Offset).Range.EndColumn, BorderEdge.Body, Value)
+									SetCellProperty(vertRow, _mergedRanges(_rows(_rowOrder(vertRow)).CellDetails(_columnOrder(vertCol)).Offset).Range.EndColumn, BorderEdge.Body, Value)
 								End If
 							End If
 
 							If _rows(_rowOrder(vertRow)).CellDetails(_columnOrder(vertCol + 1)).Offset = -1 Then
-								ah(vertRow, vertCol + 1, BorderEdge.Start, Value)
+								SetCellProperty(vertRow, vertCol + 1, BorderEdge.Start, Value)
 							Else
 								If _mergedRanges(_rows(_rowOrder(vertRow)).CellDetails(_columnOrder(vertCol + 1)).Offset).Range.StartColumn > startCol And _mergedRanges(_rows(_rowOrder(vertRow)).CellDetails(_columnOrder(vertCol + 1)).Offset).Range.EndColumn <= endCol Then
-									ah(vertRow, _mergedRanges(_rows(_rowOrder(vertRow)).CellDetails(_columnOrder(vertCol + 1)).Offset).Range.StartColumn, BorderEdge.Start, Value)
+									SetCellProperty(vertRow, _mergedRanges(_rows(_rowOrder(vertRow)).CellDetails(_columnOrder(vertCol + 1)).Offset).Range.StartColumn, BorderEdge.Start, Value)
 								End If
 							End If
 
@@ -227,18 +227,18 @@ Partial Public Class grdView
 						For horzCol = startCol To endCol
 
 							If _rows(_rowOrder(horzRow)).CellDetails(_columnOrder(horzCol)).Offset = -1 Then
-								ah(horzRow, horzCol, BorderEdge.Footer, Value)
+								SetCellProperty(horzRow, horzCol, BorderEdge.Footer, Value)
 							Else
 								If _mergedRanges(_rows(_rowOrder(horzRow)).CellDetails(_columnOrder(horzCol)).Offset).Range.StartRow >= startRow And _mergedRanges(_rows(_rowOrder(horzRow)).CellDetails(_columnOrder(horzCol)).Offset).Range.EndRow < endRow Then
-									ah(_mergedRanges(_rows(_rowOrder(horzRow)).CellDetails(_columnOrder(horzCol)).Offset).Range.EndRow, horzCol, BorderEdge.Footer, Value)
+									SetCellProperty(_mergedRanges(_rows(_rowOrder(horzRow)).CellDetails(_columnOrder(horzCol)).Offset).Range.EndRow, horzCol, BorderEdge.Footer, Value)
 								End If
 							End If
 
 							If _rows(_rowOrder(horzRow + 1)).CellDetails(_columnOrder(horzCol)).Offset = -1 Then
-								ah(horzRow + 1, horzCol, BorderEdge.Header, Value)
+								SetCellProperty(horzRow + 1, horzCol, BorderEdge.Header, Value)
 							Else
 								If _mergedRanges(_rows(_rowOrder(horzRow + 1)).CellDetails(_columnOrder(horzCol)).Offset).Range.StartRow > startRow And _mergedRanges(_rows(_rowOrder(horzRow + 1)).CellDetails(_columnOrder(horzCol)).Offset).Range.EndRow <= endRow Then
-									ah(_mergedRanges(_rows(_rowOrder(horzRow + 1)).CellDetails(_columnOrder(horzCol)).Offset).Range.StartRow, horzCol, BorderEdge.Header, Value)
+									SetCellProperty(_mergedRanges(_rows(_rowOrder(horzRow + 1)).CellDetails(_columnOrder(horzCol)).Offset).Range.StartRow, horzCol, BorderEdge.Header, Value)
 								End If
 							End If
 

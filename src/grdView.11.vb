@@ -46,66 +46,66 @@ Partial Public Class grdView
             Select Case borders
                 Case CellBorders.Around
                     For intRow = topRow To bottomRow
-                        ah(intRow, leftCol, BorderEdge.Close, value)
+                        SetCellProperty(intRow, leftCol, BorderEdge.Close, value)
                         ' The shared edge is also recoloured on the neighbour outside the range,
                         ' but only when the style checked for that neighbour is not
                         ' LineStyle.None, so a neighbour with no line is not given a colour.
                         If leftCol > 0 AndAlso CellStyles(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(leftCol - 1)).Spacing).LeftStyle <> LineStyle.None Then
-                            ah(intRow, leftCol - 1, BorderEdge.Commit, value)
+                            SetCellProperty(intRow, leftCol - 1, BorderEdge.Commit, value)
                         End If
-                        ah(intRow, rightCol, BorderEdge.Commit, value)
+                        SetCellProperty(intRow, rightCol, BorderEdge.Commit, value)
                         If rightCol < _columnCount - 1 AndAlso CellStyles(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(rightCol + 1)).Spacing).TopStyle <> LineStyle.None Then
-                            ah(intRow, rightCol + 1, BorderEdge.Close, value)
+                            SetCellProperty(intRow, rightCol + 1, BorderEdge.Close, value)
                         End If
                     Next intRow
                     For intCol = leftCol To rightCol
-                        ah(topRow, intCol, BorderEdge.Verify, value)
+                        SetCellProperty(topRow, intCol, BorderEdge.Verify, value)
                         If topRow > 0 AndAlso CellStyles(_rows(_rowOrder(topRow - 1)).CellDetails(_columnOrder(intCol)).Spacing).RightStyle <> LineStyle.None Then
-                            ah(topRow - 1, intCol, BorderEdge.Retry, value)
+                            SetCellProperty(topRow - 1, intCol, BorderEdge.Retry, value)
                         End If
-                        ah(bottomRow, intCol, BorderEdge.Retry, value)
+                        SetCellProperty(bottomRow, intCol, BorderEdge.Retry, value)
                         If bottomRow < _rowCount - 1 AndAlso CellStyles(_rows(_rowOrder(bottomRow + 1)).CellDetails(_columnOrder(intCol)).Spacing).BottomStyle <> LineStyle.None Then
-                            ah(bottomRow + 1, intCol, BorderEdge.Verify, value)
+                            SetCellProperty(bottomRow + 1, intCol, BorderEdge.Verify, value)
                         End If
                     Next intCol
                 Case CellBorders.Left
                     For intRow = topRow To bottomRow
-                        ah(intRow, leftCol, BorderEdge.Close, value)
+                        SetCellProperty(intRow, leftCol, BorderEdge.Close, value)
                         If leftCol > 0 AndAlso CellStyles(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(leftCol - 1)).Spacing).LeftStyle <> LineStyle.None Then
-                            ah(intRow, leftCol - 1, BorderEdge.Commit, value)
+                            SetCellProperty(intRow, leftCol - 1, BorderEdge.Commit, value)
                         End If
                     Next intRow
                 Case CellBorders.Top
                     For intCol = leftCol To rightCol
-                        ah(topRow, intCol, BorderEdge.Verify, value)
+                        SetCellProperty(topRow, intCol, BorderEdge.Verify, value)
                         If topRow > 0 AndAlso CellStyles(_rows(_rowOrder(topRow - 1)).CellDetails(_columnOrder(intCol)).Spacing).RightStyle <> LineStyle.None Then
-                            ah(topRow - 1, intCol, BorderEdge.Retry, value)
+                            SetCellProperty(topRow - 1, intCol, BorderEdge.Retry, value)
                         End If
                     Next intCol
                 Case CellBorders.Right
                     For intRow = topRow To bottomRow
-                        ah(intRow, rightCol, BorderEdge.Commit, value)
+                        SetCellProperty(intRow, rightCol, BorderEdge.Commit, value)
                         If rightCol < _columnCount - 1 AndAlso CellStyles(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(rightCol + 1)).Spacing).TopStyle <> LineStyle.None Then
-                            ah(intRow, rightCol + 1, BorderEdge.Close, value)
+                            SetCellProperty(intRow, rightCol + 1, BorderEdge.Close, value)
                         End If
                     Next intRow
                 Case CellBorders.Bottom
                     For intCol = leftCol To rightCol
-                        ah(bottomRow, intCol, BorderEdge.Retry, value)
+                        SetCellProperty(bottomRow, intCol, BorderEdge.Retry, value)
                         If bottomRow < _rowCount - 1 AndAlso CellStyles(_rows(_rowOrder(bottomRow + 1)).CellDetails(_columnOrder(intCol)).Spacing).BottomStyle <> LineStyle.None Then
-                            ah(bottomRow + 1, intCol, BorderEdge.Verify, value)
+                            SetCellProperty(bottomRow + 1, intCol, BorderEdge.Verify, value)
                         End If
                     Next intCol
                 Case CellBorders.DiagonalUp
                     For intRow = topRow To bottomRow
                         For intCol = leftCol To rightCol
-                            ah(intRow, intCol, BorderEdge.Cancel, value)
+                            SetCellProperty(intRow, intCol, BorderEdge.Cancel, value)
                         Next intCol
                     Next intRow
                 Case CellBorders.DiagonalDown
                     For intRow = topRow To bottomRow
                         For intCol = leftCol To rightCol
-                            ah(intRow, intCol, BorderEdge.Done, value)
+                            SetCellProperty(intRow, intCol, BorderEdge.Done, value)
                         Next intCol
                     Next intRow
                 Case CellBorders.Inside
@@ -115,28 +115,28 @@ Partial Public Class grdView
                             ' is not merged. Row and column indices here are display positions,
                             ' mapped through _rowOrder and _columnOrder.
                             If _rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset = -1 Then
-                                ah(intRow, intCol, BorderEdge.Retry, value)
+                                SetCellProperty(intRow, intCol, BorderEdge.Retry, value)
                             ElseIf _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset).Range.StartRow >= topRow And _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset).Range.EndRow < bottomRow Then
-                                ah(_mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset).Range.EndRow, intCol, BorderEdge.Retry, value)
+                                SetCellProperty(_mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset).Range.EndRow, intCol, BorderEdge.Retry, value)
                             End If
                             If _rows(_rowOrder(intRow + 1)).CellDetails(_columnOrder(intCol)).Offset = -1 Then
-                                ah(intRow + 1, intCol, BorderEdge.Verify, value)
+                                SetCellProperty(intRow + 1, intCol, BorderEdge.Verify, value)
                             ElseIf _mergedRanges(_rows(_rowOrder(intRow + 1)).CellDetails(_columnOrder(intCol)).Offset).Range.StartRow > topRow And _mergedRanges(_rows(_rowOrder(intRow + 1)).CellDetails(_columnOrder(intCol)).Offset).Range.EndRow <= bottomRow Then
-                                ah(_mergedRanges(_rows(_rowOrder(intRow + 1)).CellDetails(_columnOrder(intCol)).Offset).Range.StartRow, intCol, BorderEdge.Verify, value)
+                                SetCellProperty(_mergedRanges(_rows(_rowOrder(intRow + 1)).CellDetails(_columnOrder(intCol)).Offset).Range.StartRow, intCol, BorderEdge.Verify, value)
                             End If
                         Next intCol
                     Next intRow
                     For intCol = leftCol To rightCol - 1
                         For intRow = topRow To bottomRow
                             If _rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset = -1 Then
-                                ah(intRow, intCol, BorderEdge.Commit, value)
+                                SetCellProperty(intRow, intCol, BorderEdge.Commit, value)
                             ElseIf _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset).Range.StartColumn >= leftCol And _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset).Range.EndColumn < rightCol Then
-                                ah(intRow, _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset).Range.EndColumn, BorderEdge.Commit, value)
+                                SetCellProperty(intRow, _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset).Range.EndColumn, BorderEdge.Commit, value)
                             End If
                             If _rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol + 1)).Offset = -1 Then
-                                ah(intRow, intCol + 1, BorderEdge.Close, value)
+                                SetCellProperty(intRow, intCol + 1, BorderEdge.Close, value)
                             ElseIf _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol + 1)).Offset).Range.StartColumn > leftCol And _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol + 1)).Offset).Range.EndColumn <= rightCol Then
-                                ah(intRow, _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol + 1)).Offset).Range.StartColumn, BorderEdge.Close, value)
+                                SetCellProperty(intRow, _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol + 1)).Offset).Range.StartColumn, BorderEdge.Close, value)
                             End If
                         Next intRow
                     Next intCol
@@ -144,14 +144,14 @@ Partial Public Class grdView
                     For intCol = leftCol To rightCol - 1
                         For intRow = topRow To bottomRow
                             If _rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset = -1 Then
-                                ah(intRow, intCol, BorderEdge.Commit, value)
+                                SetCellProperty(intRow, intCol, BorderEdge.Commit, value)
                             ElseIf _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset).Range.StartColumn >= leftCol And _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset).Range.EndColumn < rightCol Then
-                                ah(intRow, _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset).Range.EndColumn, BorderEdge.Commit, value)
+                                SetCellProperty(intRow, _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset).Range.EndColumn, BorderEdge.Commit, value)
                             End If
                             If _rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol + 1)).Offset = -1 Then
-                                ah(intRow, intCol + 1, BorderEdge.Close, value)
+                                SetCellProperty(intRow, intCol + 1, BorderEdge.Close, value)
                             ElseIf _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol + 1)).Offset).Range.StartColumn > leftCol And _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol + 1)).Offset).Range.EndColumn <= rightCol Then
-                                ah(intRow, _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol + 1)).Offset).Range.StartColumn, BorderEdge.Close, value)
+                                SetCellProperty(intRow, _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol + 1)).Offset).Range.StartColumn, BorderEdge.Close, value)
                             End If
                         Next intRow
                     Next intCol
@@ -159,14 +159,14 @@ Partial Public Class grdView
                     For intRow = topRow To bottomRow - 1
                         For intCol = leftCol To rightCol
                             If _rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset = -1 Then
-                                ah(intRow, intCol, BorderEdge.Retry, value)
+                                SetCellProperty(intRow, intCol, BorderEdge.Retry, value)
                             ElseIf _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset).Range.StartRow >= topRow And _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset).Range.EndRow < bottomRow Then
-                                ah(_mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset).Range.EndRow, intCol, BorderEdge.Retry, value)
+                                SetCellProperty(_mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset).Range.EndRow, intCol, BorderEdge.Retry, value)
                             End If
                             If _rows(_rowOrder(intRow + 1)).CellDetails(_columnOrder(intCol)).Offset = -1 Then
-                                ah(intRow + 1, intCol, BorderEdge.Verify, value)
+                                SetCellProperty(intRow + 1, intCol, BorderEdge.Verify, value)
                             ElseIf _mergedRanges(_rows(_rowOrder(intRow + 1)).CellDetails(_columnOrder(intCol)).Offset).Range.StartRow > topRow And _mergedRanges(_rows(_rowOrder(intRow + 1)).CellDetails(_columnOrder(intCol)).Offset).Range.EndRow <= bottomRow Then
-                                ah(_mergedRanges(_rows(_rowOrder(intRow + 1)).CellDetails(_columnOrder(intCol)).Offset).Range.StartRow, intCol, BorderEdge.Verify, value)
+                                SetCellProperty(_mergedRanges(_rows(_rowOrder(intRow + 1)).CellDetails(_columnOrder(intCol)).Offset).Range.StartRow, intCol, BorderEdge.Verify, value)
                             End If
                         Next intCol
                     Next intRow
@@ -251,8 +251,8 @@ Partial Public Class grdView
     Private Sub MarkSelectedCells(ByRef selRange As CellRange)
         Dim intRow As Integer
         Dim intCol As Integer
-        Dim intEndRow As Integer = yw()
-        Dim intEndCol As Integer = yv()
+        Dim intEndRow As Integer = GetLastVisibleRow()
+        Dim intEndCol As Integer = GetLastVisibleColumn()
 
         For intRow = _firstRow To intEndRow
             ' The fixed rows come first, then the loop jumps to _scrollTopRow. Next continues from
@@ -273,14 +273,14 @@ Partial Public Class grdView
                         End If
                     End If
                     If _columns(_columnOrder(intCol)).IsHidden = False AndAlso _columns(_columnOrder(intCol)).Height <> 0 Then
-                        ' A cell is flagged only when ik and ii disagree for it, so cells whose
+                        ' A cell is flagged only when IsSelectedCell and IsCellInRange disagree for it, so cells whose
                         ' state does not change are not repainted.
-                        If ik(intRow, intCol) Then
-                            If ii(intRow, intCol, selRange) = False Then
+                        If IsSelectedCell(intRow, intCol) Then
+                            If IsCellInRange(intRow, intCol, selRange) = False Then
                                 _rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).IsVisible = True
                             End If
                         Else
-                            If ii(intRow, intCol, selRange) Then
+                            If IsCellInRange(intRow, intCol, selRange) Then
                                 _rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).IsVisible = True
                             End If
                         End If
@@ -321,8 +321,8 @@ Partial Public Class grdView
         Dim intWidth As Integer
         Dim intHeight As Integer
         Dim rect As modWin32API.Rect
-        Dim intEndRow As Integer = yw()
-        Dim intEndCol As Integer = yv()
+        Dim intEndRow As Integer = GetLastVisibleRow()
+        Dim intEndCol As Integer = GetLastVisibleColumn()
 
         If HorizontalScrollEnabled Then
             If (_scrollLeftColumn < _lastScrollLeftColumn) Then
@@ -343,7 +343,7 @@ Partial Public Class grdView
                     Next intCol
                 End If
                 ' The scrolled rectangle starts after the fixed columns, so they stay in place.
-                rect.Left = _gridBounds.X + bpj(_firstColumn + _fixedColumnCount)
+                rect.Left = _gridBounds.X + GetColumnLeft(_firstColumn + _fixedColumnCount)
                 rect.Top = _gridBounds.Y
                 rect.Right = _gridBounds.Right
                 rect.Bottom = _gridBounds.Bottom
@@ -380,7 +380,7 @@ Partial Public Class grdView
                         End If
                     Next intCol
                 End If
-                rect.Left = _gridBounds.X + bpj(_firstColumn + _fixedColumnCount)
+                rect.Left = _gridBounds.X + GetColumnLeft(_firstColumn + _fixedColumnCount)
                 rect.Top = _gridBounds.Y
                 rect.Right = _gridBounds.Right
                 rect.Bottom = _gridBounds.Bottom
@@ -422,7 +422,7 @@ Partial Public Class grdView
                 End If
                 rect.Left = _gridBounds.X
                 ' The rectangle starts below the fixed rows, so they are not moved.
-                rect.Top = _gridBounds.Y + bpi(_firstRow + _fixedRowCount)
+                rect.Top = _gridBounds.Y + GetRowTop(_firstRow + _fixedRowCount)
                 rect.Right = _gridBounds.Right
                 rect.Bottom = _gridBounds.Bottom
 
@@ -457,7 +457,7 @@ Partial Public Class grdView
                     Next intRow
                 End If
                 rect.Left = _gridBounds.X
-                rect.Top = _gridBounds.Y + bpi(_firstRow + _fixedRowCount)
+                rect.Top = _gridBounds.Y + GetRowTop(_firstRow + _fixedRowCount)
                 rect.Right = _gridBounds.Right
                 rect.Bottom = _gridBounds.Bottom
 

@@ -303,7 +303,7 @@ Partial Public Class grdView
 
             ReDim _cellFormats(0)
 
-            groups = GetGroupIndex()
+            groups = GetDefaultFormatIndex()
             ' _growthStep spare slots are reserved past the last row. ReDim n allocates n + 1
             ' elements, so there is always at least one more.
             _allocatedRows = _rowCount + _growthStep
@@ -399,7 +399,7 @@ Partial Public Class grdView
 
         Catch ex As Exception
             _errorCode = 610
-            _errorMessage = GetErrorText(_errorCode)
+            _errorMessage = GetErrorMessage(_errorCode)
             Throw New Exception(_errorMessage)
         End Try
     End Sub
@@ -423,7 +423,7 @@ Partial Public Class grdView
 
             ReDim _cellFormats(0)
 
-            lGroupNumber = GetGroupIndex()
+            lGroupNumber = GetDefaultFormatIndex()
             If _rowCount = 0 OrElse _firstRow = 0 Then
                 _rowCount = 1
                 _firstRow = 1
@@ -538,7 +538,7 @@ Partial Public Class grdView
 
         Catch ex As Exception
             _errorCode = 610
-            _errorMessage = GetErrorText(_errorCode)
+            _errorMessage = GetErrorMessage(_errorCode)
             Throw New Exception(_errorMessage)
         End Try
     End Sub
@@ -583,7 +583,7 @@ Partial Public Class grdView
         RestoreScrollPosition(_currentRow, _currentColumn)
 
         If _autoRedraw = True Then
-            RedrawSelection(True)
+            RedrawGrid(True)
         End If
 
     End Sub
@@ -604,7 +604,7 @@ Partial Public Class grdView
 
             ReDim _cellFormats(0)
 
-            lGroupNumber = GetGroupIndex()
+            lGroupNumber = GetDefaultFormatIndex()
             'store the header rows only
             ReDim headerRows(_firstRow)
             For r = 0 To _firstRow - 1
@@ -682,12 +682,12 @@ Partial Public Class grdView
             RestoreScrollPosition(_currentRow, _currentColumn)
 
             If _autoRedraw = True Then
-                RedrawSelection(True)
+                RedrawGrid(True)
             End If
 
         Catch ex As Exception
             _errorCode = 610
-            _errorMessage = GetErrorText(_errorCode)
+            _errorMessage = GetErrorMessage(_errorCode)
             Throw New Exception(_errorMessage)
         End Try
     End Sub
@@ -873,7 +873,7 @@ Partial Public Class grdView
             EnsureVisible(_currentRow, _currentColumn)
 
             If _autoRedraw = True Then
-                RedrawSelection(True)
+                RedrawGrid(True)
             End If
         Finally
             _editState.Level = 0

@@ -184,7 +184,7 @@ Partial Public Class grdView
                     _currentRow = -1
                 End If
 
-                AdjustCurrentCell(_currentRow, _currentColumn)
+                SetCurrentCell(_currentRow, _currentColumn)
                 If _currentRow >= 0 AndAlso _currentRow < _rowCount Then
                     For col = 0 To _columnCount - 1
                         _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(col)).IsVisible = True
@@ -292,7 +292,7 @@ Partial Public Class grdView
                     End If
                 End If
 
-                AdjustCurrentCell(_currentRow, _currentColumn)
+                SetCurrentCell(_currentRow, _currentColumn)
                 If _currentRow >= 0 AndAlso _currentRow < _rowCount Then
                     For col = 0 To _columnCount - 1
                         _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(col)).IsVisible = True
@@ -506,8 +506,8 @@ Partial Public Class grdView
                     ' Only displayed cells are marked: the span between the old and new index
                     ' is clipped to the last displayed row and column.
                     row = Math.Min(e.OldIndex, e.NewIndex) + _firstRow
-                    lastRow = Math.Min(Math.Max(e.OldIndex, e.NewIndex) + _firstRow, GetLastDisplayedRow())
-                    lastColumn = GetLastDisplayedColumn()
+                    lastRow = Math.Min(Math.Max(e.OldIndex, e.NewIndex) + _firstRow, GetLastVisibleRow())
+                    lastColumn = GetLastVisibleColumn()
                     ' If the span starts above the scrolled area, the fixed rows from
                     ' _firstRow are included.
                     If row < _scrollTopRow Then

@@ -28,7 +28,7 @@ Partial Public Class grdView
 		If _isEditing = True Then Return False
 		If _currentRow < _firstRow Then Return False
 		If _currentColumn < _firstColumn Then Return False
-		If IsCellEditable(_currentRow, _currentColumn) = False Then Return False
+		If CanEditCell(_currentRow, _currentColumn) = False Then Return False
 		' For a merged cell the editor anchors at the merged range's top-left cell. SetCurrentCell
 		' below still gets the clicked cell, but scrolling and the editor use the anchor.
 		If Me._rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset > -1 Then
@@ -41,7 +41,7 @@ Partial Public Class grdView
 		If CommentIcon.Visible = True Then If LastHoverCell.Row = _currentCell.Row Then If LastHoverCell.Column = _currentCell.Column Then CommentIcon.Visible = False
 		SetCurrentCell(_currentRow, _currentColumn)
 		EnsureVisible(_currentCell.Row, _currentCell.Column)
-		If _autoRedraw = True Then RepaintCells(True)
+		If _autoRedraw = True Then RedrawGrid(True)
 		_charHandled = False : _clickPending = False
 		Dim cellValue As Object
 		' Text3 keeps the cell's existing value. The other modes start from Nothing, so typing
@@ -492,7 +492,7 @@ Partial Public Class grdView
                             ' The cell is repainted with the picture on the left before the editor
                             ' covers the rest.
                             Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).IsVisible = True
-                            RepaintCells(False)
+                            RedrawGrid(False)
                         End If
                         editorLeft = CType(cellBounds.Left + Me._imageMargin + imageWidth + Me._imageMargin + 1, Integer)
                         editorTop = CType(cellBounds.Top + 1, Integer)
@@ -528,22 +528,22 @@ Partial Public Class grdView
                 _isEditing = True : _currentCell.Row = row : _currentCell.Column = column
                 If _autoRedraw = True Then
                     Me._rows(_rowOrder(_currentCell.Row)).CellDetails(_columnOrder(_currentCell.Column)).IsVisible = True
-                    RepaintCells(False)
+                    RedrawGrid(False)
                 End If
                 _isEditing = False
             End If
         End If
-        If Me._useAlternateRowColor = True Then
+        If Me._alternateRows = True Then
             ' Row parity is counted from _firstRow, so the first data row gets _cellBackColor and
-            ' the next gets _alternateRowBackColor.
+            ' the next gets _cellBackColorAlt.
             If (row - Me._firstRow) Mod 2 = 0 Then
                 editBackColor = _cellBackColor
             Else
-                editBackColor = _alternateRowBackColor
+                editBackColor = _cellBackColorAlt
             End If
             If _currencyManager Is Nothing Then
                 If row < _firstRow + _fixedRowCount OrElse column < _firstColumn + _fixedColumnCount Then
-                    editForeColor = Me._fixedForeColor
+                    editForeColor = Me._frozenForeColor
                 Else
                     editForeColor = _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).Padding).ForeColor
                 End If
@@ -553,17 +553,17 @@ Partial Public Class grdView
         Else
             If _currencyManager Is Nothing Then
                 If row < _firstRow + _fixedRowCount OrElse column < _firstColumn + _fixedColumnCount Then
-                    ' A fixed cell uses the fixed colour only when it differs from the default.
+                    ' A frozen cell uses the frozen colour only when it differs from the default.
                     ' Otherwise it uses the cell's own format colour.
-                    If Me._fixedBackColor = _defaultFixedBackColor Then
+                    If Me._frozenBackColor = _defaultFrozenBackColor Then
                         editBackColor = _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).Padding).BackColor
                     Else
-                        editBackColor = Me._fixedBackColor
+                        editBackColor = Me._frozenBackColor
                     End If
-                    If Me._fixedForeColor = _defaultFixedForeColor Then
+                    If Me._frozenForeColor = _defaultFrozenForeColor Then
                         editForeColor = _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).Padding).ForeColor
                     Else
-                        editForeColor = Me._fixedForeColor
+                        editForeColor = Me._frozenForeColor
                     End If
                 Else
                     editBackColor = _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).Padding).BackColor

@@ -90,7 +90,7 @@ Partial Public Class grdView
                     ' through _columnOrder. The flag therefore lands on the stored cell behind
                     ' them.
                     _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(0)).IsVisible = True
-                    RedrawSelection(False)
+                    RedrawGrid(False)
                 End If
             End If
             RaiseEvent CellValueChanging(Me, New CellEventArgs(_currentCell.Width, _currentCell.Height))
@@ -149,7 +149,7 @@ Partial Public Class grdView
                 _editPending = True
                 If _autoRedraw Then
                     _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(0)).IsVisible = True
-                    RedrawSelection(False)
+                    RedrawGrid(False)
                 End If
             End If
             RaiseEvent CellValueChanging(Me, New CellEventArgs(_currentCell.Width, _currentCell.Height))
@@ -233,7 +233,7 @@ Partial Public Class grdView
                 _editPending = True
                 If _autoRedraw Then
                     _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(0)).IsVisible = True
-                    RedrawSelection(False)
+                    RedrawGrid(False)
                 End If
             End If
             RaiseEvent CellValueChanging(Me, New CellEventArgs(_currentCell.Width, _currentCell.Height))
@@ -296,7 +296,7 @@ Partial Public Class grdView
                 _editPending = True
                 If _autoRedraw Then
                     _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(0)).IsVisible = True
-                    RedrawSelection(False)
+                    RedrawGrid(False)
                 End If
             End If
             RaiseEvent CellValueChanging(Me, New CellEventArgs(_currentCell.Width, _currentCell.Height))
@@ -429,7 +429,7 @@ Partial Public Class grdView
             If Not UseWaitCursor Then Cursor = Cursors.Default
             ' The redraw happens only when the hover cell actually changes, not on every move.
             ' _hoverCell uses _emptyIndex as "none", while LastHoverCell and CurrentCell use -1.
-            If _hoverCell.Width <> _emptyIndex Or _hoverCell.Height <> _emptyIndex Then _hoverCell.Width = _emptyIndex : _hoverCell.Height = _emptyIndex : If _autoRedraw Then RedrawSelection(False)
+            If _hoverCell.Width <> _emptyIndex Or _hoverCell.Height <> _emptyIndex Then _hoverCell.Width = _emptyIndex : _hoverCell.Height = _emptyIndex : If _autoRedraw Then RedrawGrid(False)
             ' Both timers stop and the tip hides, so no tooltip appears after the pointer reaches
             ' the bar.
             StopTimer(HoverTimerId) : StopTimer(ToolTipTimerId) : CommentIcon.Visible = False : LastHoverKind = HeaderKind.None : LastHoverCell.Width = -1 : LastHoverCell.Height = -1 : CurrentCell.Width = -1 : CurrentCell.Height = -1
@@ -463,7 +463,7 @@ Partial Public Class grdView
             If _pendingScrollValue = -1 Then
                 _scrollLeftColumn = _columnMaximums(_horizontalScrollBar.Value)
                 RefreshScrolledArea()
-                If _autoRedraw Then RedrawSelection(False)
+                If _autoRedraw Then RedrawGrid(False)
                 ' -1 marks the axis that did not change. The horizontal counterpart sends the row
                 ' and -1 for the column.
                 RaiseEvent Scroll(Me, New ScrollEventArgs(-1, _scrollLeftColumn))
@@ -545,7 +545,7 @@ Partial Public Class grdView
         ' Same reset as the vertical bar's mouse move.
         If e.Button = Windows.Forms.MouseButtons.None Then
             If Not UseWaitCursor Then Cursor = Cursors.Default
-            If _hoverCell.Width <> _emptyIndex Or _hoverCell.Height <> _emptyIndex Then _hoverCell.Width = _emptyIndex : _hoverCell.Height = _emptyIndex : If _autoRedraw Then RedrawSelection(False)
+            If _hoverCell.Width <> _emptyIndex Or _hoverCell.Height <> _emptyIndex Then _hoverCell.Width = _emptyIndex : _hoverCell.Height = _emptyIndex : If _autoRedraw Then RedrawGrid(False)
             StopTimer(HoverTimerId) : StopTimer(ToolTipTimerId) : CommentIcon.Visible = False : LastHoverKind = HeaderKind.None : LastHoverCell.Width = -1 : LastHoverCell.Height = -1 : CurrentCell.Width = -1 : CurrentCell.Height = -1
         End If
         ClearHoverCell()
@@ -573,7 +573,7 @@ Partial Public Class grdView
             If _pendingScrollValue = -1 Then
                 _scrollTopRow = _scrollRowMap(_verticalScrollBar.Value)
                 RefreshScrolledArea()
-                If _autoRedraw Then RedrawSelection(False)
+                If _autoRedraw Then RedrawGrid(False)
                 RaiseEvent Scroll(Me, New ScrollEventArgs(_scrollTopRow, -1))
             Else
                 _verticalScrollBar.Value = _pendingScrollValue

@@ -35,8 +35,8 @@ Partial Public Class grdView
         ' handling after this call can continue the resize.
         mouseRow = GetRowAt(e.Y)
         mouseCol = GetColumnAt(e.X)
-        RowResizeStart = GetResizeRowAt(e.Y)
-        ColumnResizeStart = GetResizeColumnAt(e.X)
+        RowResizeStart = GetRowResizeIndex(e.Y)
+        ColumnResizeStart = GetColumnResizeIndex(e.X)
 
         ' clickedCell keeps the row in Width and the column in Height. Unlike mouseRow and
         ' mouseCol, it is never reassigned, so merged-range lookups below always use the cell
@@ -121,7 +121,7 @@ Partial Public Class grdView
                     DrawHorizontalDashes(DragBuffer.Graphics, ColumnResizeEdge + _columns(_columnOrder(ColumnResizeStart)).Height - 1, 0, ResizeLimit.Y, True, True, False)
                     DragBuffer.Render(CreateGraphics())
                     If IsNotifyingResize Then
-                        ToolTipMousePosition = MousePosition
+                        ResizeMousePosition = MousePosition
                         ShowHelperTooltip("ResizeColumn", ColumnResizeDelta)
                     End If
                 End If
@@ -146,7 +146,7 @@ Partial Public Class grdView
                     DrawHorizontalDashes(DragBuffer.Graphics, 0, RowResizeEdge + _rows(_rowOrder(RowResizeStart)).Width - 1, ResizeLimit.X, False, True, False)
                     DragBuffer.Render(CreateGraphics())
                     If IsNotifyingResize Then
-                        ToolTipMousePosition = MousePosition
+                        ResizeMousePosition = MousePosition
                         ShowHelperTooltip("ResizeRow", RowResizeDelta)
                     End If
                 End If
@@ -269,7 +269,7 @@ Partial Public Class grdView
                         _selectedRanges.Add(newRange, newRange.Label)
                     End If
                     If (rowColChanged AndAlso Not rowColArgs.Cancel AndAlso Not selArgs.Cancel) OrElse (selectionChanged AndAlso Not selArgs.Cancel) Then
-                        If _autoRedraw Then RedrawSelection(False)
+                        If _autoRedraw Then RedrawGrid(False)
                         ' Clearing the flag stops the corner from being redrawn a second time
                         ' below, since the selection redraw has just been done.
                         redrawCorner = False
@@ -285,7 +285,7 @@ Partial Public Class grdView
                 End If
                 ' The corner is repainted only when the hover cell was cleared and no
                 ' selection redraw has already covered it.
-                If redrawCorner AndAlso _autoRedraw Then RedrawSelection(False)
+                If redrawCorner AndAlso _autoRedraw Then RedrawGrid(False)
 
             ElseIf mouseRow < _firstRow AndAlso mouseCol >= _firstColumn AndAlso _rowCount <> _firstRow AndAlso _columnCount <> _firstColumn Then
                 ' User clicked on a column header
@@ -417,7 +417,7 @@ Partial Public Class grdView
                             _selectedRanges.Add(newRange, newRange.Label)
                         End If
                         If (rowColChanged AndAlso Not rowColArgs.Cancel AndAlso Not selArgs.Cancel) OrElse (selectionChanged AndAlso Not selArgs.Cancel) Then
-                            If _autoRedraw Then RedrawSelection(False)
+                            If _autoRedraw Then RedrawGrid(False)
                             redrawColumnHeader = False
                         End If
                         If rowColChanged AndAlso Not rowColArgs.Cancel AndAlso Not selArgs.Cancel Then
@@ -598,7 +598,7 @@ Partial Public Class grdView
                             _selectedRanges.Add(newRange, newRange.Label)
                         End If
                         If (rowColChanged AndAlso Not rowColArgs.Cancel AndAlso Not selArgs.Cancel) OrElse (selectionChanged AndAlso Not selArgs.Cancel) Then
-                            If _autoRedraw Then RedrawSelection(False)
+                            If _autoRedraw Then RedrawGrid(False)
                             redrawColumnHeader = False
                         End If
                         If rowColChanged AndAlso Not rowColArgs.Cancel AndAlso Not selArgs.Cancel Then
@@ -677,7 +677,7 @@ Partial Public Class grdView
                         _selectedRanges.Add(newRange, newRange.Label)
                     End If
                     If (rowColChanged AndAlso Not rowColArgs.Cancel AndAlso Not selArgs.Cancel) OrElse (selectionChanged AndAlso Not selArgs.Cancel) Then
-                        If _autoRedraw Then RedrawSelection(False)
+                        If _autoRedraw Then RedrawGrid(False)
                         redrawColumnHeader = False
                     End If
                     If rowColChanged AndAlso Not rowColArgs.Cancel AndAlso Not selArgs.Cancel Then
@@ -687,7 +687,7 @@ Partial Public Class grdView
                         RaiseEvent AfterSelectionChange(Me, New AfterSelectionChangeEventArgs(sel.StartRow, sel.StartColumn, sel.EndRow, sel.EndColumn))
                     End If
                 End If
-                If redrawColumnHeader AndAlso _autoRedraw Then RedrawSelection(False)
+                If redrawColumnHeader AndAlso _autoRedraw Then RedrawGrid(False)
                 ' Column reorder by dragging starts from a 500 ms timer. A timer that is
                 ' already running is stopped first, so each press restarts the countdown.
                 If _reorderMode = ReorderMode.Columns OrElse _reorderMode = ReorderMode.Both Then
@@ -704,7 +704,7 @@ Partial Public Class grdView
                         End If
                     Next
                     If Not skipTimer Then
-                        ToolTipMousePosition = MousePosition
+                        ResizeMousePosition = MousePosition
                         StartTimer(_dragStartCode, 500)
                     End If
                 End If
@@ -724,7 +724,7 @@ Partial Public Class grdView
                         End If
                     Next
                     If Not skipTimer Then
-                        ToolTipMousePosition = MousePosition
+                        ResizeMousePosition = MousePosition
                         StartTimer(_dragStartCode, 500)
                     End If
                 End If
@@ -860,7 +860,7 @@ Partial Public Class grdView
                         End If
                         ' This redraw runs even when nothing changed, and it clears the
                         ' pending header repaint.
-                        If _autoRedraw Then RedrawSelection(False)
+                        If _autoRedraw Then RedrawGrid(False)
                         redrawRowHeader = False
                         If rowColChanged AndAlso Not rowColArgs.Cancel AndAlso Not selArgs.Cancel Then
                             RaiseEvent AfterRowColChange(Me, New AfterRowColChangeEventArgs(oldRow, oldCol, mouseRow, mouseCol))
@@ -977,7 +977,7 @@ Partial Public Class grdView
                             _selectedRanges.Add(newRange, newRange.Label)
                         End If
                         If (rowColChanged AndAlso Not rowColArgs.Cancel AndAlso Not selArgs.Cancel) OrElse (selectionChanged AndAlso Not selArgs.Cancel) Then
-                            If _autoRedraw Then RedrawSelection(False)
+                            If _autoRedraw Then RedrawGrid(False)
                             redrawRowHeader = False
                         End If
                         If rowColChanged AndAlso Not rowColArgs.Cancel AndAlso Not selArgs.Cancel Then
@@ -1152,7 +1152,7 @@ Partial Public Class grdView
                             _selectedRanges.Add(newRange, newRange.Label)
                         End If
                         If (rowColChanged AndAlso Not rowColArgs.Cancel AndAlso Not selArgs.Cancel) OrElse (selectionChanged AndAlso Not selArgs.Cancel) Then
-                            If _autoRedraw Then RedrawSelection(False)
+                            If _autoRedraw Then RedrawGrid(False)
                             redrawRowHeader = False
                         End If
                         If rowColChanged AndAlso Not rowColArgs.Cancel AndAlso Not selArgs.Cancel Then
@@ -1229,7 +1229,7 @@ Partial Public Class grdView
                         _selectedRanges.Add(newRange, newRange.Label)
                     End If
                     If (rowColChanged AndAlso Not rowColArgs.Cancel AndAlso Not selArgs.Cancel) OrElse (selectionChanged AndAlso Not selArgs.Cancel) Then
-                        If _autoRedraw Then RedrawSelection(False)
+                        If _autoRedraw Then RedrawGrid(False)
                         redrawRowHeader = False
                     End If
                     If rowColChanged AndAlso Not rowColArgs.Cancel AndAlso Not selArgs.Cancel Then
@@ -1239,7 +1239,7 @@ Partial Public Class grdView
                         RaiseEvent AfterSelectionChange(Me, New AfterSelectionChangeEventArgs(sel.StartRow, sel.StartColumn, sel.EndRow, sel.EndColumn))
                     End If
                 End If
-                If redrawRowHeader AndAlso _autoRedraw Then RedrawSelection(False)
+                If redrawRowHeader AndAlso _autoRedraw Then RedrawGrid(False)
                 ' Row reorder also uses the 500 ms drag timer.
                 If _reorderMode = ReorderMode.Rows OrElse _reorderMode = ReorderMode.Both Then
                     IsMouseDown = False
@@ -1256,7 +1256,7 @@ Partial Public Class grdView
                         End If
                     Next
                     If Not skipTimer Then
-                        ToolTipMousePosition = MousePosition
+                        ResizeMousePosition = MousePosition
                         StartTimer(_dragStartCode, 500)
                     End If
                 End If
@@ -1277,7 +1277,7 @@ Partial Public Class grdView
                         End If
                     Next
                     If Not skipTimer Then
-                        ToolTipMousePosition = MousePosition
+                        ResizeMousePosition = MousePosition
                         StartTimer(_dragStartCode, 500)
                     End If
                 End If
@@ -1299,11 +1299,11 @@ Partial Public Class grdView
                 If Not shift AndAlso Not ctrl Then
                     If _rows(_rowOrder(mouseRow)).CellDetails(_columnOrder(mouseCol)).Offset <> -1 Then
                         If _currentRow <> -1 AndAlso _currentColumn <> -1 AndAlso _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset <> -1 Then
-                            If _rows(_rowOrder(mouseRow)).CellDetails(_columnOrder(mouseCol)).Offset = _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset AndAlso CellEditable(_mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartRow, _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartColumn) Then
+                            If _rows(_rowOrder(mouseRow)).CellDetails(_columnOrder(mouseCol)).Offset = _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset AndAlso CanEditCell(_mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartRow, _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartColumn) Then
                                 _singleClickEdit = True
                             End If
                         End If
-                    ElseIf mouseCol = _currentColumn AndAlso mouseRow = _currentRow AndAlso _currentRow >= _firstRow AndAlso _currentColumn >= _firstColumn AndAlso CellEditable(_currentRow, _currentColumn) Then
+                    ElseIf mouseCol = _currentColumn AndAlso mouseRow = _currentRow AndAlso _currentRow >= _firstRow AndAlso _currentColumn >= _firstColumn AndAlso CanEditCell(_currentRow, _currentColumn) Then
                         _singleClickEdit = True
                     End If
                 End If
@@ -1374,7 +1374,7 @@ Partial Public Class grdView
                             _selectedRanges.Add(newRange, newRange.Label)
                         End If
                         ' This redraw runs whether or not the selection changed.
-                        If _autoRedraw Then RedrawSelection(False)
+                        If _autoRedraw Then RedrawGrid(False)
                         If selectionChanged AndAlso Not selArgs.Cancel Then
                             RaiseEvent AfterSelectionChange(Me, New AfterSelectionChangeEventArgs(sel.StartRow, sel.StartColumn, sel.EndRow, sel.EndColumn))
                         End If
@@ -1461,7 +1461,7 @@ Partial Public Class grdView
                                 _activeRange.EndColumn = sel.EndColumn
                             End If
                         End If
-                        If _autoRedraw Then RedrawSelection(False)
+                        If _autoRedraw Then RedrawGrid(False)
                         If rowColChanged AndAlso Not rowColArgs.Cancel AndAlso Not selArgs.Cancel Then
                             RaiseEvent AfterRowColChange(Me, New AfterRowColChangeEventArgs(oldRow, oldCol, mouseRow, mouseCol))
                         End If
@@ -1571,7 +1571,7 @@ Partial Public Class grdView
                         _selectedRanges.Add(newRange, newRange.Label)
                     End If
                     If (rowColChanged AndAlso Not rowColArgs.Cancel AndAlso Not selArgs.Cancel) OrElse (selectionChanged AndAlso Not selArgs.Cancel) Then
-                        If _autoRedraw Then RedrawSelection(False)
+                        If _autoRedraw Then RedrawGrid(False)
                     End If
                     If rowColChanged AndAlso Not rowColArgs.Cancel AndAlso Not selArgs.Cancel Then
                         RaiseEvent AfterRowColChange(Me, New AfterRowColChangeEventArgs(oldRow, oldCol, mouseRow, mouseCol))

@@ -44,8 +44,8 @@ Partial Public Class grdView
         Dim objValue As Object
         Dim blnArrowVisible As Boolean
 
-        intRow = GetRowFromY(e.Y)
-        intColumn = GetColumnFromX(e.X)
+        intRow = GetRowAt(e.Y)
+        intColumn = GetColumnAt(e.X)
         ' While editing, a move that stays inside the edited cell returns before
         ' MyBase.OnMouseMove. So does a move into another cell of the edited cell's merged
         ' range. In both cases no MouseMove, cell events or hover updates happen. An Offset of
@@ -215,7 +215,7 @@ Partial Public Class grdView
                                     ' is 2 because CInt rounds halves to even.
                                     SymbolArea.AddEllipse(_gridBounds.X + intCX - 3 - 14, CInt(intHeaderY + (intCY - 3 - 12) / 2), 12, 12)
                                     If SymbolArea.IsVisible(e.X, e.Y) Then
-                                        hoverKind = HeaderKind.ErrorIcon
+                                        hoverKind = HeaderKind.Row
 
                                         HoverText = _rows(_rowOrder(intOriRow)).Caption
                                     End If
@@ -253,7 +253,7 @@ Partial Public Class grdView
                     End If
 
                     If _autoRedraw Then
-                        RedrawHoverCell(False)
+                        RedrawGrid(False)
                     End If
                     StopTimer(ResizeTimerId)
                     StartTimer(ResizeTimerId, 25)
@@ -262,14 +262,14 @@ Partial Public Class grdView
                 ' In a resize zone an error-icon hover is dropped. Otherwise, staying on the
                 ' same anchor keeps the previous hover kind, so the timers below are not
                 ' restarted.
-                If LastHoverKind = HeaderKind.ErrorIcon Then
+                If LastHoverKind = HeaderKind.Row Then
                     hoverKind = HeaderKind.None
                 Else
                     If LastHoverCell.Width = intOriRow AndAlso LastHoverCell.Height = intOriColumn Then hoverKind = LastHoverKind
 
                 End If
 
-            ElseIf intResizeRow <> _emptyIndex AndAlso hoverKind <> HeaderKind.ErrorIcon AndAlso intColumn <> _emptyIndex AndAlso intColumn < _firstColumn AndAlso ResizeBehavior <> ResizeMode.None AndAlso ResizeBehavior <> ResizeMode.Columns Then
+            ElseIf intResizeRow <> _emptyIndex AndAlso hoverKind <> HeaderKind.Row AndAlso intColumn <> _emptyIndex AndAlso intColumn < _firstColumn AndAlso ResizeBehavior <> ResizeMode.None AndAlso ResizeBehavior <> ResizeMode.Columns Then
                 If UseWaitCursor = False Then Cursor = Cursors.HSplit
 
                 If _hoverCell.Width <> intResizeRow OrElse _hoverCell.Height <> intColumn Then
@@ -282,13 +282,13 @@ Partial Public Class grdView
                     End If
 
                     If _autoRedraw Then
-                        RedrawHoverCell(False)
+                        RedrawGrid(False)
                     End If
                     StopTimer(ResizeTimerId)
                     StartTimer(ResizeTimerId, 25)
                 End If
 
-                If LastHoverKind = HeaderKind.ErrorIcon Then
+                If LastHoverKind = HeaderKind.Row Then
                     hoverKind = HeaderKind.None
                 Else
                     If LastHoverCell.Width = intOriRow AndAlso LastHoverCell.Height = intOriColumn Then hoverKind = LastHoverKind
@@ -302,14 +302,14 @@ Partial Public Class grdView
                     _hoverCell.Width = intOriRow
                     _hoverCell.Height = intOriColumn
                     If _autoRedraw Then
-                        RedrawHoverCell(False)
+                        RedrawGrid(False)
                     End If
                     StopTimer(ResizeTimerId)
                     StartTimer(ResizeTimerId, 25)
                 End If
 
                 ' A header error icon hit earlier wins over any tooltip.
-                If hoverKind <> HeaderKind.ErrorIcon Then
+                If hoverKind <> HeaderKind.Row Then
                     If ShowToolTips Then
                         If Len(Trim(_rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).Suffix)) > 0 Then
 
@@ -415,7 +415,7 @@ Partial Public Class grdView
                     _hoverCell.Width = _emptyIndex
                     _hoverCell.Height = _emptyIndex
                     If _autoRedraw Then
-                        RedrawHoverCell(False)
+                        RedrawGrid(False)
                     End If
                 End If
                 ' Only while this control or one of its children has focus.
@@ -489,7 +489,7 @@ Partial Public Class grdView
                         Dim SymbolArea As New Drawing2D.GraphicsPath
                         SymbolArea.AddEllipse(intX + intCX - 16, CInt(intY + (intCY - 14) / 2), 12, 12)
                         If SymbolArea.IsVisible(e.X, e.Y) Then
-                            hoverKind = HeaderKind.ErrorIcon
+                            hoverKind = HeaderKind.Row
 
                             HoverText = _rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).Prefix
                         End If
@@ -707,7 +707,7 @@ Partial Public Class grdView
                             If intColumn <> -1 Then
                                 Dim xRect As RectangleF
 
-                                xRect = GetCellRectangle(CurrentCell.Width, intColumn)
+                                xRect = GetCellBounds(CurrentCell.Width, intColumn)
 
                                 ' Dropping on the left half places the marker on that column's
                                 ' left edge. The target index allows for the dragged column's
@@ -777,7 +777,7 @@ Partial Public Class grdView
                             If intRow <> -1 Then
                                 Dim yRect As RectangleF
 
-                                yRect = GetCellRectangle(intRow, CurrentCell.Height)
+                                yRect = GetCellBounds(intRow, CurrentCell.Height)
 
                                 ' The same index rule as for columns. For example, dragging
                                 ' row 2 above row 5 targets 4, and below row 1 targets 2.

@@ -104,7 +104,7 @@ Partial Public Class grdView
         brush.Dispose()
     End Sub
     Private Sub ScrollDeviceContext(ByRef g As Graphics, ByRef dx As Integer, ByRef dy As Integer, ByRef scrollRect As modWin32API.Rect, ByRef clipRect As modWin32API.Rect)
-        Dim hdc As Integer
+        Dim hdc As IntPtr
         ' Do not draw through g until ReleaseHdc, because GDI+ calls fail while the handle is
         ' held.
         hdc = g.GetHdc()

@@ -154,7 +154,7 @@ Partial Public Class grdView
                 '-----------------------SPLITAB
             ElseIf IsMouseDown Then
                 If DragMode = DragKind.Text2 Then
-                    DrawColumnMoveMarker(DragBuffer.Graphics, 0, 0, 0, 0, False, True)
+                    DrawColumnDropMarker(DragBuffer.Graphics, 0, 0, 0, 0, False, True)
                     DragBuffer.Render(CreateGraphics())
 
                     ' Keeps the drop position in case the handler returns one outside the grid.
@@ -224,7 +224,7 @@ Partial Public Class grdView
                     End If
                     RaiseEvent AfterMoveColumn(Me, New AfterMoveColumnEventArgs(CurrentCell.Height, SplitTargetCell.Height))
                 ElseIf DragMode = DragKind.[Date] Then
-                    DrawRowMoveMarker(DragBuffer.Graphics, 0, 0, 0, 0, False, True)
+                    DrawRowDropMarker(DragBuffer.Graphics, 0, 0, 0, 0, False, True)
                     DragBuffer.Render(CreateGraphics())
                     _previousIndex = SplitTargetCell.Width
                     Dim e6 As New BeforeMoveRowEventArgs(CurrentCell.Width, SplitTargetCell.Width)
@@ -575,7 +575,7 @@ Partial Public Class grdView
                     If _rows(_rowOrder(OrrDosya)).CellDetails(_columnOrder(Orsutun)).Offset <> -1 Then
                         targetRow = _mergedRanges(_rows(_rowOrder(OrrDosya)).CellDetails(_columnOrder(Orsutun)).Offset).Range.StartRow
                         targetColumn = _mergedRanges(_rows(_rowOrder(OrrDosya)).CellDetails(_columnOrder(Orsutun)).Offset).Range.StartColumn
-                        If CellEditable(targetRow, targetColumn) Then
+                        If CanEditCell(targetRow, targetColumn) Then
                             If targetRow < _scrollTopRow Then
                                 If targetRow >= (_firstRow + _fixedRowCount) Then
                                     If VerticalScrollEnabled Then
@@ -613,7 +613,7 @@ Partial Public Class grdView
                     End If
 
                     If excMvCurrent Then
-                        If CellEditable(targetRow, targetColumn) Then
+                        If CanEditCell(targetRow, targetColumn) Then
 
                             ' Unbound grids take the type from the cell's format, indexed by
                             ' Padding. A grid bound through _currencyManager takes it from the

@@ -198,13 +198,13 @@ Partial Public Class grdView
 			needRedraw = True
 			' Scrolls only when newRow lies above the row shown at the current scroll value
 			' and not above the row at the minimum. That path takes the place of
-			' RedrawSelection.
+			' RedrawGrid.
 			If VerticalScrollEnabled AndAlso newRow < _scrollRowMap(_verticalScrollBar.Value) AndAlso newRow >= _scrollRowMap(_verticalScrollBar.Mininum) Then
 				ScrollRowToOffset(newRow)
 				needRedraw = False
 			End If
 			If needRedraw AndAlso _autoRedraw Then
-				RedrawSelection(False)
+				RedrawGrid(False)
 			End If
 			RaiseEvent AfterSelectionChange(Me, New AfterSelectionChangeEventArgs(selection.StartRow, selection.StartColumn, selection.EndRow, selection.EndColumn))
 			' This branch never updates _currentRow or _currentColumn, so the current cell
@@ -290,7 +290,7 @@ Partial Public Class grdView
 				needRedraw = False
 			End If
 			If needRedraw AndAlso _autoRedraw Then
-				RedrawSelection(False)
+				RedrawGrid(False)
 			End If
 			RaiseEvent AfterRowColChange(Me, New AfterRowColChangeEventArgs(oldRow, oldCol, newRow, newCol))
 			If selectionChanged Then
@@ -480,14 +480,14 @@ Partial Public Class grdView
 			_selectedRanges.Add(selectionItem, selectionItem.Label)
 			needRedraw = True
 			' Down scrolls by one step whenever the new row is not hidden and the bar is below
-			' its maximum, rather than testing the row map as Up does. RedrawSelection is
+			' its maximum, rather than testing the row map as Up does. RedrawGrid is
 			' skipped then.
 			If VerticalScrollEnabled AndAlso Not IsRowHidden(newRow) AndAlso _verticalScrollBar.Value < _verticalScrollBar.Maxinum Then
 				_verticalScrollBar.Value = _verticalScrollBar.Value + 1
 				needRedraw = False
 			End If
 			If needRedraw AndAlso _autoRedraw Then
-				RedrawSelection(False)
+				RedrawGrid(False)
 			End If
 			RaiseEvent AfterSelectionChange(Me, New AfterSelectionChangeEventArgs(selection.StartRow, selection.StartColumn, selection.EndRow, selection.EndColumn))
 			' As in MoveUp, the current cell is not moved by a Shift extension. Only the final
@@ -563,7 +563,7 @@ Partial Public Class grdView
 				needRedraw = False
 			End If
 			If needRedraw AndAlso _autoRedraw Then
-				RedrawSelection(False)
+				RedrawGrid(False)
 			End If
 			RaiseEvent AfterRowColChange(Me, New AfterRowColChangeEventArgs(oldRow, oldCol, newRow, newCol))
 			If selectionChanged Then
@@ -681,7 +681,7 @@ Partial Public Class grdView
 		_selectedRanges.Add(selectionItem, selectionItem.Label)
 		ScrollRowToOffset(newRow)
 		' Unlike the single-row moves, this redraw is not gated by _autoRedraw.
-		RedrawSelection(False)
+		RedrawGrid(False)
 		RaiseEvent AfterRowColChange(Me, New AfterRowColChangeEventArgs(oldRow, oldCol, newRow, newCol))
 		If selectionChanged Then
 			RaiseEvent AfterSelectionChange(Me, New AfterSelectionChangeEventArgs(selection.StartRow, selection.StartColumn, selection.EndRow, selection.EndColumn))
@@ -794,7 +794,7 @@ Partial Public Class grdView
 		_selectedRanges.Clear()
 		_selectedRanges.Add(selectionItem, selectionItem.Label)
 		ScrollRowToOffset(_scrollTopRow)
-		RedrawSelection(False)
+		RedrawGrid(False)
 		RaiseEvent AfterRowColChange(Me, New AfterRowColChangeEventArgs(oldRow, oldCol, newRow, newCol))
 		If selectionChanged Then
 			RaiseEvent AfterSelectionChange(Me, New AfterSelectionChangeEventArgs(selection.StartRow, selection.StartColumn, selection.EndRow, selection.EndColumn))

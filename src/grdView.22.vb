@@ -249,10 +249,10 @@ Partial Public Class grdView
         oldCol = _currentColumn
         newRow = _currentRow
         newCol = _currentColumn
-        ' _scrollTopRow is taken from the scroll bar's maximum before GetBottomVisibleRow runs. It
+        ' _scrollTopRow is taken from the scroll bar's maximum before GetLastVisibleRow runs. It
         ' is used for every scroll below, including the cancel paths.
         _scrollTopRow = _scrollRowMap(_verticalScrollBar.Maxinum)
-        newRow = GetBottomVisibleRow()
+        newRow = GetLastVisibleRow()
         If newRow = oldRow AndAlso newCol = oldCol Then
             ScrollRowToOffset(_scrollTopRow)
             Return True
@@ -372,12 +372,12 @@ Partial Public Class grdView
             ' here unless Shift is held. The next check does the same for columns.
             Dim shiftPressed As Boolean = (Control.ModifierKeys And Keys.Shift) = Keys.Shift
             If _scrollBars = ScrollBars.None OrElse _scrollBars = ScrollBars.Horizontal Then
-                If Not shiftPressed AndAlso _currentRow >= GetBottomVisibleRow() AndAlso _currentRow < _rowCount - 1 AndAlso direction = 1 Then
+                If Not shiftPressed AndAlso _currentRow >= GetLastVisibleRow() AndAlso _currentRow < _rowCount - 1 AndAlso direction = 1 Then
                     Return
                 End If
             End If
             If _scrollBars = ScrollBars.None OrElse _scrollBars = ScrollBars.Vertical Then
-                If Not shiftPressed AndAlso _currentColumn >= GetRightVisibleColumn() AndAlso _currentColumn < _columnCount - 1 AndAlso direction = 0 Then
+                If Not shiftPressed AndAlso _currentColumn >= GetLastVisibleColumn() AndAlso _currentColumn < _columnCount - 1 AndAlso direction = 0 Then
                     Return
                 End If
             End If
@@ -401,7 +401,7 @@ Partial Public Class grdView
                                 ' column is pulled back to the current column. That leaves the
                                 ' cell unchanged, and the move ends at the same-cell check.
                                 If Not HorizontalScrollEnabled Then
-                                    If target > GetRightVisibleColumn() Then
+                                    If target > GetLastVisibleColumn() Then
                                         target = _currentColumn
                                     End If
                                 End If
@@ -409,7 +409,7 @@ Partial Public Class grdView
                                 ' The merge reaches the last column, so the step wraps to the next
                                 ' row. Without vertical scrolling it stops at the bottom visible
                                 ' row.
-                                If Not VerticalScrollEnabled AndAlso _currentRow >= GetBottomVisibleRow() Then
+                                If Not VerticalScrollEnabled AndAlso _currentRow >= GetLastVisibleRow() Then
                                     EnsureVisible(newRow, newCol)
                                     Return
                                 End If
@@ -461,7 +461,7 @@ Partial Public Class grdView
                             Next
                             If index >= _columnCount Then
                                 If _currentRow < _rowCount - 1 Then
-                                    If Not VerticalScrollEnabled AndAlso _currentRow >= GetBottomVisibleRow() Then
+                                    If Not VerticalScrollEnabled AndAlso _currentRow >= GetLastVisibleRow() Then
                                         EnsureVisible(newRow, newCol)
                                         Return
                                     End If
@@ -505,7 +505,7 @@ Partial Public Class grdView
                     ElseIf _currentRow < _rowCount - 1 Then
                         ' Already in the last column: wrap to the first visible column of the next
                         ' visible row.
-                        If Not VerticalScrollEnabled AndAlso _currentRow >= GetBottomVisibleRow() Then
+                        If Not VerticalScrollEnabled AndAlso _currentRow >= GetLastVisibleRow() Then
                             EnsureVisible(newRow, newCol)
                             Return
                         End If
@@ -550,14 +550,14 @@ Partial Public Class grdView
                             If _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).Range.EndRow < _rowCount - 1 Then
                                 target = _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).Range.EndRow + 1
                                 If Not VerticalScrollEnabled Then
-                                    If target > GetBottomVisibleRow() Then
+                                    If target > GetLastVisibleRow() Then
                                         target = _currentRow
                                     End If
                                 End If
                             ElseIf _currentColumn < _columnCount - 1 Then
                                 ' The merge reaches the last row, so the step wraps to the first
                                 ' visible row of the next column.
-                                If Not HorizontalScrollEnabled AndAlso _currentColumn >= GetRightVisibleColumn() Then
+                                If Not HorizontalScrollEnabled AndAlso _currentColumn >= GetLastVisibleColumn() Then
                                     EnsureVisible(newRow, newCol)
                                     Return
                                 End If
@@ -603,7 +603,7 @@ Partial Public Class grdView
                             Next
                             If index >= _rowCount Then
                                 If _currentColumn < _columnCount - 1 Then
-                                    If Not HorizontalScrollEnabled AndAlso _currentColumn >= GetRightVisibleColumn() Then
+                                    If Not HorizontalScrollEnabled AndAlso _currentColumn >= GetLastVisibleColumn() Then
                                         EnsureVisible(newRow, newCol)
                                         Return
                                     End If
@@ -645,7 +645,7 @@ Partial Public Class grdView
                             newRow = target
                         End If
                     ElseIf _currentColumn < _columnCount - 1 Then
-                        If Not HorizontalScrollEnabled AndAlso _currentColumn >= GetRightVisibleColumn() Then
+                        If Not HorizontalScrollEnabled AndAlso _currentColumn >= GetLastVisibleColumn() Then
                             EnsureVisible(newRow, newCol)
                             Return
                         End If
@@ -868,7 +868,7 @@ Partial Public Class grdView
                             ' source leaves no current row.
                             _currentRow = _currencyManager.Position + _firstRow
                         End If
-                        AdjustCurrentCell(_currentRow, _currentColumn)
+                        SetCurrentCell(_currentRow, _currentColumn)
                         _autoRedraw = savedRedraw
                         If _autoRedraw Then
                             RedrawGrid(True)
@@ -906,7 +906,7 @@ Partial Public Class grdView
                         ElseIf _currentRow >= _rowCount Then
                             _currentRow = _rowCount - 1
                         End If
-                        AdjustCurrentCell(_currentRow, _currentColumn)
+                        SetCurrentCell(_currentRow, _currentColumn)
                         _autoRedraw = redrawState
                         If _autoRedraw Then
                             RedrawGrid(True)
@@ -930,9 +930,9 @@ Partial Public Class grdView
                     For Each selRange In _selectedRanges
                         For row = selRange.FirstRow To selRange.LastRow
                             For col = selRange.FirstCol To selRange.LastCol
-                                ' Inside each range, only cells that IsCellSelected confirms are
+                                ' Inside each range, only cells that IsSelectedCell confirms are
                                 ' touched.
-                                If IsCellSelected(row, col) Then
+                                If IsSelectedCell(row, col) Then
                                     changed = False
                                     ' The cell's Padding value indexes _cellFormats. A check box
                                     ' cell is cleared by turning "True" (in any case) into

@@ -230,8 +230,8 @@ Partial Public Class grdView
                 If DragMode = DragKind.Text2 OrElse DragMode = DragKind.[Date] Then
 
                     _dragMousePosition = PointToClient(mousePoint)
-                    CurrentCell.Width = RowFromY(_dragMousePosition.Y)
-                    CurrentCell.Height = ColumnFromX(_dragMousePosition.X)
+                    CurrentCell.Width = GetRowAt(_dragMousePosition.Y)
+                    CurrentCell.Height = GetColumnAt(_dragMousePosition.X)
 
                     SplitTargetCell.Width = CurrentCell.Width
                     SplitTargetCell.Height = CurrentCell.Height
@@ -239,10 +239,10 @@ Partial Public Class grdView
                     IsMouseDown = True
 
                     If DragMode = DragKind.Text2 Then
-                        DrawColumnDragFrame(DragBuffer.Graphics, -50, 0, -50, 0, True, False)
+                        DrawColumnDropMarker(DragBuffer.Graphics, -50, 0, -50, 0, True, False)
 
                     ElseIf DragMode = DragKind.[Date] Then
-                        DrawRowDragFrame(DragBuffer.Graphics, 0, -50, 0, -50, True, False)
+                        DrawRowDropMarker(DragBuffer.Graphics, 0, -50, 0, -50, True, False)
 
                     End If
 
@@ -277,7 +277,7 @@ Partial Public Class grdView
 
                 Else
 
-                    ShowLicenseNotice()
+                    AboutBox()
 
                 End If
 
@@ -419,7 +419,7 @@ Partial Public Class grdView
 
 
         ' Fallback target is the column under the pointer. The edge checks below may replace it.
-        current = ColumnFromX(LastMousePosition.X)
+        current = GetColumnAt(LastMousePosition.X)
 
         ' The pointer is back over scrollable columns while the current column sits in the fixed
         ' area. Snap the bar to the start and clear the left-scroll flag so the left-edge branch
@@ -445,13 +445,13 @@ Partial Public Class grdView
 
             End If
 
-            current = LastVisibleColumn()
+            current = GetLastVisibleColumn()
 
         End If
 
         ' Pointer over or left of the fixed columns: scroll left, clamped to Mininum. The target
         ' becomes the new leftmost scrolled column when that column is past the fixed area.
-        If LastMousePosition.X <= _gridBounds.X + ColumnOffset(_firstColumn + _fixedColumnCount) AndAlso IsScrollingLeft = False Then
+        If LastMousePosition.X <= _gridBounds.X + GetColumnLeft(_firstColumn + _fixedColumnCount) AndAlso IsScrollingLeft = False Then
 
 
             If HorizontalScrollEnabled AndAlso _horizontalScrollBar.Value > _horizontalScrollBar.Mininum Then
@@ -468,7 +468,7 @@ Partial Public Class grdView
 
             ' Already at the leftmost scroll position with the pointer over the fixed columns, so
             ' the drag reaches the first column.
-            If _scrollLeftColumn = _firstColumn + _fixedColumnCount AndAlso LastMousePosition.X <= _gridBounds.X + ColumnOffset(_firstColumn) Then
+            If _scrollLeftColumn = _firstColumn + _fixedColumnCount AndAlso LastMousePosition.X <= _gridBounds.X + GetColumnLeft(_firstColumn) Then
 
                 current = _firstColumn
 
@@ -602,10 +602,10 @@ Partial Public Class grdView
                     ' then widens to the whole merged block.
                     If Me._rows(_rowOrder(newRow)).CellDetails(_columnOrder(newColumn)).Offset <> -1 Then
 
-                        selection.StartRow = _mergedRanges(Me._rows(_rowOrder(newRow)).CellDetails(_columnOrder(newColumn)).Offset).Bounds.StartRow
-                        selection.EndRow = _mergedRanges(Me._rows(_rowOrder(newRow)).CellDetails(_columnOrder(newColumn)).Offset).Bounds.EndRow
-                        selection.StartColumn = _mergedRanges(Me._rows(_rowOrder(newRow)).CellDetails(_columnOrder(newColumn)).Offset).Bounds.StartColumn
-                        selection.EndColumn = _mergedRanges(Me._rows(_rowOrder(newRow)).CellDetails(_columnOrder(newColumn)).Offset).Bounds.EndColumn
+                        selection.StartRow = _mergedRanges(Me._rows(_rowOrder(newRow)).CellDetails(_columnOrder(newColumn)).Offset).Range.StartRow
+                        selection.EndRow = _mergedRanges(Me._rows(_rowOrder(newRow)).CellDetails(_columnOrder(newColumn)).Offset).Range.EndRow
+                        selection.StartColumn = _mergedRanges(Me._rows(_rowOrder(newRow)).CellDetails(_columnOrder(newColumn)).Offset).Range.StartColumn
+                        selection.EndColumn = _mergedRanges(Me._rows(_rowOrder(newRow)).CellDetails(_columnOrder(newColumn)).Offset).Range.EndColumn
 
                     End If
 
@@ -751,7 +751,7 @@ Partial Public Class grdView
         Dim cellStartChange As Boolean
         Dim cellSelectionChange As Boolean
 
-        current = RowFromY(LastMousePosition.Y)
+        current = GetRowAt(LastMousePosition.Y)
         ' Ctrl is read on every tick, so pressing or releasing it mid-drag changes behaviour at
         ' once.
         Dim isControlPress As Boolean = (ModifierKeys And Keys.Control) = Keys.Control
@@ -777,13 +777,13 @@ Partial Public Class grdView
 
             End If
 
-            current = LastVisibleRow()
+            current = GetLastVisibleRow()
 
         End If
 
         ' Pointer over or above the fixed rows: scroll up, and target the new top scrolled row
         ' once it is past the fixed area.
-        If LastMousePosition.Y <= _gridBounds.Y + RowOffset(_firstRow + _fixedRowCount) AndAlso IsScrollingUp = False Then
+        If LastMousePosition.Y <= _gridBounds.Y + GetRowTop(_firstRow + _fixedRowCount) AndAlso IsScrollingUp = False Then
 
             If VerticalScrollEnabled AndAlso _verticalScrollBar.Value > _verticalScrollBar.Mininum Then
                 If _verticalScrollBar.Value - _dragScrollStep > _verticalScrollBar.Mininum Then
@@ -796,7 +796,7 @@ Partial Public Class grdView
 
             End If
 
-            If _scrollTopRow = _firstRow + _fixedRowCount AndAlso LastMousePosition.Y <= _gridBounds.Y + RowOffset(_firstRow) Then
+            If _scrollTopRow = _firstRow + _fixedRowCount AndAlso LastMousePosition.Y <= _gridBounds.Y + GetRowTop(_firstRow) Then
 
                 current = _firstRow
             End If
@@ -862,8 +862,8 @@ Partial Public Class grdView
 
                     If selectionArgs.Cancel = False Then
 
-                        Dim lastRow As Integer = LastVisibleRow()
-                        Dim lastCol As Integer = LastVisibleColumn()
+                        Dim lastRow As Integer = GetLastVisibleRow()
+                        Dim lastCol As Integer = GetLastVisibleColumn()
 
                         ' Walks only visible cells. On reaching the end of the fixed rows the loop
                         ' variable jumps to _scrollTopRow, skipping rows scrolled out of view.
@@ -889,9 +889,9 @@ Partial Public Class grdView
                                         ' Only cells whose membership differs between the old
                                         ' _activeRange and the new selection are flagged, filtered
                                         ' by their marked state and the drag mode.
-                                        If IsInRange(row, col, _activeRange) Then
+                                        If IsCellInRange(row, col, _activeRange) Then
 
-                                            If IsInRange(row, col, selection) = False Then
+                                            If IsCellInRange(row, col, selection) = False Then
 
                                                 If _dragMode = DragMode2.Fixed Then
 
@@ -913,7 +913,7 @@ Partial Public Class grdView
 
                                             End If
 
-                                        ElseIf IsInRange(row, col, selection) AndAlso IsInRange(row, col, _activeRange) = False Then
+                                        ElseIf IsCellInRange(row, col, selection) AndAlso IsCellInRange(row, col, _activeRange) = False Then
                                             If _dragMode = DragMode2.Fixed Then
                                                 If IsCellMarked(row, col) = False Then
                                                     _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).IsVisible = True

@@ -55,11 +55,11 @@ Partial Public Class grdView
         Dim RowColMove As Boolean
 
 #Region "Get New Row Position"
-        NewActiveRow = GetRowAtY(LastMousePosition.Y)
+        NewActiveRow = GetRowAt(LastMousePosition.Y)
 #End Region
 
 #Region "Get New Column Position"
-        NewActiveCol = GetColumnAtX(LastMousePosition.X)
+        NewActiveCol = GetColumnAt(LastMousePosition.X)
         ' Holding Control selects the ListBox extend path below, but only in ListBox mode with
         ' _multiSelect set.
         RowColMove = ((Control.ModifierKeys And Keys.Control) = Keys.Control)
@@ -85,7 +85,7 @@ Partial Public Class grdView
                     _horizontalScrollBar.Value = _horizontalScrollBar.Maxinum
                 End If
             End If
-            NewActiveCol = GetLastVisibleColumnIndex()
+            NewActiveCol = GetLastVisibleColumn()
         End If
         ' When the pointer is over the fixed columns, the grid scrolls left one step, clamped to
         ' Mininum. Example: Value 5, step 3, Mininum 0 gives 2; Value 2 would go to 0.
@@ -131,7 +131,7 @@ Partial Public Class grdView
                     _verticalScrollBar.Value = _verticalScrollBar.Maxinum
                 End If
             End If
-            NewActiveRow = GetLastVisibleRowIndex()
+            NewActiveRow = GetLastVisibleRow()
         End If
         ' When the pointer is over the fixed rows, the grid scrolls up one step, clamped to
         ' Mininum.
@@ -197,8 +197,8 @@ Partial Public Class grdView
                         ' If no Before event was raised, this tests the instance created at the
                         ' top of the method.
                         If Not OnSelBeforeEventArgsObj.Cancel Then
-                            MaxRow = GetLastVisibleRowIndex()
-                            MaxCol = GetLastVisibleColumnIndex()
+                            MaxRow = GetLastVisibleRow()
+                            MaxCol = GetLastVisibleColumn()
                             ' Only on-screen cells are visited. The fixed rows starting at
                             ' _firstRow come first, then the loop variable jumps to _scrollTopRow.
                             ' A VB For loop continues from the changed value.
@@ -302,9 +302,9 @@ Partial Public Class grdView
                                 CurrentSelection.StartColumn = NewActiveCol
                                 CurrentSelection.EndColumn = _currentColumn
                             End If
-                            ' Only Free mode passes the rectangle through ExpandMergedRange, the
+                            ' Only Free mode passes the rectangle through ExpandRangeToMerged, the
                             ' same step MergeCells applies before merging.
-                            ExpandMergedRange(CurrentSelection)
+                            ExpandRangeToMerged(CurrentSelection)
 #End Region
                         End If
 #Region "Obtain New Selection"
@@ -652,7 +652,7 @@ Partial Public Class grdView
         ' HyperLink cells also require Free selection mode with FocusRectMode.None.
         If OnRowColBeforeEventArgsObj.Cancel OrElse OnSelBeforeEventArgsObj.Cancel Then
             StopTimer(_cancelRedraw)
-        ElseIf Not IsCellEditable(_lastHoverCell.Width, _lastHoverCell.Height) Then
+        ElseIf Not CanEditCell(_lastHoverCell.Width, _lastHoverCell.Height) Then
             StopTimer(_cancelRedraw)
         ElseIf (CellKind = CellType.TextBox OrElse CellKind = CellType.HyperLink) AndAlso (Not _selectionMode = SelectionMode.Free Or Not _focusRectMode = FocusRectMode.None) Then
             StopTimer(_cancelRedraw)
@@ -715,25 +715,25 @@ Partial Public Class grdView
         ' error.
         If FirstRow < 0 OrElse FirstCol < 0 OrElse LastRow < 0 OrElse LastCol < 0 Then
             _errorCode = 601
-            _errorMessage = ReturnErrStr(_errorCode)
+            _errorMessage = GetErrorMessage(_errorCode)
             RaiseEvent ErrorInfo(Me, New ErrorInfoEventArgs(_errorCode, _errorMessage))
         ElseIf FirstRow >= _rowCount OrElse FirstCol >= _columnCount OrElse LastRow >= _rowCount OrElse LastCol >= _columnCount Then
             ' Invalid Row\Col specified.
             ' -601 Invalid Row or Column specified.
             _errorCode = 601
-            _errorMessage = ReturnErrStr(_errorCode)
+            _errorMessage = GetErrorMessage(_errorCode)
             RaiseEvent ErrorInfo(Me, New ErrorInfoEventArgs(_errorCode, _errorMessage))
         ElseIf FirstRow > LastRow OrElse FirstCol > LastCol Then
             _errorCode = 608
-            _errorMessage = ReturnErrStr(_errorCode)
+            _errorMessage = GetErrorMessage(_errorCode)
             RaiseEvent ErrorInfo(Me, New ErrorInfoEventArgs(_errorCode, _errorMessage))
         ElseIf (FirstCol < _firstColumn AndAlso LastCol >= _firstColumn) OrElse (FirstRow < _firstRow AndAlso LastRow >= _firstRow) Then
             _errorCode = 606
-            _errorMessage = ReturnErrStr(_errorCode)
+            _errorMessage = GetErrorMessage(_errorCode)
             RaiseEvent ErrorInfo(Me, New ErrorInfoEventArgs(_errorCode, _errorMessage))
         ElseIf (FirstCol < (_firstColumn + _fixedColumnCount) AndAlso LastCol >= (_firstColumn + _fixedColumnCount)) OrElse (FirstRow < (_firstRow + _fixedRowCount) AndAlso LastRow >= (_firstRow + _fixedRowCount)) Then
             _errorCode = 607
-            _errorMessage = ReturnErrStr(_errorCode)
+            _errorMessage = GetErrorMessage(_errorCode)
             RaiseEvent ErrorInfo(Me, New ErrorInfoEventArgs(_errorCode, _errorMessage))
         Else
 #Region "Merge the specified cells"
@@ -743,7 +743,7 @@ Partial Public Class grdView
             MergeArea.EndRow = LastRow
             MergeArea.EndColumn = LastCol
             ' The range is widened to include any merged range before merging.
-            ExpandMergedRange(MergeArea)
+            ExpandRangeToMerged(MergeArea)
             MergeInRange(MergeArea.StartRow, MergeArea.StartColumn, MergeArea.EndRow, MergeArea.EndColumn)
 #End Region
         End If
@@ -758,13 +758,13 @@ Partial Public Class grdView
         #End Region
         If Row < 0 OrElse Col < 0 Then
             _errorCode = 601
-            _errorMessage = ReturnErrStr(_errorCode)
+            _errorMessage = GetErrorMessage(_errorCode)
             RaiseEvent ErrorInfo(Me, New ErrorInfoEventArgs(_errorCode, _errorMessage))
         ElseIf Row >= _rowCount OrElse Col >= _columnCount Then
             ' Invalid Row\Col specified.
             ' -601 Invalid Row or Column specified.
             _errorCode = 601
-            _errorMessage = ReturnErrStr(_errorCode)
+            _errorMessage = GetErrorMessage(_errorCode)
             RaiseEvent ErrorInfo(Me, New ErrorInfoEventArgs(_errorCode, _errorMessage))
         Else
             ' Row and Col only locate the merged range; the whole range is unmerged.
@@ -787,11 +787,11 @@ Partial Public Class grdView
         ' Parameter Index must be non negative and not greater than Rows.
         If Index <> -1 AndAlso Index < 0 Then
             _errorCode = 601
-            _errorMessage = ReturnErrStr(_errorCode)
+            _errorMessage = GetErrorMessage(_errorCode)
             RaiseEvent ErrorInfo(Me, New ErrorInfoEventArgs(_errorCode, _errorMessage))
         ElseIf _rowCount <> 0 AndAlso Index > _rowCount Then
             _errorCode = 601
-            _errorMessage = ReturnErrStr(_errorCode)
+            _errorMessage = GetErrorMessage(_errorCode)
             RaiseEvent ErrorInfo(Me, New ErrorInfoEventArgs(_errorCode, _errorMessage))
         Else
             InsertRow(Item, Index, False, False, True)
@@ -806,7 +806,7 @@ Partial Public Class grdView
         #End Region
         If Index < 0 OrElse Index >= _rowCount Then
             _errorCode = 601
-            _errorMessage = ReturnErrStr(_errorCode)
+            _errorMessage = GetErrorMessage(_errorCode)
             RaiseEvent ErrorInfo(Me, New ErrorInfoEventArgs(_errorCode, _errorMessage))
         Else
             RemoveRow(Index, False, True, True)
@@ -822,11 +822,11 @@ Partial Public Class grdView
         ' Parameter Index must be non negative and not greater than Cols.
         If Index <> -1 AndAlso Index < 0 Then
             _errorCode = 601
-            _errorMessage = ReturnErrStr(_errorCode)
+            _errorMessage = GetErrorMessage(_errorCode)
             RaiseEvent ErrorInfo(Me, New ErrorInfoEventArgs(_errorCode, _errorMessage))
         ElseIf _columnCount <> 0 AndAlso Index > _columnCount Then
             _errorCode = 601
-            _errorMessage = ReturnErrStr(_errorCode)
+            _errorMessage = GetErrorMessage(_errorCode)
             RaiseEvent ErrorInfo(Me, New ErrorInfoEventArgs(_errorCode, _errorMessage))
         Else
             InsertColumn(Index, False, True)
@@ -838,7 +838,7 @@ Partial Public Class grdView
     Public Sub RemoveCol(ByVal Index As Integer)
         If Index < 0 OrElse Index >= _columnCount Then
             _errorCode = 601
-            _errorMessage = ReturnErrStr(_errorCode)
+            _errorMessage = GetErrorMessage(_errorCode)
             RaiseEvent ErrorInfo(Me, New ErrorInfoEventArgs(_errorCode, _errorMessage))
         Else
             If Not _currencyManager Is Nothing AndAlso _autoGenerateColumns AndAlso _columns(_columnOrder(Index)).IsSelected Then Exit Sub

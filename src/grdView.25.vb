@@ -111,8 +111,8 @@ Partial Public Class grdView
                 _rows(_rowOrder(aRow)).IsHidden = False : _rows(_rowOrder(aRow)).IsMerged = False
                 _rows(_rowOrder(aRow)).Caption = String.Empty
                 _rows(_rowOrder(aRow)).Description = String.Empty
-                ' One new format per row, shared by all its cells and counted once per cell.
-                vCol = NewCellFormat()
+                ' The default format, shared by all the row's cells and counted once per cell.
+                vCol = GetDefaultFormatIndex()
 
                 ReDim _rows(_rowOrder(aRow)).CellDetails(_columnCount)
                 For aCol = 0 To _columnCount - 1
@@ -130,13 +130,13 @@ Partial Public Class grdView
             ' below StartRow, stretches EndRow and sets the new cells' Offset to the range index
             ' so they join the merge. Inserting below EndRow leaves the range alone.
             If _mergedRanges(vCol).IsAnchored Then
-                If lRow <= _mergedRanges(vCol).Area.StartRow Then
-                    _mergedRanges(vCol).Area.StartRow += Count
-                    _mergedRanges(vCol).Area.EndRow += Count
-                ElseIf lRow > _mergedRanges(vCol).Area.StartRow AndAlso lRow <= _mergedRanges(vCol).Area.EndRow Then
-                    _mergedRanges(vCol).Area.EndRow += Count
+                If lRow <= _mergedRanges(vCol).Range.StartRow Then
+                    _mergedRanges(vCol).Range.StartRow += Count
+                    _mergedRanges(vCol).Range.EndRow += Count
+                ElseIf lRow > _mergedRanges(vCol).Range.StartRow AndAlso lRow <= _mergedRanges(vCol).Range.EndRow Then
+                    _mergedRanges(vCol).Range.EndRow += Count
                     For aRow = lRow To lRow + Count - 1
-                        For aCol = _mergedRanges(vCol).Area.StartColumn To _mergedRanges(vCol).Area.EndColumn
+                        For aCol = _mergedRanges(vCol).Range.StartColumn To _mergedRanges(vCol).Range.EndColumn
                             _rows(_rowOrder(aRow)).CellDetails(_columnOrder(aCol)).Offset = vCol
                         Next
                     Next
@@ -362,8 +362,8 @@ Partial Public Class grdView
                 _columns(_columnOrder(aCol)).Digits = _defaultBorder
                 _columns(_columnOrder(aCol)).WordWrap = _defaultWordWrap
                 _columns(_columnOrder(aCol)).Indent = -1
-                ' One new format per column, shared by its cells.
-                vRow = NewCellFormat()
+                ' The default format, shared by the column's cells.
+                vRow = GetDefaultFormatIndex()
                 For aRow = 0 To _rowCount - 1
                     _rows(aRow).CellDetails(_columnOrder(aCol)).Caption = ""
                     _rows(aRow).CellDetails(_columnOrder(aCol)).Prefix = ""
@@ -383,12 +383,12 @@ Partial Public Class grdView
             ' Same rules as for rows: a column at or left of StartColumn shifts the range, and one
             ' inside stretches it and joins the merge.
             If _mergedRanges(vRow).IsAnchored Then
-                If lCol <= _mergedRanges(vRow).Area.StartColumn Then
-                    _mergedRanges(vRow).Area.StartColumn = _mergedRanges(vRow).Area.StartColumn + Count
-                    _mergedRanges(vRow).Area.EndColumn = _mergedRanges(vRow).Area.EndColumn + Count
-                ElseIf lCol > _mergedRanges(vRow).Area.StartColumn AndAlso lCol <= _mergedRanges(vRow).Area.EndColumn Then
-                    _mergedRanges(vRow).Area.EndColumn += Count
-                    For aRow = _mergedRanges(vRow).Area.StartRow To _mergedRanges(vRow).Area.EndRow
+                If lCol <= _mergedRanges(vRow).Range.StartColumn Then
+                    _mergedRanges(vRow).Range.StartColumn = _mergedRanges(vRow).Range.StartColumn + Count
+                    _mergedRanges(vRow).Range.EndColumn = _mergedRanges(vRow).Range.EndColumn + Count
+                ElseIf lCol > _mergedRanges(vRow).Range.StartColumn AndAlso lCol <= _mergedRanges(vRow).Range.EndColumn Then
+                    _mergedRanges(vRow).Range.EndColumn += Count
+                    For aRow = _mergedRanges(vRow).Range.StartRow To _mergedRanges(vRow).Range.EndRow
                         For aCol = lCol To lCol + Count - 1
                             _rows(_rowOrder(aRow)).CellDetails(_columnOrder(aCol)).Offset = vRow
                         Next
@@ -484,22 +484,22 @@ Partial Public Class grdView
         ' 2) Ajusta las areas combinadas afectadas por las columnas a eliminar.
         For lCol = 0 To UBound(_mergedRanges)
             If _mergedRanges(lCol).IsAnchored Then
-                If StartCol < _mergedRanges(lCol).Area.StartColumn AndAlso StartCol + Count <= _mergedRanges(lCol).Area.StartColumn Then
-                    _mergedRanges(lCol).Area.StartColumn = _mergedRanges(lCol).Area.StartColumn - Count
-                    _mergedRanges(lCol).Area.EndColumn = _mergedRanges(lCol).Area.EndColumn - Count
-                ElseIf StartCol <= _mergedRanges(lCol).Area.StartColumn AndAlso StartCol + Count > _mergedRanges(lCol).Area.StartColumn Then
+                If StartCol < _mergedRanges(lCol).Range.StartColumn AndAlso StartCol + Count <= _mergedRanges(lCol).Range.StartColumn Then
+                    _mergedRanges(lCol).Range.StartColumn = _mergedRanges(lCol).Range.StartColumn - Count
+                    _mergedRanges(lCol).Range.EndColumn = _mergedRanges(lCol).Range.EndColumn - Count
+                ElseIf StartCol <= _mergedRanges(lCol).Range.StartColumn AndAlso StartCol + Count > _mergedRanges(lCol).Range.StartColumn Then
                     ' Every adjustment loop here skips an unanchored range. Its cells get Offset
                     ' -1, the value used for cells outside any merge.
                     _mergedRanges(lCol).IsAnchored = False
-                    For aRow = _mergedRanges(lCol).Area.StartRow To _mergedRanges(lCol).Area.EndRow
-                        For aCol = _mergedRanges(lCol).Area.StartColumn To _mergedRanges(lCol).Area.EndColumn
+                    For aRow = _mergedRanges(lCol).Range.StartRow To _mergedRanges(lCol).Range.EndRow
+                        For aCol = _mergedRanges(lCol).Range.StartColumn To _mergedRanges(lCol).Range.EndColumn
                             _rows(_rowOrder(aRow)).CellDetails(_columnOrder(aCol)).Offset = -1
                         Next
                     Next
-                ElseIf StartCol > _mergedRanges(lCol).Area.StartColumn AndAlso StartCol + Count <= _mergedRanges(lCol).Area.EndColumn Then
-                    _mergedRanges(lCol).Area.EndColumn -= Count
-                ElseIf StartCol <= _mergedRanges(lCol).Area.EndColumn AndAlso StartCol + Count > _mergedRanges(lCol).Area.EndColumn Then
-                    _mergedRanges(lCol).Area.EndColumn = StartCol - 1
+                ElseIf StartCol > _mergedRanges(lCol).Range.StartColumn AndAlso StartCol + Count <= _mergedRanges(lCol).Range.EndColumn Then
+                    _mergedRanges(lCol).Range.EndColumn -= Count
+                ElseIf StartCol <= _mergedRanges(lCol).Range.EndColumn AndAlso StartCol + Count > _mergedRanges(lCol).Range.EndColumn Then
+                    _mergedRanges(lCol).Range.EndColumn = StartCol - 1
                 End If
             End If
         Next
@@ -534,8 +534,8 @@ Partial Public Class grdView
                         _cursorState.MinSize.Height = _cursorState.MinWidth
                     Else
                         If lCol <> _emptyIndex Then
-                            _cursorState.MinSize.Width = _mergedRanges(_rows(_rowOrder(lCol)).CellDetails(_columnOrder(_cursorState.MinWidth)).Offset).Area.StartRow
-                            _cursorState.MinSize.Height = _mergedRanges(_rows(_rowOrder(lCol)).CellDetails(_columnOrder(_cursorState.MinWidth)).Offset).Area.StartColumn
+                            _cursorState.MinSize.Width = _mergedRanges(_rows(_rowOrder(lCol)).CellDetails(_columnOrder(_cursorState.MinWidth)).Offset).Range.StartRow
+                            _cursorState.MinSize.Height = _mergedRanges(_rows(_rowOrder(lCol)).CellDetails(_columnOrder(_cursorState.MinWidth)).Offset).Range.StartColumn
                         End If
                     End If
                 End If
@@ -570,8 +570,8 @@ Partial Public Class grdView
                         _cursorState.MaxSize.Height = _cursorState.MinHeight
                     Else
                         If lCol <> _emptyIndex Then
-                            _cursorState.MaxSize.Width = _mergedRanges(_rows(_rowOrder(lCol)).CellDetails(_columnOrder(_cursorState.MinHeight)).Offset).Area.StartRow
-                            _cursorState.MaxSize.Height = _mergedRanges(_rows(_rowOrder(lCol)).CellDetails(_columnOrder(_cursorState.MinHeight)).Offset).Area.StartColumn
+                            _cursorState.MaxSize.Width = _mergedRanges(_rows(_rowOrder(lCol)).CellDetails(_columnOrder(_cursorState.MinHeight)).Offset).Range.StartRow
+                            _cursorState.MaxSize.Height = _mergedRanges(_rows(_rowOrder(lCol)).CellDetails(_columnOrder(_cursorState.MinHeight)).Offset).Range.StartColumn
                             ' Keeps MaxSize from naming the same merged anchor as MinSize.
                             If _cursorState.MinSize.Width = _cursorState.MaxSize.Width AndAlso _
                                _cursorState.MinSize.Height = _cursorState.MaxSize.Height Then

@@ -74,7 +74,7 @@ Partial Public Class grdView
         ' From here on, each Grid setting is written only when it differs from the value it is
         ' compared with. A reader must treat a missing element as that default, and adding a
         ' setting means adding both the comparison here and a default in the reader.
-        If _firstRow <> fixedRowCount2 Then
+        If _firstRow <> _defaultFixedRows Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "FixedRows", "")
             ' _firstRow is the boundary used later for header rows. Rows below it are treated as
             ' headers in the Rows and Cells sections, and _firstColumn plays the same role for
@@ -83,19 +83,19 @@ Partial Public Class grdView
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If _firstColumn <> fixedColumnCount2 Then
+        If _firstColumn <> _defaultFixedCols Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "FixedCols", "")
             xmlChildNode.InnerText = _firstColumn
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If _fixedRowCount <> topOffset Then
+        If _fixedRowCount <> _defaultFrozenRows Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "FrozenRows", "")
             xmlChildNode.InnerText = _fixedRowCount
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If _fixedColumnCount <> leftOffset Then
+        If _fixedColumnCount <> _defaultFrozenCols Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "FrozenCols", "")
             xmlChildNode.InnerText = _fixedColumnCount
             xmlNode.AppendChild(xmlChildNode)
@@ -104,13 +104,13 @@ Partial Public Class grdView
         ' Flags written with a fixed "True" or "False" appear only in their non-default state, so
         ' the text always names that state. A reader can take the presence of the element alone as
         ' the non-default value.
-        If _hasLockedCells <> allowResize Then
+        If _hasLockedCells <> _defaultEditable Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "Editable", "")
             xmlChildNode.InnerText = "False"
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If ResizeBehavior <> resizeMode Then
+        If ResizeBehavior <> _defaultResizeMode Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "AllowUserResizing", "")
             ' There is no Case Else. A value not listed leaves the element with empty text, but it
             ' is still appended.
@@ -129,19 +129,19 @@ Partial Public Class grdView
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If _extendToLastRow <> allowSelection Then
+        If _extendToLastRow <> _defaultAllowBigSelection Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "AllowBigSelection", "")
             xmlChildNode.InnerText = "False"
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If _multiSelect <> allowRowSelect Then
+        If _multiSelect <> _defaultAllowSelection Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "AllowSelection", "")
             xmlChildNode.InnerText = "False"
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If _selectionMode <> selectionMode2 Then
+        If _selectionMode <> _defaultSelectionMode Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "SelectionMode", "")
             Select Case _selectionMode
                 Case SelectionMode.Free
@@ -156,13 +156,13 @@ Partial Public Class grdView
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If UseBackColorAlternate <> hideSelection Then
+        If _alternateRows <> _defaultUseAlternate Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "UseBackColorAlternate", "")
             xmlChildNode.InnerText = "True"
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If _cellBackColor <> backColor Then
+        If _cellBackColor <> _defaultBackColor Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "BackColor", "")
             ' Colours are written as "#" plus the OLE value in hex, which is ordered
             ' blue-green-red, not HTML red-green-blue. Hex also drops leading zeros. So Color.Red
@@ -173,63 +173,63 @@ Partial Public Class grdView
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If fillColorCopy <> fillColor2 Then
+        If _cellBackColorAlt <> _defaultFillColor Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "BackColorAlternate", "")
-            xmlChildNode.InnerText = "#" & Hex(System.Drawing.ColorTranslator.ToOle(fillColorCopy))
+            xmlChildNode.InnerText = "#" & Hex(System.Drawing.ColorTranslator.ToOle(_cellBackColorAlt))
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If workspaceColorCopy <> workspaceColor Then
+        If _workspaceColor <> _defaultWorkspaceColor Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "BackColorBkg", "")
-            xmlChildNode.InnerText = "#" & Hex(System.Drawing.ColorTranslator.ToOle(workspaceColorCopy))
+            xmlChildNode.InnerText = "#" & Hex(System.Drawing.ColorTranslator.ToOle(_workspaceColor))
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If altForeColorCopy <> altForeColor Then
+        If _frozenBackColor <> _defaultFrozenBackColor Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "BackColorFrozen", "")
-            xmlChildNode.InnerText = "#" & Hex(System.Drawing.ColorTranslator.ToOle(altForeColorCopy))
+            xmlChildNode.InnerText = "#" & Hex(System.Drawing.ColorTranslator.ToOle(_frozenBackColor))
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If selectionBackColorCopy <> selectionBackColor Then
+        If _selectionBackColor <> _defaultSelectionBackColor Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "BackColorSel", "")
-            xmlChildNode.InnerText = "#" & Hex(System.Drawing.ColorTranslator.ToOle(selectionBackColorCopy))
+            xmlChildNode.InnerText = "#" & Hex(System.Drawing.ColorTranslator.ToOle(_selectionBackColor))
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If _cellForeColor <> textColor Then
+        If _cellForeColor <> _defaultForeColor Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "ForeColor", "")
             xmlChildNode.InnerText = "#" & Hex(System.Drawing.ColorTranslator.ToOle(_cellForeColor))
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If altBackColorCopy <> altBackColor Then
+        If _fixedForeColor <> _defaultFixedForeColor Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "ForeColorFixed", "")
-            xmlChildNode.InnerText = "#" & Hex(System.Drawing.ColorTranslator.ToOle(altBackColorCopy))
+            xmlChildNode.InnerText = "#" & Hex(System.Drawing.ColorTranslator.ToOle(_fixedForeColor))
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If headerBackColorCopy <> headerBackColor Then
+        If _frozenForeColor <> _defaultFrozenForeColor Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "ForeColorFrozen", "")
-            xmlChildNode.InnerText = "#" & Hex(System.Drawing.ColorTranslator.ToOle(headerBackColorCopy))
+            xmlChildNode.InnerText = "#" & Hex(System.Drawing.ColorTranslator.ToOle(_frozenForeColor))
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If selectionForeColorCopy <> selectionForeColor Then
+        If _selectionForeColor <> _defaultSelectionForeColor Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "ForeColorSel", "")
-            xmlChildNode.InnerText = "#" & Hex(System.Drawing.ColorTranslator.ToOle(selectionForeColorCopy))
+            xmlChildNode.InnerText = "#" & Hex(System.Drawing.ColorTranslator.ToOle(_selectionForeColor))
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If gridLineColorCopy <> gridLineColor Then
+        If _gridLineColor <> _defaultGridLineColor Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "GridColor", "")
-            xmlChildNode.InnerText = "#" & Hex(System.Drawing.ColorTranslator.ToOle(gridLineColorCopy))
+            xmlChildNode.InnerText = "#" & Hex(System.Drawing.ColorTranslator.ToOle(_gridLineColor))
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If GridLinesMode <> gridLines Then
+        If _gridLines <> _defaultGridLines Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "GridLines", "")
-            Select Case GridLinesMode
+            Select Case _gridLines
                 Case GridLines.None
                     xmlChildNode.InnerText = "None"
                 Case GridLines.Horizontal
@@ -242,7 +242,7 @@ Partial Public Class grdView
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If _scrollBars <> scrollBarMode Then
+        If _scrollBars <> _defaultScrollBars Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "ScrollBars", "")
             Select Case _scrollBars
                 Case ScrollBars.None
@@ -257,25 +257,25 @@ Partial Public Class grdView
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If _growthStep <> defaultColumnWidth2 Then
+        If _growthStep <> _defaultGrowthStep Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "CacheIncrement", "")
             xmlChildNode.InnerText = _growthStep
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If _defaultRowHeight <> defaultRowHeight2 Then
+        If _defaultRowHeight <> _initialRowHeight Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "DefaultRowHeight", "")
             xmlChildNode.InnerText = _defaultRowHeight
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If _defaultColumnWidth <> defaultHeaderWidth Then
+        If _defaultColumnWidth <> _initialColumnWidth Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "DefaultColWidth", "")
             xmlChildNode.InnerText = _defaultColumnWidth
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If _borderStyle <> borderStyle2 Then
+        If _borderStyle <> _defaultBorderStyle Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "BorderStyle", "")
             Select Case _borderStyle
                 Case GridBorderStyle.None
@@ -288,7 +288,7 @@ Partial Public Class grdView
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If _focusRectMode <> focusRectMode2 Then
+        If _focusRectMode <> _defaultFocusRectMode Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "FocusRect", "")
             Select Case _focusRectMode
                 Case FocusRectMode.None
@@ -301,7 +301,7 @@ Partial Public Class grdView
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If _highlightMode <> highlightMode2 Then
+        If _highlightMode <> _defaultHighlightMode Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "HighLight", "")
             Select Case _highlightMode
                 Case HighLightMode.Never
@@ -312,9 +312,9 @@ Partial Public Class grdView
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If ScrollBarStyleMode <> scrollBarStyle Then
+        If _scrollBarStyle <> _defaultScrollBarStyle Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "ScrollBarStyle", "")
-            Select Case ScrollBarStyleMode
+            Select Case _scrollBarStyle
                 Case ScrollBarStyle.Classic
                     xmlChildNode.InnerText = "Classic"
                 Case ScrollBarStyle.Flat
@@ -325,25 +325,25 @@ Partial Public Class grdView
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If SheetBorder <> sortingEnabled Then
+        If _sheetBorder <> _defaultSheetBorder Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "SheetBorder", "")
             xmlChildNode.InnerText = "True"
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If shadowColorAltCopy <> shadowColor Then
+        If _sheetBorderColor <> _defaultSheetBorderColor Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "SheetBorderColor", "")
-            xmlChildNode.InnerText = "#" & Hex(System.Drawing.ColorTranslator.ToOle(shadowColorAltCopy))
+            xmlChildNode.InnerText = "#" & Hex(System.Drawing.ColorTranslator.ToOle(_sheetBorderColor))
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If PicturesOver <> showTooltips Then
+        If _picturesOver <> _defaultPicturesOver Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "PicturesOver", "")
             xmlChildNode.InnerText = "True"
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If _comboButtonMode <> showComboButton Then
+        If _comboButtonMode <> _defaultComboButtonMode Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "ShowComboButton", "")
             Select Case _comboButtonMode
                 Case ShowComboButton.Focus
@@ -356,7 +356,7 @@ Partial Public Class grdView
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If _enterKeyBehavior <> enterKeyBehavior2 Then
+        If _enterKeyBehavior <> _defaultEnterKeyBehavior Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "EnterKeyBehavior", "")
             Select Case _enterKeyBehavior
                 Case EnterKeyBehavior.NextCol
@@ -369,7 +369,7 @@ Partial Public Class grdView
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If _tabKeyBehavior <> tabKeyBehavior2 Then
+        If _tabKeyBehavior <> _defaultTabKeyBehavior Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "TabKeyBehavior", "")
             Select Case _tabKeyBehavior
                 Case TabKeyBehavior.NextCol
@@ -380,25 +380,25 @@ Partial Public Class grdView
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If ExtendLastCol <> wrapCells Then
+        If _extendLastCol <> _defaultExtendLastCol Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "ExtendLastCol", "")
             xmlChildNode.InnerText = "True"
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If Ellipsis <> allowMultiLine Then
+        If _ellipsis <> _defaultEllipsis Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "Ellipsis", "")
             xmlChildNode.InnerText = "True"
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If WrapText <> dirtyFlag Then
+        If _wrapText <> _defaultWrapText Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "WrapText", "")
             xmlChildNode.InnerText = "True"
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If _defaultDateFormat <> dateFormat Then
+        If _defaultDateFormat <> _initialDateFormat Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "DateFormat", "")
             Select Case _defaultDateFormat
                 Case DateFormat.MDY
@@ -411,9 +411,9 @@ Partial Public Class grdView
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If HeaderAutoTextMode <> headerAutoText Then
+        If _headerAutoText <> _defaultHeaderAutoText Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "ShowHeaderAutoText", "")
-            Select Case HeaderAutoTextMode
+            Select Case _headerAutoText
                 Case HeaderAutoText.None
                     xmlChildNode.InnerText = "None"
                 Case HeaderAutoText.RowHeader
@@ -426,51 +426,51 @@ Partial Public Class grdView
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If HighlightHeaders <> autoSizeColumns Then
+        If _highlightHeaders <> _defaultHighlightHeaders Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "HighlightHeaders", "")
             xmlChildNode.InnerText = "False"
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If ShowRowHeaders <> showGridTooltips Then
+        If ShowRowHeaders <> _defaultShowRowHeaders Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "ShowRowErrors", "")
             xmlChildNode.InnerText = "False"
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If ShowErrorIndicators <> hoverEnabled Then
+        If ShowErrorIndicators <> _defaultShowErrors Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "ShowCellErrors", "")
             xmlChildNode.InnerText = "False"
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If ShowToolTips <> keyboardNavigation Then
+        If ShowToolTips <> _defaultShowToolTips Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "ShowCellToolTips", "")
             xmlChildNode.InnerText = "False"
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If ShowCommentIndicators <> editOnEnter Then
+        If ShowCommentIndicators <> _defaultShowComments Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "ShowCommentIndicator", "")
             xmlChildNode.InnerText = "False"
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If IsNotifyingResize <> tabWrap Then
+        If IsNotifyingResize <> _defaultShowResizeTips Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "ShowResizeTips", "")
             xmlChildNode.InnerText = "False"
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If _autoSortEnabled <> printEnabled Then
+        If _autoSortEnabled <> _defaultAutoSort Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "AllowUserSort", "")
             xmlChildNode.InnerText = "True"
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If ReorderMode2 <> reorderMode Then
+        If _reorderMode <> _defaultReorderMode Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "AllowUserReorder", "")
-            Select Case ReorderMode2
+            Select Case _reorderMode
                 Case ReorderMode.None
                     xmlChildNode.InnerText = "None"
                 Case ReorderMode.Rows
@@ -483,37 +483,37 @@ Partial Public Class grdView
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If ButtonLocked <> printRowHeaders Then
+        If _buttonLocked <> _defaultButtonLocked Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "ButtonLocked", "")
             xmlChildNode.InnerText = "True"
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If _autoGenerateColumns <> columnHeadersVisible Then
+        If _autoGenerateColumns <> _defaultAutoGenerateColumns Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "AutoGenerateColumns", "")
             xmlChildNode.InnerText = "False"
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If _allowAddRowsDefault <> hideFocusRect Then
+        If _allowAddRowsDefault <> _defaultAllowAddRows Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "AllowUserToAddRows", "")
             xmlChildNode.InnerText = "True"
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If _allowDeleteRowsDefault <> hideEditorBorder Then
+        If _allowDeleteRowsDefault <> _defaultAllowDeleteRows Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "AllowUserToDeleteRows", "")
             xmlChildNode.InnerText = "True"
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If _autoClipboardEnabled <> editOnKeyPress Then
+        If _autoClipboardEnabled <> _defaultAutoClipboard Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "AutoClipboard", "")
             xmlChildNode.InnerText = "False"
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If _showSortIndicatorValue <> cellMergeEnabled Then
+        If _showSortIndicatorValue <> _defaultShowSortIndicator Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "ShowSortIndicator", "")
             xmlChildNode.InnerText = "False"
             xmlNode.AppendChild(xmlChildNode)
@@ -568,13 +568,13 @@ Partial Public Class grdView
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If UseLargeIndicators <> sortEnabled Then
+        If UseLargeIndicators <> _defaultLargeIndicators Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "ShowRowHeaderImage", "")
             xmlChildNode.InnerText = "False"
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If _themeStyleValue <> themeStyle Then
+        If _themeStyleValue <> _defaultThemeStyle Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "ThemeStyle", "")
             Select Case _themeStyleValue
                 Case ThemeStyle.Flat
@@ -589,7 +589,7 @@ Partial Public Class grdView
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If _themeColor <> themeColor2 Then
+        If _themeColor <> _defaultThemeColor Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "ThemeColor", "")
             Select Case _themeColor
                 Case ThemeColor.Blue
@@ -606,31 +606,31 @@ Partial Public Class grdView
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If _fillColor <> zebraBackColor Then
+        If _fillColor <> _defaultThemeColorFrom Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "ThemeCustomColorFrom", "")
             xmlChildNode.InnerText = "#" & Hex(System.Drawing.ColorTranslator.ToOle(_fillColor))
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If _borderColor <> zebraBorderColor Then
+        If _borderColor <> _defaultThemeColorTo Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "ThemeCustomColorTo", "")
             xmlChildNode.InnerText = "#" & Hex(System.Drawing.ColorTranslator.ToOle(_borderColor))
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If _ownerDrawEnabled <> suspendDrawing Then
+        If _ownerDrawEnabled <> _defaultOwnerDraw Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "OwnerDraw", "")
             xmlChildNode.InnerText = "True"
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If _showContextMenuValue <> rowHeadersVisible Then
+        If _showContextMenuValue <> _defaultShowContextMenu Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "ShowContextMenu", "")
             xmlChildNode.InnerText = "False"
             xmlNode.AppendChild(xmlChildNode)
         End If
 
-        If _applySelectionToImageValue <> autoResizeColumns Then
+        If _applySelectionToImageValue <> _defaultApplySelectionToImage Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "ApplySelectionToImage", "")
             xmlChildNode.InnerText = "True"
             xmlNode.AppendChild(xmlChildNode)
@@ -1423,7 +1423,7 @@ Partial Public Class grdView
                                 xmlBorder.SetAttribute("Left", "Dot")
                         End Select
                     End If
-                    If CellStyles(I).TopColor <> cornerColor Then
+                    If CellStyles(I).TopColor <> _defaultCornerColor Then
                         xmlBorder.SetAttribute("LeftColor", "#" & Hex(System.Drawing.ColorTranslator.ToOle(CellStyles(I).TopColor)))
                     End If
                     If CellStyles(I).BottomStyle <> LineStyle.None Then
@@ -1436,7 +1436,7 @@ Partial Public Class grdView
                                 xmlBorder.SetAttribute("Top", "Dot")
                         End Select
                     End If
-                    If CellStyles(I).BottomColor <> cornerColor Then
+                    If CellStyles(I).BottomColor <> _defaultCornerColor Then
                         xmlBorder.SetAttribute("TopColor", "#" & Hex(System.Drawing.ColorTranslator.ToOle(CellStyles(I).BottomColor)))
                     End If
                     If CellStyles(I).LeftStyle <> LineStyle.None Then
@@ -1449,7 +1449,7 @@ Partial Public Class grdView
                                 xmlBorder.SetAttribute("Right", "Dot")
                         End Select
                     End If
-                    If CellStyles(I).LeftColor <> cornerColor Then
+                    If CellStyles(I).LeftColor <> _defaultCornerColor Then
                         xmlBorder.SetAttribute("RightColor", "#" & Hex(System.Drawing.ColorTranslator.ToOle(CellStyles(I).LeftColor)))
                     End If
                     If CellStyles(I).RightStyle <> LineStyle.None Then
@@ -1462,7 +1462,7 @@ Partial Public Class grdView
                                 xmlBorder.SetAttribute("Bottom", "Dot")
                         End Select
                     End If
-                    If CellStyles(I).RightColor <> cornerColor Then
+                    If CellStyles(I).RightColor <> _defaultCornerColor Then
                         xmlBorder.SetAttribute("BottomColor", "#" & Hex(System.Drawing.ColorTranslator.ToOle(CellStyles(I).RightColor)))
                     End If
                     If CellStyles(I).InnerHorizontalStyle <> LineStyle.None Then
@@ -1475,7 +1475,7 @@ Partial Public Class grdView
                                 xmlBorder.SetAttribute("DiagonalUp", "Dot")
                         End Select
                     End If
-                    If CellStyles(I).HorizontalColor <> cornerColor Then
+                    If CellStyles(I).HorizontalColor <> _defaultCornerColor Then
                         xmlBorder.SetAttribute("DiagonalUpColor", "#" & Hex(System.Drawing.ColorTranslator.ToOle(CellStyles(I).HorizontalColor)))
                     End If
                     If CellStyles(I).InnerVerticalStyle <> LineStyle.None Then
@@ -1488,7 +1488,7 @@ Partial Public Class grdView
                                 xmlBorder.SetAttribute("DiagonalDown", "Dot")
                         End Select
                     End If
-                    If CellStyles(I).VerticalColor <> cornerColor Then
+                    If CellStyles(I).VerticalColor <> _defaultCornerColor Then
                         xmlBorder.SetAttribute("DiagonalDownColor", "#" & Hex(System.Drawing.ColorTranslator.ToOle(CellStyles(I).VerticalColor)))
                     End If
                     xmlBorder.SetAttribute("RefCount", CellStyles(I).Weight)

@@ -30,7 +30,7 @@ Partial Public Class grdView
         _autoRedraw = False
         IsVirtualMode = False
         _dataSource = Nothing
-        dataMemberCopy = ""
+        _dataMember = ""
         _currencyManager = Nothing
         _editActive = False
         ' Read the XML document.
@@ -45,22 +45,22 @@ Partial Public Class grdView
         If tmp0.HasAttribute("Strikethrough") Then xtFontStyle = xtFontStyle Or FontStyle.Strikeout
         _cellFont = New Font(tmp0.GetAttribute("Name"), CType(tmp0.GetAttribute("Size"), Single), xtFontStyle)
         tmp0 = tmp.SelectSingleNode("RowCount")
-        If tmp0 Is Nothing Then _rowCount = defaultRowCount Else _rowCount = CInt(tmp0.InnerText)
+        If tmp0 Is Nothing Then _rowCount = _defaultRows Else _rowCount = CInt(tmp0.InnerText)
         tmp0 = tmp.SelectSingleNode("ColCount")
-        If tmp0 Is Nothing Then _columnCount = defaultColumnCount Else _columnCount = CInt(tmp0.InnerText)
+        If tmp0 Is Nothing Then _columnCount = _defaultCols Else _columnCount = CInt(tmp0.InnerText)
         tmp0 = tmp.SelectSingleNode("FixedRows")
-        If tmp0 Is Nothing Then _firstRow = fixedRowCount2 Else _firstRow = CInt(tmp0.InnerText)
+        If tmp0 Is Nothing Then _firstRow = _defaultFixedRows Else _firstRow = CInt(tmp0.InnerText)
         tmp0 = tmp.SelectSingleNode("FixedCols")
-        If tmp0 Is Nothing Then _firstColumn = fixedColumnCount2 Else _firstColumn = CInt(tmp0.InnerText)
+        If tmp0 Is Nothing Then _firstColumn = _defaultFixedCols Else _firstColumn = CInt(tmp0.InnerText)
         tmp0 = tmp.SelectSingleNode("FrozenRows")
-        If tmp0 Is Nothing Then _fixedRowCount = topOffset Else _fixedRowCount = CInt(tmp0.InnerText)
+        If tmp0 Is Nothing Then _fixedRowCount = _defaultFrozenRows Else _fixedRowCount = CInt(tmp0.InnerText)
         tmp0 = tmp.SelectSingleNode("FrozenCols")
-        If tmp0 Is Nothing Then _fixedColumnCount = leftOffset Else _fixedColumnCount = CInt(tmp0.InnerText)
+        If tmp0 Is Nothing Then _fixedColumnCount = _defaultFrozenCols Else _fixedColumnCount = CInt(tmp0.InnerText)
         tmp0 = tmp.SelectSingleNode("Editable")
-        If tmp0 Is Nothing Then _hasLockedCells = allowResize Else _hasLockedCells = CBool(tmp0.InnerText)
+        If tmp0 Is Nothing Then _hasLockedCells = _defaultEditable Else _hasLockedCells = CBool(tmp0.InnerText)
         tmp0 = tmp.SelectSingleNode("AllowUserResizing")
         If tmp0 Is Nothing Then
-            ResizeBehavior = resizeMode
+            ResizeBehavior = _defaultResizeMode
         Else
             Select Case tmp0.InnerText
                 Case "None" : ResizeBehavior = RenteTia.ResizeMode.None
@@ -71,12 +71,12 @@ Partial Public Class grdView
             End Select
         End If
         tmp0 = tmp.SelectSingleNode("AllowBigSelection")
-        If tmp0 Is Nothing Then _extendToLastRow = allowSelection Else _extendToLastRow = CBool(tmp0.InnerText)
+        If tmp0 Is Nothing Then _extendToLastRow = _defaultAllowBigSelection Else _extendToLastRow = CBool(tmp0.InnerText)
         tmp0 = tmp.SelectSingleNode("AllowSelection")
-        If tmp0 Is Nothing Then _multiSelect = allowRowSelect Else _multiSelect = CBool(tmp0.InnerText)
+        If tmp0 Is Nothing Then _multiSelect = _defaultAllowSelection Else _multiSelect = CBool(tmp0.InnerText)
         tmp0 = tmp.SelectSingleNode("SelectionMode")
         If tmp0 Is Nothing Then
-            _selectionMode = selectionMode2
+            _selectionMode = _defaultSelectionMode
         Else
             Select Case tmp0.InnerText
                 Case "Free" : _selectionMode = RenteTia.SelectionMode.Free
@@ -86,41 +86,41 @@ Partial Public Class grdView
             End Select
         End If
         tmp0 = tmp.SelectSingleNode("UseBackColorAlternate")
-        If tmp0 Is Nothing Then UseBackColorAlternate = hideSelection Else UseBackColorAlternate = CBool(tmp0.InnerText)
+        If tmp0 Is Nothing Then _alternateRows = _defaultUseAlternate Else _alternateRows = CBool(tmp0.InnerText)
         tmp0 = tmp.SelectSingleNode("BackColor")
-        If tmp0 Is Nothing Then _cellBackColor = backColor Else _cellBackColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
+        If tmp0 Is Nothing Then _cellBackColor = _defaultBackColor Else _cellBackColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
         tmp0 = tmp.SelectSingleNode("BackColorAlternate")
-        If tmp0 Is Nothing Then fillColorCopy = fillColor2 Else fillColorCopy = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
+        If tmp0 Is Nothing Then _cellBackColorAlt = _defaultFillColor Else _cellBackColorAlt = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
         tmp0 = tmp.SelectSingleNode("BackColorBkg")
-        If tmp0 Is Nothing Then workspaceColorCopy = workspaceColor Else workspaceColorCopy = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
+        If tmp0 Is Nothing Then _workspaceColor = _defaultWorkspaceColor Else _workspaceColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
         tmp0 = tmp.SelectSingleNode("BackColorFrozen")
-        If tmp0 Is Nothing Then altForeColorCopy = altForeColor Else altForeColorCopy = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
+        If tmp0 Is Nothing Then _frozenBackColor = _defaultFrozenBackColor Else _frozenBackColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
         tmp0 = tmp.SelectSingleNode("BackColorSel")
-        If tmp0 Is Nothing Then selectionBackColorCopy = selectionBackColor Else selectionBackColorCopy = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
+        If tmp0 Is Nothing Then _selectionBackColor = _defaultSelectionBackColor Else _selectionBackColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
         tmp0 = tmp.SelectSingleNode("ForeColor")
-        If tmp0 Is Nothing Then _cellForeColor = textColor Else _cellForeColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
+        If tmp0 Is Nothing Then _cellForeColor = _defaultForeColor Else _cellForeColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
         tmp0 = tmp.SelectSingleNode("ForeColorFixed")
-        If tmp0 Is Nothing Then altBackColorCopy = altBackColor Else altBackColorCopy = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
+        If tmp0 Is Nothing Then _fixedForeColor = _defaultFixedForeColor Else _fixedForeColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
         tmp0 = tmp.SelectSingleNode("ForeColorFrozen")
-        If tmp0 Is Nothing Then headerBackColorCopy = headerBackColor Else headerBackColorCopy = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
+        If tmp0 Is Nothing Then _frozenForeColor = _defaultFrozenForeColor Else _frozenForeColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
         tmp0 = tmp.SelectSingleNode("ForeColorSel")
-        If tmp0 Is Nothing Then selectionForeColorCopy = selectionForeColor Else selectionForeColorCopy = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
+        If tmp0 Is Nothing Then _selectionForeColor = _defaultSelectionForeColor Else _selectionForeColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
         tmp0 = tmp.SelectSingleNode("GridColor")
-        If tmp0 Is Nothing Then gridLineColorCopy = gridLineColor Else gridLineColorCopy = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
+        If tmp0 Is Nothing Then _gridLineColor = _defaultGridLineColor Else _gridLineColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
         tmp0 = tmp.SelectSingleNode("GridLines")
         If tmp0 Is Nothing Then
-            GridLinesMode = gridLines
+            _gridLines = _defaultGridLines
         Else
             Select Case tmp0.InnerText
-                Case "None" : GridLinesMode = RenteTia.GridLines.None
-                Case "Horizontal" : GridLinesMode = RenteTia.GridLines.Horizontal
-                Case "Vertical" : GridLinesMode = RenteTia.GridLines.Vertical
-                Case "Both" : GridLinesMode = RenteTia.GridLines.Both
+                Case "None" : _gridLines = RenteTia.GridLines.None
+                Case "Horizontal" : _gridLines = RenteTia.GridLines.Horizontal
+                Case "Vertical" : _gridLines = RenteTia.GridLines.Vertical
+                Case "Both" : _gridLines = RenteTia.GridLines.Both
             End Select
         End If
         tmp0 = tmp.SelectSingleNode("ScrollBars")
         If tmp0 Is Nothing Then
-            _scrollBars = scrollBarMode
+            _scrollBars = _defaultScrollBars
         Else
             Select Case tmp0.InnerText
                 Case "None" : _scrollBars = RenteTia.ScrollBars.None
@@ -130,14 +130,14 @@ Partial Public Class grdView
             End Select
         End If
         tmp0 = tmp.SelectSingleNode("CacheIncrement")
-        If tmp0 Is Nothing Then _growthStep = defaultColumnWidth2 Else _growthStep = CInt(tmp0.InnerText)
+        If tmp0 Is Nothing Then _growthStep = _defaultGrowthStep Else _growthStep = CInt(tmp0.InnerText)
         tmp0 = tmp.SelectSingleNode("DefaultRowHeight")
-        If tmp0 Is Nothing Then _defaultRowHeight = defaultRowHeight2 Else _defaultRowHeight = CInt(tmp0.InnerText)
+        If tmp0 Is Nothing Then _defaultRowHeight = _initialRowHeight Else _defaultRowHeight = CInt(tmp0.InnerText)
         tmp0 = tmp.SelectSingleNode("DefaultColWidth")
-        If tmp0 Is Nothing Then _defaultColumnWidth = defaultHeaderWidth Else _defaultColumnWidth = CInt(tmp0.InnerText)
+        If tmp0 Is Nothing Then _defaultColumnWidth = _initialColumnWidth Else _defaultColumnWidth = CInt(tmp0.InnerText)
         tmp0 = tmp.SelectSingleNode("BorderStyle")
         If tmp0 Is Nothing Then
-            _borderStyle = borderStyle2
+            _borderStyle = _defaultBorderStyle
         Else
             Select Case tmp0.InnerText
                 Case "None" : _borderStyle = GridBorderStyle.None
@@ -147,7 +147,7 @@ Partial Public Class grdView
         End If
         tmp0 = tmp.SelectSingleNode("FocusRect")
         If tmp0 Is Nothing Then
-            _focusRectMode = focusRectMode2
+            _focusRectMode = _defaultFocusRectMode
         Else
             Select Case tmp0.InnerText
                 Case "None" : _focusRectMode = FocusRectMode.None
@@ -157,7 +157,7 @@ Partial Public Class grdView
         End If
         tmp0 = tmp.SelectSingleNode("HighLight")
         If tmp0 Is Nothing Then
-            _highlightMode = highlightMode2
+            _highlightMode = _defaultHighlightMode
         Else
             Select Case tmp0.InnerText
                 Case "Never" : _highlightMode = HighLightMode.Never
@@ -166,23 +166,23 @@ Partial Public Class grdView
         End If
         tmp0 = tmp.SelectSingleNode("ScrollBarStyle")
         If tmp0 Is Nothing Then
-            ScrollBarStyleMode = scrollBarStyle
+            _scrollBarStyle = _defaultScrollBarStyle
         Else
             Select Case tmp0.InnerText
-                Case "Classic" : ScrollBarStyleMode = RenteTia.ScrollBarStyle.Classic
-                Case "Flat" : ScrollBarStyleMode = RenteTia.ScrollBarStyle.Flat
-                Case "Themed" : ScrollBarStyleMode = RenteTia.ScrollBarStyle.Themed
+                Case "Classic" : _scrollBarStyle = RenteTia.ScrollBarStyle.Classic
+                Case "Flat" : _scrollBarStyle = RenteTia.ScrollBarStyle.Flat
+                Case "Themed" : _scrollBarStyle = RenteTia.ScrollBarStyle.Themed
             End Select
         End If
         tmp0 = tmp.SelectSingleNode("SheetBorder")
-        If tmp0 Is Nothing Then SheetBorder = sortingEnabled Else SheetBorder = CBool(tmp0.InnerText)
+        If tmp0 Is Nothing Then _sheetBorder = _defaultSheetBorder Else _sheetBorder = CBool(tmp0.InnerText)
         tmp0 = tmp.SelectSingleNode("SheetBorderColor")
-        If tmp0 Is Nothing Then shadowColorAltCopy = shadowColor Else shadowColorAltCopy = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
+        If tmp0 Is Nothing Then _sheetBorderColor = _defaultSheetBorderColor Else _sheetBorderColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
         tmp0 = tmp.SelectSingleNode("PicturesOver")
-        If tmp0 Is Nothing Then PicturesOver = showTooltips Else PicturesOver = CBool(tmp0.InnerText)
+        If tmp0 Is Nothing Then _picturesOver = _defaultPicturesOver Else _picturesOver = CBool(tmp0.InnerText)
         tmp0 = tmp.SelectSingleNode("ShowComboButton")
         If tmp0 Is Nothing Then
-            _comboButtonMode = showComboButton
+            _comboButtonMode = _defaultComboButtonMode
         Else
             Select Case tmp0.InnerText
                 Case "Focus" : _comboButtonMode = RenteTia.ShowComboButton.Focus
@@ -192,7 +192,7 @@ Partial Public Class grdView
         End If
         tmp0 = tmp.SelectSingleNode("EnterKeyBehavior")
         If tmp0 Is Nothing Then
-            _enterKeyBehavior = enterKeyBehavior2
+            _enterKeyBehavior = _defaultEnterKeyBehavior
         Else
             Select Case tmp0.InnerText
                 Case "NextCol" : _enterKeyBehavior = RenteTia.EnterKeyBehavior.NextCol
@@ -202,7 +202,7 @@ Partial Public Class grdView
         End If
         tmp0 = tmp.SelectSingleNode("TabKeyBehavior")
         If tmp0 Is Nothing Then
-            _tabKeyBehavior = tabKeyBehavior2
+            _tabKeyBehavior = _defaultTabKeyBehavior
         Else
             Select Case tmp0.InnerText
                 Case "NextCol" : _tabKeyBehavior = RenteTia.TabKeyBehavior.NextCol
@@ -210,14 +210,14 @@ Partial Public Class grdView
             End Select
         End If
         tmp0 = tmp.SelectSingleNode("ExtendLastCol")
-        If tmp0 Is Nothing Then ExtendLastCol = wrapCells Else ExtendLastCol = CBool(tmp0.InnerText)
+        If tmp0 Is Nothing Then _extendLastCol = _defaultExtendLastCol Else _extendLastCol = CBool(tmp0.InnerText)
         tmp0 = tmp.SelectSingleNode("Ellipsis")
-        If tmp0 Is Nothing Then Ellipsis = allowMultiLine Else Ellipsis = CBool(tmp0.InnerText)
+        If tmp0 Is Nothing Then _ellipsis = _defaultEllipsis Else _ellipsis = CBool(tmp0.InnerText)
         tmp0 = tmp.SelectSingleNode("WrapText")
-        If tmp0 Is Nothing Then WrapText = dirtyFlag Else WrapText = CBool(tmp0.InnerText)
+        If tmp0 Is Nothing Then _wrapText = _defaultWrapText Else _wrapText = CBool(tmp0.InnerText)
         tmp0 = tmp.SelectSingleNode("DateFormat")
         If tmp0 Is Nothing Then
-            _defaultDateFormat = dateFormat
+            _defaultDateFormat = _initialDateFormat
         Else
             Select Case tmp0.InnerText
                 Case "MDY" : _defaultDateFormat = RenteTia.DateFormat.MDY
@@ -227,39 +227,39 @@ Partial Public Class grdView
         End If
         tmp0 = tmp.SelectSingleNode("ShowHeaderAutoText")
         If tmp0 Is Nothing Then
-            HeaderAutoTextMode = headerAutoText
+            _headerAutoText = _defaultHeaderAutoText
         Else
             Select Case tmp0.InnerText
-                Case "None" : HeaderAutoTextMode = RenteTia.HeaderAutoText.None
-                Case "RowHeader" : HeaderAutoTextMode = RenteTia.HeaderAutoText.RowHeader
-                Case "ColHeader" : HeaderAutoTextMode = RenteTia.HeaderAutoText.ColHeader
-                Case "Both" : HeaderAutoTextMode = RenteTia.HeaderAutoText.Both
+                Case "None" : _headerAutoText = RenteTia.HeaderAutoText.None
+                Case "RowHeader" : _headerAutoText = RenteTia.HeaderAutoText.RowHeader
+                Case "ColHeader" : _headerAutoText = RenteTia.HeaderAutoText.ColHeader
+                Case "Both" : _headerAutoText = RenteTia.HeaderAutoText.Both
             End Select
         End If
         tmp0 = tmp.SelectSingleNode("HighlightHeaders")
-        If tmp0 Is Nothing Then HighlightHeaders = autoSizeColumns Else HighlightHeaders = CBool(tmp0.InnerText)
+        If tmp0 Is Nothing Then _highlightHeaders = _defaultHighlightHeaders Else _highlightHeaders = CBool(tmp0.InnerText)
         tmp0 = tmp.SelectSingleNode("ShowRowErrors")
-        If tmp0 Is Nothing Then ShowRowHeaders = showGridTooltips Else ShowRowHeaders = CBool(tmp0.InnerText)
+        If tmp0 Is Nothing Then ShowRowHeaders = _defaultShowRowHeaders Else ShowRowHeaders = CBool(tmp0.InnerText)
         tmp0 = tmp.SelectSingleNode("ShowCellErrors")
-        If tmp0 Is Nothing Then ShowErrorIndicators = hoverEnabled Else ShowErrorIndicators = CBool(tmp0.InnerText)
+        If tmp0 Is Nothing Then ShowErrorIndicators = _defaultShowErrors Else ShowErrorIndicators = CBool(tmp0.InnerText)
         tmp0 = tmp.SelectSingleNode("ShowCellToolTips")
-        If tmp0 Is Nothing Then ShowToolTips = keyboardNavigation Else ShowToolTips = CBool(tmp0.InnerText)
+        If tmp0 Is Nothing Then ShowToolTips = _defaultShowToolTips Else ShowToolTips = CBool(tmp0.InnerText)
         tmp0 = tmp.SelectSingleNode("ShowCommentIndicator")
-        If tmp0 Is Nothing Then ShowCommentIndicators = editOnEnter Else ShowCommentIndicators = CBool(tmp0.InnerText)
+        If tmp0 Is Nothing Then ShowCommentIndicators = _defaultShowComments Else ShowCommentIndicators = CBool(tmp0.InnerText)
         tmp0 = tmp.SelectSingleNode("ShowResizeTips")
-        If tmp0 Is Nothing Then IsNotifyingResize = tabWrap Else IsNotifyingResize = CBool(tmp0.InnerText)
+        If tmp0 Is Nothing Then IsNotifyingResize = _defaultShowResizeTips Else IsNotifyingResize = CBool(tmp0.InnerText)
         tmp0 = tmp.SelectSingleNode("AllowUserSort")
-        If tmp0 Is Nothing Then _autoSortEnabled = printEnabled Else _autoSortEnabled = CBool(tmp0.InnerText)
+        If tmp0 Is Nothing Then _autoSortEnabled = _defaultAutoSort Else _autoSortEnabled = CBool(tmp0.InnerText)
         tmp0 = tmp.SelectSingleNode("AutoGenerateColumns")
-        If tmp0 Is Nothing Then _autoGenerateColumns = columnHeadersVisible Else _autoGenerateColumns = CBool(tmp0.InnerText)
+        If tmp0 Is Nothing Then _autoGenerateColumns = _defaultAutoGenerateColumns Else _autoGenerateColumns = CBool(tmp0.InnerText)
         tmp0 = tmp.SelectSingleNode("AllowUserToAddRows")
-        If tmp0 Is Nothing Then _allowAddRowsDefault = hideFocusRect Else _allowAddRowsDefault = CBool(tmp0.InnerText)
+        If tmp0 Is Nothing Then _allowAddRowsDefault = _defaultAllowAddRows Else _allowAddRowsDefault = CBool(tmp0.InnerText)
         tmp0 = tmp.SelectSingleNode("AllowUserToDeleteRows")
-        If tmp0 Is Nothing Then _allowDeleteRowsDefault = hideEditorBorder Else _allowDeleteRowsDefault = CBool(tmp0.InnerText)
+        If tmp0 Is Nothing Then _allowDeleteRowsDefault = _defaultAllowDeleteRows Else _allowDeleteRowsDefault = CBool(tmp0.InnerText)
         tmp0 = tmp.SelectSingleNode("AutoClipboard")
-        If tmp0 Is Nothing Then _autoClipboardEnabled = editOnKeyPress Else _autoClipboardEnabled = CBool(tmp0.InnerText)
+        If tmp0 Is Nothing Then _autoClipboardEnabled = _defaultAutoClipboard Else _autoClipboardEnabled = CBool(tmp0.InnerText)
         tmp0 = tmp.SelectSingleNode("ShowSortIndicator")
-        If tmp0 Is Nothing Then _showSortIndicatorValue = cellMergeEnabled Else _showSortIndicatorValue = CBool(tmp0.InnerText)
+        If tmp0 Is Nothing Then _showSortIndicatorValue = _defaultShowSortIndicator Else _showSortIndicatorValue = CBool(tmp0.InnerText)
         tmp0 = tmp.SelectSingleNode("CommentIndicatorColor")
         If tmp0 Is Nothing Then _commentIndicatorColorValue = Color.Red Else _commentIndicatorColorValue = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
         tmp0 = tmp.SelectSingleNode("CommentIndicatorSize")
@@ -290,23 +290,23 @@ Partial Public Class grdView
         tmp0 = tmp.SelectSingleNode("LanguageConfig")
         If tmp0 Is Nothing Then _languageConfigPath = "" Else _languageConfigPath = tmp0.InnerText
         tmp0 = tmp.SelectSingleNode("ShowRowHeaderImage")
-        If tmp0 Is Nothing Then UseLargeIndicators = sortEnabled Else UseLargeIndicators = CBool(tmp0.InnerText)
+        If tmp0 Is Nothing Then UseLargeIndicators = _defaultLargeIndicators Else UseLargeIndicators = CBool(tmp0.InnerText)
         tmp0 = tmp.SelectSingleNode("AllowUserReorder")
         If tmp0 Is Nothing Then
-            ReorderMode2 = reorderMode
+            _reorderMode = _defaultReorderMode
         Else
             Select Case tmp0.InnerText
-                Case "None" : ReorderMode2 = RenteTia.ReorderMode.None
-                Case "Rows" : ReorderMode2 = RenteTia.ReorderMode.Rows
-                Case "Columns" : ReorderMode2 = RenteTia.ReorderMode.Columns
-                Case "Both" : ReorderMode2 = RenteTia.ReorderMode.Both
+                Case "None" : _reorderMode = RenteTia.ReorderMode.None
+                Case "Rows" : _reorderMode = RenteTia.ReorderMode.Rows
+                Case "Columns" : _reorderMode = RenteTia.ReorderMode.Columns
+                Case "Both" : _reorderMode = RenteTia.ReorderMode.Both
             End Select
         End If
         tmp0 = tmp.SelectSingleNode("ButtonLocked")
-        If tmp0 Is Nothing Then ButtonLocked = printRowHeaders Else ButtonLocked = CBool(tmp0.InnerText)
+        If tmp0 Is Nothing Then _buttonLocked = _defaultButtonLocked Else _buttonLocked = CBool(tmp0.InnerText)
         tmp0 = tmp.SelectSingleNode("ThemeStyle")
         If tmp0 Is Nothing Then
-            _themeStyleValue = themeStyle
+            _themeStyleValue = _defaultThemeStyle
         Else
             Select Case tmp0.InnerText
                 Case "Flat" : _themeStyleValue = RenteTia.ThemeStyle.Flat
@@ -317,7 +317,7 @@ Partial Public Class grdView
         End If
         tmp0 = tmp.SelectSingleNode("ThemeColor")
         If tmp0 Is Nothing Then
-            _themeColor = themeColor2
+            _themeColor = _defaultThemeColor
         Else
             Select Case tmp0.InnerText
                 Case "Blue" : _themeColor = RenteTia.ThemeColor.Blue
@@ -328,15 +328,15 @@ Partial Public Class grdView
             End Select
         End If
         tmp0 = tmp.SelectSingleNode("ThemeCustomColorFrom")
-        If tmp0 Is Nothing Then _fillColor = zebraBackColor Else _fillColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
+        If tmp0 Is Nothing Then _fillColor = _defaultThemeColorFrom Else _fillColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
         tmp0 = tmp.SelectSingleNode("ThemeCustomColorTo")
-        If tmp0 Is Nothing Then _borderColor = zebraBorderColor Else _borderColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
+        If tmp0 Is Nothing Then _borderColor = _defaultThemeColorTo Else _borderColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.InnerText, "#", ""), 16))
         tmp0 = tmp.SelectSingleNode("OwnerDraw")
-        If tmp0 Is Nothing Then _ownerDrawEnabled = suspendDrawing Else _ownerDrawEnabled = CBool(tmp0.InnerText)
+        If tmp0 Is Nothing Then _ownerDrawEnabled = _defaultOwnerDraw Else _ownerDrawEnabled = CBool(tmp0.InnerText)
         tmp0 = tmp.SelectSingleNode("ShowContextMenu")
-        If tmp0 Is Nothing Then _showContextMenuValue = rowHeadersVisible Else _showContextMenuValue = CBool(tmp0.InnerText)
+        If tmp0 Is Nothing Then _showContextMenuValue = _defaultShowContextMenu Else _showContextMenuValue = CBool(tmp0.InnerText)
         tmp0 = tmp.SelectSingleNode("ApplySelectionToImage")
-        If tmp0 Is Nothing Then _applySelectionToImageValue = autoResizeColumns Else _applySelectionToImageValue = CBool(tmp0.InnerText)
+        If tmp0 Is Nothing Then _applySelectionToImageValue = _defaultApplySelectionToImage Else _applySelectionToImageValue = CBool(tmp0.InnerText)
         ' Read the window information
         tmp0 = tmp.SelectSingleNode("Window")
         _scrollTopRow = CInt(tmp0.GetAttribute("TopRow"))
@@ -607,7 +607,7 @@ Partial Public Class grdView
                             Case "Dot" : .TopStyle = LineStyle.Dot
                         End Select
                     End If
-                    If tmp0.HasAttribute("LeftColor") Then .TopColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.GetAttribute("LeftColor"), "#", ""), 16)) Else .TopColor = cornerColor
+                    If tmp0.HasAttribute("LeftColor") Then .TopColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.GetAttribute("LeftColor"), "#", ""), 16)) Else .TopColor = _defaultCornerColor
                     If tmp0.HasAttribute("Top") Then
                         Select Case tmp0.GetAttribute("Top")
                             Case "Thin" : .BottomStyle = LineStyle.Thin
@@ -615,7 +615,7 @@ Partial Public Class grdView
                             Case "Dot" : .BottomStyle = LineStyle.Dot
                         End Select
                     End If
-                    If tmp0.HasAttribute("TopColor") Then .BottomColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.GetAttribute("TopColor"), "#", ""), 16)) Else .BottomColor = cornerColor
+                    If tmp0.HasAttribute("TopColor") Then .BottomColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.GetAttribute("TopColor"), "#", ""), 16)) Else .BottomColor = _defaultCornerColor
                     If tmp0.HasAttribute("Right") Then
                         Select Case tmp0.GetAttribute("Right")
                             Case "Thin" : .LeftStyle = LineStyle.Thin
@@ -623,7 +623,7 @@ Partial Public Class grdView
                             Case "Dot" : .LeftStyle = LineStyle.Dot
                         End Select
                     End If
-                    If tmp0.HasAttribute("RightColor") Then .LeftColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.GetAttribute("RightColor"), "#", ""), 16)) Else .LeftColor = cornerColor
+                    If tmp0.HasAttribute("RightColor") Then .LeftColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.GetAttribute("RightColor"), "#", ""), 16)) Else .LeftColor = _defaultCornerColor
                     If tmp0.HasAttribute("Bottom") Then
                         Select Case tmp0.GetAttribute("Bottom")
                             Case "Thin" : .RightStyle = LineStyle.Thin
@@ -631,7 +631,7 @@ Partial Public Class grdView
                             Case "Dot" : .RightStyle = LineStyle.Dot
                         End Select
                     End If
-                    If tmp0.HasAttribute("BottomColor") Then .RightColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.GetAttribute("BottomColor"), "#", ""), 16)) Else .RightColor = cornerColor
+                    If tmp0.HasAttribute("BottomColor") Then .RightColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.GetAttribute("BottomColor"), "#", ""), 16)) Else .RightColor = _defaultCornerColor
                     If tmp0.HasAttribute("DiagonalUp") Then
                         Select Case tmp0.GetAttribute("DiagonalUp")
                             Case "Thin" : .InnerHorizontalStyle = LineStyle.Thin
@@ -639,7 +639,7 @@ Partial Public Class grdView
                             Case "Dot" : .InnerHorizontalStyle = LineStyle.Dot
                         End Select
                     End If
-                    If tmp0.HasAttribute("DiagonalUpColor") Then .HorizontalColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.GetAttribute("DiagonalUpColor"), "#", ""), 16)) Else .HorizontalColor = cornerColor
+                    If tmp0.HasAttribute("DiagonalUpColor") Then .HorizontalColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.GetAttribute("DiagonalUpColor"), "#", ""), 16)) Else .HorizontalColor = _defaultCornerColor
                     If tmp0.HasAttribute("DiagonalDown") Then
                         Select Case tmp0.GetAttribute("DiagonalDown")
                             Case "Thin" : .InnerVerticalStyle = LineStyle.Thin
@@ -647,7 +647,7 @@ Partial Public Class grdView
                             Case "Dot" : .InnerVerticalStyle = LineStyle.Dot
                         End Select
                     End If
-                    If tmp0.HasAttribute("DiagonalDownColor") Then .VerticalColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.GetAttribute("DiagonalDownColor"), "#", ""), 16)) Else .VerticalColor = cornerColor
+                    If tmp0.HasAttribute("DiagonalDownColor") Then .VerticalColor = ColorTranslator.FromOle(Convert.ToInt32(Replace(tmp0.GetAttribute("DiagonalDownColor"), "#", ""), 16)) Else .VerticalColor = _defaultCornerColor
                     .Weight = CInt(tmp0.GetAttribute("RefCount"))
                 End With
             Next
@@ -739,7 +739,7 @@ Partial Public Class grdView
             Next
         End If
 
-        NextComboIndex = 1
+        _nextComboIndex = 1
         ' ComboBoxes
         tmp = AllN.SelectSingleNode("ComboBoxes")
         If Not tmp Is Nothing Then
@@ -770,7 +770,7 @@ Partial Public Class grdView
                 For Each tmp1 In tmp0.ChildNodes
                     CType(_editorControls(sKey), DropDownComboBox).AddItem(tmp1.InnerText, -1)
                 Next
-                If CType(sKey, Integer) >= NextComboIndex Then NextComboIndex = CType(sKey, Integer) + 1
+                If CType(sKey, Integer) >= _nextComboIndex Then _nextComboIndex = CType(sKey, Integer) + 1
             Next
         End If
 
@@ -840,7 +840,7 @@ Partial Public Class grdView
 
         _autoRedraw = FreezeCalced
         If _autoRedraw Then
-            RedrawSelection(True)
+            RedrawGrid(True)
         End If
     End Sub
 #End Region

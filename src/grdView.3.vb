@@ -133,8 +133,8 @@ Partial Public Class grdView
 ' a change here has to be made in all four.
 la0:
             ' Alternating rows go by parity counted from _firstRow: with _firstRow = 1, row 1 gets
-            ' _cellBackColor and row 2 gets _cellBackColorAlt. Fixed cells alternate too; only
-            ' their fore colour comes from _fixedForeColor.
+            ' _cellBackColor and row 2 gets _cellBackColorAlt. Frozen cells alternate too; only
+            ' their fore colour comes from _frozenForeColor.
             If _alternateRows Then
                 If (row - _firstRow) Mod 2 = 0 Then
                     BackColor = _cellBackColor
@@ -144,8 +144,8 @@ la0:
                 ' Unbound grids (_currencyManager Nothing) read colours from the cell's format
                 ' entry indexed by its Padding value; bound grids read them from the column.
                 If _currencyManager Is Nothing Then
-                    If row < _fixedRows OrElse col < _fixedCols Then
-                        ForeColor = _fixedForeColor
+                    If row < _firstRow + _fixedRowCount OrElse col < _firstColumn + _fixedColumnCount Then
+                        ForeColor = _frozenForeColor
                     Else
                         ForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).ForeColor
                     End If
@@ -153,19 +153,19 @@ la0:
                     ForeColor = _columns(_columnOrder(col)).ForeColor
                 End If
             ElseIf _currencyManager Is Nothing Then
-                ' For fixed cells the cell's own format colours win while _fixedBackColor and
-                ' _fixedForeColor are still at their defaults. Changing either one overrides it
-                ' for every fixed cell.
-                If row < _fixedRows OrElse col < _fixedCols Then
-                    If _fixedBackColor = _defaultFixedBackColor Then
+                ' For frozen cells the cell's own format colours win while _frozenBackColor and
+                ' _frozenForeColor are still at their defaults. Changing either one overrides it
+                ' for every frozen cell.
+                If row < _firstRow + _fixedRowCount OrElse col < _firstColumn + _fixedColumnCount Then
+                    If _frozenBackColor = _defaultFrozenBackColor Then
                         BackColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).BackColor
                     Else
-                        BackColor = _fixedBackColor
+                        BackColor = _frozenBackColor
                     End If
-                    If _fixedForeColor = _defaultFixedForeColor Then
+                    If _frozenForeColor = _defaultFrozenForeColor Then
                         ForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).ForeColor
                     Else
-                        ForeColor = _fixedForeColor
+                        ForeColor = _frozenForeColor
                     End If
                 Else
                     BackColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).BackColor
@@ -192,8 +192,8 @@ la1:
                         BackColor = _cellBackColorAlt
                     End If
                     If _currencyManager Is Nothing Then
-                        If row < _fixedRows OrElse col < _fixedCols Then
-                            ForeColor = _fixedForeColor
+                        If row < _firstRow + _fixedRowCount OrElse col < _firstColumn + _fixedColumnCount Then
+                            ForeColor = _frozenForeColor
                         Else
                             ForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).ForeColor
                         End If
@@ -201,16 +201,16 @@ la1:
                         ForeColor = _columns(_columnOrder(col)).ForeColor
                     End If
                 ElseIf _currencyManager Is Nothing Then
-                    If row < _fixedRows OrElse col < _fixedCols Then
-                        If _fixedBackColor = _defaultFixedBackColor Then
+                    If row < _firstRow + _fixedRowCount OrElse col < _firstColumn + _fixedColumnCount Then
+                        If _frozenBackColor = _defaultFrozenBackColor Then
                             BackColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).BackColor
                         Else
-                            BackColor = _fixedBackColor
+                            BackColor = _frozenBackColor
                         End If
-                        If _fixedForeColor = _defaultFixedForeColor Then
+                        If _frozenForeColor = _defaultFrozenForeColor Then
                             ForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).ForeColor
                         Else
-                            ForeColor = _fixedForeColor
+                            ForeColor = _frozenForeColor
                         End If
                     Else
                         BackColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).BackColor
@@ -250,8 +250,8 @@ la2:
                     BackColor = _cellBackColorAlt
                 End If
                 If _currencyManager Is Nothing Then
-                    If row < _fixedRows OrElse col < _fixedCols Then
-                        ForeColor = _fixedForeColor
+                    If row < _firstRow + _fixedRowCount OrElse col < _firstColumn + _fixedColumnCount Then
+                        ForeColor = _frozenForeColor
                     Else
                         ForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).ForeColor
                     End If
@@ -259,16 +259,16 @@ la2:
                     ForeColor = _columns(_columnOrder(col)).ForeColor
                 End If
             ElseIf _currencyManager Is Nothing Then
-                If row < _fixedRows OrElse col < _fixedCols Then
-                    If _fixedBackColor = _defaultFixedBackColor Then
+                If row < _firstRow + _fixedRowCount OrElse col < _firstColumn + _fixedColumnCount Then
+                    If _frozenBackColor = _defaultFrozenBackColor Then
                         BackColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).BackColor
                     Else
-                        BackColor = _fixedBackColor
+                        BackColor = _frozenBackColor
                     End If
-                    If _fixedForeColor = _defaultFixedForeColor Then
+                    If _frozenForeColor = _defaultFrozenForeColor Then
                         ForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).ForeColor
                     Else
-                        ForeColor = _fixedForeColor
+                        ForeColor = _frozenForeColor
                     End If
                 Else
                     BackColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).BackColor
@@ -291,8 +291,8 @@ la3:
                     BackColor = _cellBackColorAlt
                 End If
                 If _currencyManager Is Nothing Then
-                    If row < _fixedRows OrElse col < _fixedCols Then
-                        ForeColor = _fixedForeColor
+                    If row < _firstRow + _fixedRowCount OrElse col < _firstColumn + _fixedColumnCount Then
+                        ForeColor = _frozenForeColor
                     Else
                         ForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).ForeColor
                     End If
@@ -300,16 +300,16 @@ la3:
                     ForeColor = _columns(_columnOrder(col)).ForeColor
                 End If
             ElseIf _currencyManager Is Nothing Then
-                If row < _fixedRows OrElse col < _fixedCols Then
-                    If _fixedBackColor = _defaultFixedBackColor Then
+                If row < _firstRow + _fixedRowCount OrElse col < _firstColumn + _fixedColumnCount Then
+                    If _frozenBackColor = _defaultFrozenBackColor Then
                         BackColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).BackColor
                     Else
-                        BackColor = _fixedBackColor
+                        BackColor = _frozenBackColor
                     End If
-                    If _fixedForeColor = _defaultFixedForeColor Then
+                    If _frozenForeColor = _defaultFrozenForeColor Then
                         ForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).ForeColor
                     Else
-                        ForeColor = _fixedForeColor
+                        ForeColor = _frozenForeColor
                     End If
                 Else
                     BackColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).BackColor

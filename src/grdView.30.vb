@@ -41,7 +41,7 @@ Partial Public Class grdView
             Else
                 _themeStyleValue = Value
 
-                If _autoRedraw Then Redraw(True)
+                If _autoRedraw Then RedrawGrid(True)
             End If
         End Set
     End Property
@@ -67,7 +67,7 @@ Partial Public Class grdView
                 ' ThemeCustomColorFrom and ThemeCustomColorTo in place.
                 If (_themeColor <> RenteTia.ThemeColor.CustomColor) Then Me.ApplyThemeColors()
 
-                If _autoRedraw Then Redraw(True)
+                If _autoRedraw Then RedrawGrid(True)
             End If
         End Set
     End Property
@@ -83,7 +83,7 @@ Partial Public Class grdView
         Set(ByVal Value As System.Drawing.Color)
             _fillColor = Value
 
-            If _autoRedraw Then Redraw(True)
+            If _autoRedraw Then RedrawGrid(True)
         End Set
     End Property
     <Category("Appearance")> _
@@ -98,7 +98,7 @@ Partial Public Class grdView
         Set(ByVal Value As System.Drawing.Color)
             _borderColor = Value
 
-            If _autoRedraw Then Redraw(True)
+            If _autoRedraw Then RedrawGrid(True)
         End Set
     End Property
 
@@ -141,7 +141,7 @@ Partial Public Class grdView
         Set(ByVal Value As Boolean)
             _applySelectionToImageValue = Value
 
-            If _autoRedraw Then Redraw(True)
+            If _autoRedraw Then RedrawGrid(True)
         End Set
     End Property
     <Description("Associates an image list with the grid control.")> _
@@ -255,10 +255,10 @@ Partial Public Class grdView
                             Dim i As Integer
                             For i = 0 To _columnCount - 1
                                 ' Each cell of the changed row is flagged the same way
-                                ' MarkCellDirty flags a single cell before Redraw(False).
+                                ' MarkCellDirty flags a single cell before RedrawGrid(False).
                                 _rows(_rowOrder(Index)).CellDetails(_columnOrder(i)).IsVisible = True
                             Next
-                            Redraw(False)
+                            RedrawGrid(False)
                         End If
                     End If
                 Else
@@ -302,7 +302,7 @@ finded:
                             For i = 0 To _columnCount - 1
                                 _rows(_rowOrder(Index)).CellDetails(_columnOrder(i)).IsVisible = True
                             Next
-                            Redraw(False)
+                            RedrawGrid(False)
                         End If
                     End If
                 End If
@@ -375,7 +375,7 @@ finded:
             ' Gives -1 when the pointer, in client coordinates, is above the control or below
             ' ResizeLimit.Y.
             If mousePoint.Y < 0 OrElse mousePoint.Y > ResizeLimit.Y Then Return -1
-            Return GetRowAtY(mousePoint.Y)
+            Return GetRowAt(mousePoint.Y)
         End Get
     End Property
 
@@ -385,7 +385,7 @@ finded:
             Dim mousePoint As System.Drawing.Point = PointToClient(Control.MousePosition)
             ' Gives -1 when the pointer is left of the control or right of ResizeLimit.X.
             If mousePoint.X < 0 OrElse mousePoint.X > ResizeLimit.X Then Return -1
-            Return GetColAtX(mousePoint.X)
+            Return GetColumnAt(mousePoint.X)
         End Get
     End Property
 #End Region
@@ -732,7 +732,7 @@ finded:
         Set(ByVal value As Boolean)
             If _showSortIndicatorValue <> value Then
                 _showSortIndicatorValue = value
-                If _autoRedraw = True Then Redraw(True)
+                If _autoRedraw = True Then RedrawGrid(True)
             End If
         End Set
     End Property
@@ -749,7 +749,7 @@ finded:
         End Get
         Set(ByVal value As System.Drawing.Color)
             _commentIndicatorColorValue = value
-            If _autoRedraw = True Then Redraw(True)
+            If _autoRedraw = True Then RedrawGrid(True)
         End Set
     End Property
 
@@ -770,7 +770,7 @@ finded:
                 RaiseEvent ErrorInfo(Me, New ErrorInfoEventArgs(_errorCode, _errorMessage))
             Else
                 CommentIndicatorSize3 = Value
-                If _autoRedraw = True Then Redraw(True)
+                If _autoRedraw = True Then RedrawGrid(True)
             End If
         End Set
     End Property
@@ -797,7 +797,7 @@ finded:
                 ' The separator is applied before the redraw, so repainted cells use it.
                 ApplyDateSeparator()
 
-                If _autoRedraw = True Then Redraw(True)
+                If _autoRedraw = True Then RedrawGrid(True)
             End If
         End Set
     End Property
@@ -819,7 +819,7 @@ finded:
                 _decimalSeparator = value
                 ApplyDecimalSeparator()
 
-                If _autoRedraw = True Then Redraw(True)
+                If _autoRedraw = True Then RedrawGrid(True)
             End If
 
         End Set
@@ -864,7 +864,7 @@ Public Property VirtualMode() As Boolean
             If (IsVirtualMode <> Value) Then
                 IsVirtualMode = Value
                 If _autoRedraw Then
-                    Redraw(True)
+                    RedrawGrid(True)
                 End If
             End If
         End Set
@@ -884,7 +884,7 @@ Public Property VirtualMode() As Boolean
         Set(ByVal Value As Boolean)
             If UseLargeIndicators <> Value Then
                 UseLargeIndicators = Value
-                If _autoRedraw = True Then Redraw(True)
+                If _autoRedraw = True Then RedrawGrid(True)
             End If
         End Set
     End Property
@@ -1146,7 +1146,7 @@ Public Property VirtualMode() As Boolean
             _selectedRanges.Add(pSelect, pSelect.Label)
             EnsureVisible(_currentRow, _currentColumn)
 
-            If _autoRedraw = True Then Redraw(False)
+            If _autoRedraw = True Then RedrawGrid(False)
 
             RaiseEvent AfterRowColChange(Me, New AfterRowColChangeEventArgs(RowCache, ColCache, iRowBegin, lCol))
             If bChgSel Then
@@ -1162,7 +1162,7 @@ Public Property VirtualMode() As Boolean
 
         ' The cell is repainted even when AutoRedraw is off.
         _rows(_rowOrder(lRow)).CellDetails(_columnOrder(lCol)).IsVisible = True
-        Redraw(False)
+        RedrawGrid(False)
 
     End Sub
 

@@ -153,7 +153,7 @@ Partial Public Class grdView
                         _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).IsVisible = True
                     End If
 
-                    Call RedrawSelection(False)
+                    Call RedrawGrid(False)
                 End If
             End If
         End Set
@@ -187,7 +187,7 @@ Partial Public Class grdView
                 Else
                     _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).IsVisible = True
                 End If
-                Call RedrawSelection(False)
+                Call RedrawGrid(False)
             End If
 
         End Set
@@ -229,7 +229,7 @@ Partial Public Class grdView
                 Else
                     _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).IsVisible = True
                 End If
-                Call RedrawSelection(False)
+                Call RedrawGrid(False)
             End If
         End Set
     End Property
@@ -268,7 +268,7 @@ Partial Public Class grdView
                 Else
                     _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).IsVisible = True
                 End If
-                Call RedrawSelection(False)
+                Call RedrawGrid(False)
             End If
         End Set
     End Property
@@ -299,7 +299,7 @@ Partial Public Class grdView
                 Else
                     _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).IsVisible = True
                 End If
-                Call RedrawSelection(False)
+                Call RedrawGrid(False)
             End If
 
         End Set
@@ -330,7 +330,7 @@ Partial Public Class grdView
                 Else
                     _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).IsVisible = True
                 End If
-                Call RedrawSelection(False)
+                Call RedrawGrid(False)
             End If
 
         End Set
@@ -363,7 +363,7 @@ Partial Public Class grdView
                 Else
                     _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).IsVisible = True
                 End If
-                Call RedrawSelection(False)
+                Call RedrawGrid(False)
             End If
 
         End Set
@@ -397,7 +397,7 @@ Partial Public Class grdView
                 Else
                     _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).IsVisible = True
                 End If
-                Call RedrawSelection(False)
+                Call RedrawGrid(False)
             End If
         End Set
     End Property
@@ -430,7 +430,7 @@ Partial Public Class grdView
                 Else
                     _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).IsVisible = True
                 End If
-                Call RedrawSelection(False)
+                Call RedrawGrid(False)
             End If
 
         End Set
@@ -498,7 +498,7 @@ Partial Public Class grdView
                 Else
                     _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).IsVisible = True
                 End If
-                Call RedrawSelection(False)
+                Call RedrawGrid(False)
             End If
         End Set
     End Property
@@ -562,7 +562,7 @@ Partial Public Class grdView
                 Else
                     _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).IsVisible = True
                 End If
-                Call RedrawSelection(False)
+                Call RedrawGrid(False)
             End If
 
         End Set
@@ -627,7 +627,7 @@ Partial Public Class grdView
                 Else
                     _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).IsVisible = True
                 End If
-                Call RedrawSelection(False)
+                Call RedrawGrid(False)
             End If
 
         End Set
@@ -691,7 +691,7 @@ Partial Public Class grdView
                 Else
                     _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).IsVisible = True
                 End If
-                Call RedrawSelection(False)
+                Call RedrawGrid(False)
             End If
         End Set
     End Property

@@ -41,7 +41,7 @@ Partial Public Class grdView
 
     Friend WriteOnly Property DefaultTextAlignment() As TextAlignment
         Set(ByVal value As TextAlignment)
-            Dim area As New CellRange
+            Dim area As New RenteTia.CellRange
             ' The caller's redraw setting is saved and switched off while every selected range is
             ' updated, then restored, and the selection is repainted once. With an empty selection
             ' nothing changes, but the repaint still happens when _autoRedraw is on.
@@ -52,14 +52,14 @@ Partial Public Class grdView
             Next
             _autoRedraw = redraw
             If _autoRedraw Then
-                RedrawSelection(True)
+                RedrawGrid(True)
             End If
         End Set
     End Property
 
     Friend WriteOnly Property DefaultPictureAlignment() As PictureAlignment
         Set(ByVal value As PictureAlignment)
-            Dim area As New CellRange
+            Dim area As New RenteTia.CellRange
             Dim redraw As Boolean = _autoRedraw
             _autoRedraw = False
             For Each area In _selectedRanges
@@ -67,29 +67,14 @@ Partial Public Class grdView
             Next
             _autoRedraw = redraw
             If _autoRedraw Then
-                RedrawSelection(True)
+                RedrawGrid(True)
             End If
         End Set
     End Property
 
     Friend Shadows WriteOnly Property DefaultForeColor() As System.Drawing.Color
         Set(ByVal value As System.Drawing.Color)
-            Dim area As New CellRange
-            Dim redraw As Boolean = _autoRedraw
-            _autoRedraw = False
-            For Each area In _selectedRanges
-                RangeForeColor(area.FirstRow, area.FirstCol, area.LastRow, area.LastCol) = value
-            Next
-            _autoRedraw = redraw
-            If _autoRedraw Then
-                RedrawSelection(True)
-            End If
-        End Set
-    End Property
-
-    Friend Shadows WriteOnly Property DefaultBackColor() As System.Drawing.Color
-        Set(ByVal value As System.Drawing.Color)
-            Dim area As New CellRange
+            Dim area As New RenteTia.CellRange
             Dim redraw As Boolean = _autoRedraw
             _autoRedraw = False
             For Each area In _selectedRanges
@@ -97,14 +82,29 @@ Partial Public Class grdView
             Next
             _autoRedraw = redraw
             If _autoRedraw Then
-                RedrawSelection(True)
+                RedrawGrid(True)
+            End If
+        End Set
+    End Property
+
+    Friend Shadows WriteOnly Property DefaultBackColor() As System.Drawing.Color
+        Set(ByVal value As System.Drawing.Color)
+            Dim area As New RenteTia.CellRange
+            Dim redraw As Boolean = _autoRedraw
+            _autoRedraw = False
+            For Each area In _selectedRanges
+                RangeForeColor(area.FirstRow, area.FirstCol, area.LastRow, area.LastCol) = value
+            Next
+            _autoRedraw = redraw
+            If _autoRedraw Then
+                RedrawGrid(True)
             End If
         End Set
     End Property
 
     Friend Shadows WriteOnly Property DefaultFont() As System.Drawing.Font
         Set(ByVal value As System.Drawing.Font)
-            Dim area As New CellRange
+            Dim area As New RenteTia.CellRange
             Dim redraw As Boolean = _autoRedraw
             _autoRedraw = False
             For Each area In _selectedRanges
@@ -112,59 +112,134 @@ Partial Public Class grdView
             Next
             _autoRedraw = redraw
             If _autoRedraw Then
-                RedrawSelection(True)
+                RedrawGrid(True)
             End If
         End Set
     End Property
 
     Friend WriteOnly Property DefaultNumberFormat() As String
         Set(ByVal value As String)
-            Dim area As New CellRange
+            Dim area As New RenteTia.CellRange
             Dim redraw As Boolean = _autoRedraw
             _autoRedraw = False
             For Each area In _selectedRanges
-                RangeNumberFormat(area.FirstRow, area.FirstCol, area.LastRow, area.LastCol) = value
+                RangeFontName(area.FirstRow, area.FirstCol, area.LastRow, area.LastCol) = value
             Next
             _autoRedraw = redraw
             If _autoRedraw Then
-                RedrawSelection(True)
+                RedrawGrid(True)
             End If
         End Set
     End Property
 
     Friend WriteOnly Property DefaultLineSpacing() As Single
         Set(ByVal value As Single)
-            Dim area As New CellRange
+            Dim area As New RenteTia.CellRange
             Dim redraw As Boolean = _autoRedraw
             _autoRedraw = False
             For Each area In _selectedRanges
-                RangeLineSpacing(area.FirstRow, area.FirstCol, area.LastRow, area.LastCol) = value
+                RangeFontSize(area.FirstRow, area.FirstCol, area.LastRow, area.LastCol) = value
             Next
             _autoRedraw = redraw
             If _autoRedraw Then
-                RedrawSelection(True)
+                RedrawGrid(True)
             End If
         End Set
     End Property
 
     Friend WriteOnly Property DefaultWordWrap() As Boolean
         Set(ByVal value As Boolean)
-            Dim area As New CellRange
+            Dim area As New RenteTia.CellRange
             Dim redraw As Boolean = _autoRedraw
             _autoRedraw = False
             For Each area In _selectedRanges
-                RangeWordWrap(area.FirstRow, area.FirstCol, area.LastRow, area.LastCol) = value
+                RangeFontBold(area.FirstRow, area.FirstCol, area.LastRow, area.LastCol) = value
             Next
             _autoRedraw = redraw
             If _autoRedraw Then
-                RedrawSelection(True)
+                RedrawGrid(True)
             End If
         End Set
     End Property
 
     Friend WriteOnly Property DefaultLocked() As Boolean
         Set(ByVal value As Boolean)
-            Dim area As New CellRange
+            Dim area As New RenteTia.CellRange
+            Dim redraw As Boolean = _autoRedraw
+            _autoRedraw = False
+            For Each area In _selectedRanges
+                RangeFontItalic(area.FirstRow, area.FirstCol, area.LastRow, area.LastCol) = value
+            Next
+            _autoRedraw = redraw
+            If _autoRedraw Then
+                RedrawGrid(True)
+            End If
+        End Set
+    End Property
+
+    Friend WriteOnly Property DefaultVisible() As Boolean
+        Set(ByVal value As Boolean)
+            Dim area As New RenteTia.CellRange
+            Dim redraw As Boolean = _autoRedraw
+            _autoRedraw = False
+            For Each area In _selectedRanges
+                RangeFontUnderline(area.FirstRow, area.FirstCol, area.LastRow, area.LastCol) = value
+            Next
+            _autoRedraw = redraw
+            If _autoRedraw Then
+                RedrawGrid(True)
+            End If
+        End Set
+    End Property
+
+    Friend WriteOnly Property DefaultShrinkToFit() As Boolean
+        Set(ByVal value As Boolean)
+            Dim area As New RenteTia.CellRange
+            Dim redraw As Boolean = _autoRedraw
+            _autoRedraw = False
+            For Each area In _selectedRanges
+                RangeFontStrikethrough(area.FirstRow, area.FirstCol, area.LastRow, area.LastCol) = value
+            Next
+            _autoRedraw = redraw
+            If _autoRedraw Then
+                RedrawGrid(True)
+            End If
+        End Set
+    End Property
+
+    Friend WriteOnly Property DefaultFormatText() As String
+        Set(ByVal value As String)
+            Dim area As New RenteTia.CellRange
+            Dim redraw As Boolean = _autoRedraw
+            _autoRedraw = False
+            For Each area In _selectedRanges
+                RangeFormatString(area.FirstRow, area.FirstCol, area.LastRow, area.LastCol) = value
+            Next
+            _autoRedraw = redraw
+            If _autoRedraw Then
+                RedrawGrid(True)
+            End If
+        End Set
+    End Property
+
+    Friend WriteOnly Property DefaultUnderline() As Boolean
+        Set(ByVal value As Boolean)
+            Dim area As New RenteTia.CellRange
+            Dim redraw As Boolean = _autoRedraw
+            _autoRedraw = False
+            For Each area In _selectedRanges
+                RangeWrapText(area.FirstRow, area.FirstCol, area.LastRow, area.LastCol) = value
+            Next
+            _autoRedraw = redraw
+            If _autoRedraw Then
+                RedrawGrid(True)
+            End If
+        End Set
+    End Property
+
+    Friend WriteOnly Property DefaultStrikeout() As Boolean
+        Set(ByVal value As Boolean)
+            Dim area As New RenteTia.CellRange
             Dim redraw As Boolean = _autoRedraw
             _autoRedraw = False
             For Each area In _selectedRanges
@@ -172,89 +247,14 @@ Partial Public Class grdView
             Next
             _autoRedraw = redraw
             If _autoRedraw Then
-                RedrawSelection(True)
-            End If
-        End Set
-    End Property
-
-    Friend WriteOnly Property DefaultVisible() As Boolean
-        Set(ByVal value As Boolean)
-            Dim area As New CellRange
-            Dim redraw As Boolean = _autoRedraw
-            _autoRedraw = False
-            For Each area In _selectedRanges
-                RangeVisible(area.FirstRow, area.FirstCol, area.LastRow, area.LastCol) = value
-            Next
-            _autoRedraw = redraw
-            If _autoRedraw Then
-                RedrawSelection(True)
-            End If
-        End Set
-    End Property
-
-    Friend WriteOnly Property DefaultShrinkToFit() As Boolean
-        Set(ByVal value As Boolean)
-            Dim area As New CellRange
-            Dim redraw As Boolean = _autoRedraw
-            _autoRedraw = False
-            For Each area In _selectedRanges
-                RangeShrinkToFit(area.FirstRow, area.FirstCol, area.LastRow, area.LastCol) = value
-            Next
-            _autoRedraw = redraw
-            If _autoRedraw Then
-                RedrawSelection(True)
-            End If
-        End Set
-    End Property
-
-    Friend WriteOnly Property DefaultFormatText() As String
-        Set(ByVal value As String)
-            Dim area As New CellRange
-            Dim redraw As Boolean = _autoRedraw
-            _autoRedraw = False
-            For Each area In _selectedRanges
-                RangeFormatText(area.FirstRow, area.FirstCol, area.LastRow, area.LastCol) = value
-            Next
-            _autoRedraw = redraw
-            If _autoRedraw Then
-                RedrawSelection(True)
-            End If
-        End Set
-    End Property
-
-    Friend WriteOnly Property DefaultUnderline() As Boolean
-        Set(ByVal value As Boolean)
-            Dim area As New CellRange
-            Dim redraw As Boolean = _autoRedraw
-            _autoRedraw = False
-            For Each area In _selectedRanges
-                RangeUnderline(area.FirstRow, area.FirstCol, area.LastRow, area.LastCol) = value
-            Next
-            _autoRedraw = redraw
-            If _autoRedraw Then
-                RedrawSelection(True)
-            End If
-        End Set
-    End Property
-
-    Friend WriteOnly Property DefaultStrikeout() As Boolean
-        Set(ByVal value As Boolean)
-            Dim area As New CellRange
-            Dim redraw As Boolean = _autoRedraw
-            _autoRedraw = False
-            For Each area In _selectedRanges
-                RangeStrikeout(area.FirstRow, area.FirstCol, area.LastRow, area.LastCol) = value
-            Next
-            _autoRedraw = redraw
-            If _autoRedraw Then
-                RedrawSelection(True)
+                RedrawGrid(True)
             End If
         End Set
     End Property
 
     Friend WriteOnly Property SelectionBorderStyle(ByVal borders As CellBorders) As LineStyle
         Set(ByVal Value As LineStyle)
-            Dim area As New CellRange
+            Dim area As New RenteTia.CellRange
             For Each area In _selectedRanges
                 ' This check covers every range before any change is made. If one range starts at
                 ' a negative row or column, no border is applied anywhere, so the selection is
@@ -264,19 +264,19 @@ Partial Public Class grdView
                 End If
             Next
             For Each area In _selectedRanges
-                Me(area.FirstRow, area.FirstCol, area.LastRow, area.LastCol, borders) = Value
+                RangeBorderStyle(area.FirstRow, area.FirstCol, area.LastRow, area.LastCol, borders) = Value
             Next
             ' These border setters leave _autoRedraw as it is during the loop and repaint only
             ' once at the end.
             If _autoRedraw Then
-                RedrawSelection(True)
+                RedrawGrid(True)
             End If
         End Set
     End Property
 
     Friend WriteOnly Property SelectionBorderColor(ByVal borders As CellBorders) As System.Drawing.Color
         Set(ByVal Value As System.Drawing.Color)
-            Dim area As New CellRange
+            Dim area As New RenteTia.CellRange
             For Each area In _selectedRanges
                 If area.FirstRow < 0 OrElse area.FirstCol < 0 Then
                     Return
@@ -286,14 +286,14 @@ Partial Public Class grdView
                 RangeBorderColor(area.FirstRow, area.FirstCol, area.LastRow, area.LastCol, borders) = Value
             Next
             If _autoRedraw Then
-                RedrawSelection(True)
+                RedrawGrid(True)
             End If
         End Set
     End Property
 
     Friend ReadOnly Property IsSingleMergedArea() As Boolean
         Get
-            Dim area As New CellRange
+            Dim area As New RenteTia.CellRange
             For Each area In _selectedRanges
                 ' If any selected range has a negative first row or column, the answer is False
                 ' before any cell lookup, so no negative index reaches _rowOrder or _columnOrder.

@@ -61,6 +61,24 @@ Partial Public Class grdView
     Private Structure CellPosition
         Public Width As Integer
         Public Height As Integer
+        ''' <summary>Width under the name grdView.16.vb reads it: the row index.</summary>
+        Public Property Row() As Integer
+            Get
+                Return Width
+            End Get
+            Set(ByVal value As Integer)
+                Width = value
+            End Set
+        End Property
+        ''' <summary>Height under the name grdView.16.vb reads it: the column index.</summary>
+        Public Property Column() As Integer
+            Get
+                Return Height
+            End Get
+            Set(ByVal value As Integer)
+                Height = value
+            End Set
+        End Property
     End Structure
 
 #End Region
@@ -124,7 +142,7 @@ Partial Public Class grdView
                 ' Check whether the Printer is installed or not
                 If PrinterSettings.InstalledPrinters.Count = 0 Then
                     _errorCode = 614
-                    _errorMessage = yr(_errorCode)
+                    _errorMessage = GetErrorMessage(_errorCode)
                     RaiseEvent ErrorInfo(Me, New ErrorInfoEventArgs(_errorCode, _errorMessage))
 
                     Return (0)
@@ -163,14 +181,14 @@ Partial Public Class grdView
 
                     If _paperSize.Width * 25.4 / 1000 - _leftMargin - _rightMargin < 2 Then
                         _errorCode = 615
-                        _errorMessage = yr(_errorCode)
+                        _errorMessage = GetErrorMessage(_errorCode)
                         RaiseEvent ErrorInfo(Me, New ErrorInfoEventArgs(_errorCode, _errorMessage))
 
                         Return (0)
                     End If
                     If _paperSize.Height * 25.4 / 1000 - _topMargin - _bottomMargin < 2 Then
                         _errorCode = 616
-                        _errorMessage = yr(_errorCode)
+                        _errorMessage = GetErrorMessage(_errorCode)
                         RaiseEvent ErrorInfo(Me, New ErrorInfoEventArgs(_errorCode, _errorMessage))
 
                         Return (0)
@@ -183,14 +201,14 @@ Partial Public Class grdView
                     ' Check whether the Paper Width is Greater then the Paper Value that we had set
                     If _paperSize.Height * 25.4 / 1000 - _leftMargin - _rightMargin < 2 Then
                         _errorCode = 615
-                        _errorMessage = yr(_errorCode)
+                        _errorMessage = GetErrorMessage(_errorCode)
                         RaiseEvent ErrorInfo(Me, New ErrorInfoEventArgs(_errorCode, _errorMessage))
 
                         Return (0)
                     End If
                     If _paperSize.Width * 25.4 / 1000 - _topMargin - _bottomMargin < 2 Then
                         _errorCode = 616
-                        _errorMessage = yr(_errorCode)
+                        _errorMessage = GetErrorMessage(_errorCode)
                         RaiseEvent ErrorInfo(Me, New ErrorInfoEventArgs(_errorCode, _errorMessage))
 
                         Return (0)
@@ -211,7 +229,7 @@ Partial Public Class grdView
                 ' Check whether the Selected Paper is Available for the Current Printer or not 
                 If paper.Kind <> _paperSize.Kind Then
                     _errorCode = 613
-                    _errorMessage = yr(_errorCode)
+                    _errorMessage = GetErrorMessage(_errorCode)
                     RaiseEvent ErrorInfo(Me, New ErrorInfoEventArgs(_errorCode, _errorMessage))
 
                     Return (0)
@@ -223,14 +241,14 @@ Partial Public Class grdView
                     ' Check whether the Paper Width is Greater then the Paper Value that we had set
                     If paper.Width * 25.4 / 1000 - _leftMargin - _rightMargin < 2 Then
                         _errorCode = 615
-                        _errorMessage = yr(_errorCode)
+                        _errorMessage = GetErrorMessage(_errorCode)
                         RaiseEvent ErrorInfo(Me, New ErrorInfoEventArgs(_errorCode, _errorMessage))
 
                         Return (0)
                     End If
                     If paper.Height * 25.4 / 1000 - _topMargin - _bottomMargin < 2 Then
                         _errorCode = 616
-                        _errorMessage = yr(_errorCode)
+                        _errorMessage = GetErrorMessage(_errorCode)
                         RaiseEvent ErrorInfo(Me, New ErrorInfoEventArgs(_errorCode, _errorMessage))
 
                         Return (0)
@@ -241,14 +259,14 @@ Partial Public Class grdView
                     ' Check whether the Paper Width is Greater then the Paper Value that we had set
                     If paper.Height * 25.4 / 1000 - _leftMargin - _rightMargin < 2 Then
                         _errorCode = 615
-                        _errorMessage = yr(_errorCode)
+                        _errorMessage = GetErrorMessage(_errorCode)
                         RaiseEvent ErrorInfo(Me, New ErrorInfoEventArgs(_errorCode, _errorMessage))
 
                         Return (0)
                     End If
                     If paper.Width * 25.4 / 1000 - _topMargin - _bottomMargin < 2 Then
                         _errorCode = 616
-                        _errorMessage = yr(_errorCode)
+                        _errorMessage = GetErrorMessage(_errorCode)
                         RaiseEvent ErrorInfo(Me, New ErrorInfoEventArgs(_errorCode, _errorMessage))
 
                         Return (0)
@@ -284,7 +302,7 @@ Partial Public Class grdView
 
                 If rowStart > rowEnd Then
                     _errorCode = 617
-                    _errorMessage = yr(_errorCode)
+                    _errorMessage = GetErrorMessage(_errorCode)
                     RaiseEvent ErrorInfo(Me, New ErrorInfoEventArgs(_errorCode, _errorMessage))
 
                     Return (0)
@@ -321,7 +339,7 @@ Partial Public Class grdView
 
                 If colStart > colEnd Then
                     _errorCode = 617
-                    _errorMessage = yr(_errorCode)
+                    _errorMessage = GetErrorMessage(_errorCode)
                     RaiseEvent ErrorInfo(Me, New ErrorInfoEventArgs(_errorCode, _errorMessage))
 
                     Return (0)

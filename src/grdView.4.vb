@@ -381,7 +381,7 @@ Partial Public Class grdView
             ' The bar is shown only when the total width exceeds the grid and the boundary for the
             ' first scrollable column is still inside it.
             If GetGridWidth() > _gridBounds.Width Then
-                If GetLastColBoundary(_firstColumn + _fixedColumnCount) < _gridBounds.Width Then
+                If GetColumnLeft(_firstColumn + _fixedColumnCount) < _gridBounds.Width Then
                     HorizontalScrollEnabled = True
                 Else
                     HorizontalScrollEnabled = False
@@ -392,7 +392,7 @@ Partial Public Class grdView
             VerticalScrollEnabled = False
         ElseIf _scrollBars = RenteTia.ScrollBars.Vertical Then
             If GetGridHeight() > _gridBounds.Height Then
-                If GetLastRowBoundary(_firstRow + _fixedRowCount) < _gridBounds.Height Then
+                If GetRowTop(_firstRow + _fixedRowCount) < _gridBounds.Height Then
                     VerticalScrollEnabled = True
                 Else
                     VerticalScrollEnabled = False
@@ -404,7 +404,7 @@ Partial Public Class grdView
         ElseIf _scrollBars = RenteTia.ScrollBars.Both Then
             '// check the Horizontal scroll
             If GetGridWidth() > _gridBounds.Width Then
-                If GetLastColBoundary(_firstColumn + _fixedColumnCount) < _gridBounds.Width Then
+                If GetColumnLeft(_firstColumn + _fixedColumnCount) < _gridBounds.Width Then
                     HorizontalScrollEnabled = True
                 Else
                     HorizontalScrollEnabled = False
@@ -415,7 +415,7 @@ Partial Public Class grdView
 
             '// check the vertical scroll
             If GetGridHeight() > _gridBounds.Height Then
-                If GetLastRowBoundary(_firstRow + _fixedRowCount) < _gridBounds.Height Then
+                If GetRowTop(_firstRow + _fixedRowCount) < _gridBounds.Height Then
                     VerticalScrollEnabled = True
                 Else
                     VerticalScrollEnabled = False
@@ -430,7 +430,7 @@ Partial Public Class grdView
             If HorizontalScrollEnabled Then
                 If VerticalScrollEnabled = False Then
                     If GetGridHeight() > _gridBounds.Height - _horizontalScrollBar.Height Then
-                        If GetLastRowBoundary(_firstRow + _fixedRowCount) < _gridBounds.Height - _horizontalScrollBar.Height Then
+                        If GetRowTop(_firstRow + _fixedRowCount) < _gridBounds.Height - _horizontalScrollBar.Height Then
                             VerticalScrollEnabled = True
                         End If
                     End If
@@ -440,7 +440,7 @@ Partial Public Class grdView
             If HorizontalScrollEnabled = False Then
                 If VerticalScrollEnabled Then
                     If GetGridWidth() > _gridBounds.Width - _verticalScrollBar.Width Then
-                        If GetLastColBoundary(_firstColumn + _fixedColumnCount) < _gridBounds.Width - _verticalScrollBar.Width _
+                        If GetColumnLeft(_firstColumn + _fixedColumnCount) < _gridBounds.Width - _verticalScrollBar.Width _
                             Then HorizontalScrollEnabled = True
                     End If
                 End If
@@ -543,7 +543,7 @@ Partial Public Class grdView
                     _scrollLeftColumn = _firstColumn + _fixedColumnCount
                 End If
 
-                If _autoRedraw Then Redraw(True)
+                If _autoRedraw Then RedrawGrid(True)
 
                 ' The old map entry is compared before the map is cut to one slot below, so the
                 ' event fires only when the position actually moved. -1 fills the row argument, as
@@ -621,7 +621,7 @@ Partial Public Class grdView
                 End If
 
 
-                If _autoRedraw Then Redraw(True)
+                If _autoRedraw Then RedrawGrid(True)
 
                 If _scrollTopRow <> _scrollRowMap(_verticalScrollBar.Value) Then RaiseEvent Scroll(Me, New ScrollEventArgs(_scrollTopRow, -1))
 

@@ -72,18 +72,18 @@ Partial Public Class grdView
         ' cells get Offset -1. A range spanning the column loses one column.
         For merge = 0 To UBound(_mergedRanges, 1)
             If _mergedRanges(merge).IsAnchored = True Then
-                If index < _mergedRanges(merge).Bounds.StartColumn Then
-                    _mergedRanges(merge).Bounds.StartColumn -= 1
-                    _mergedRanges(merge).Bounds.EndColumn -= 1
-                ElseIf index = _mergedRanges(merge).Bounds.StartColumn Then
+                If index < _mergedRanges(merge).Range.StartColumn Then
+                    _mergedRanges(merge).Range.StartColumn -= 1
+                    _mergedRanges(merge).Range.EndColumn -= 1
+                ElseIf index = _mergedRanges(merge).Range.StartColumn Then
                     _mergedRanges(merge).IsAnchored = False
-                    For row = _mergedRanges(merge).Bounds.StartRow To _mergedRanges(merge).Bounds.EndRow
-                        For col = _mergedRanges(merge).Bounds.StartColumn To _mergedRanges(merge).Bounds.EndColumn
+                    For row = _mergedRanges(merge).Range.StartRow To _mergedRanges(merge).Range.EndRow
+                        For col = _mergedRanges(merge).Range.StartColumn To _mergedRanges(merge).Range.EndColumn
                             _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset = -1
                         Next
                     Next
-                ElseIf index > _mergedRanges(merge).Bounds.StartColumn AndAlso index <= _mergedRanges(merge).Bounds.EndColumn Then
-                    _mergedRanges(merge).Bounds.EndColumn -= 1
+                ElseIf index > _mergedRanges(merge).Range.StartColumn AndAlso index <= _mergedRanges(merge).Range.EndColumn Then
+                    _mergedRanges(merge).Range.EndColumn -= 1
                 End If
             End If
         Next merge
@@ -125,8 +125,8 @@ Partial Public Class grdView
                             _cursorState.MinSize.Height = _cursorState.MinWidth
                         Else
                             If candidate <> _emptyIndex Then
-                                _cursorState.MinSize.Width = _mergedRanges(_rows(_rowOrder(candidate)).CellDetails(_columnOrder(_cursorState.MinWidth)).Offset).Bounds.StartRow
-                                _cursorState.MinSize.Height = _mergedRanges(_rows(_rowOrder(candidate)).CellDetails(_columnOrder(_cursorState.MinWidth)).Offset).Bounds.StartColumn
+                                _cursorState.MinSize.Width = _mergedRanges(_rows(_rowOrder(candidate)).CellDetails(_columnOrder(_cursorState.MinWidth)).Offset).Range.StartRow
+                                _cursorState.MinSize.Height = _mergedRanges(_rows(_rowOrder(candidate)).CellDetails(_columnOrder(_cursorState.MinWidth)).Offset).Range.StartColumn
                             End If
                         End If
                     End If
@@ -164,8 +164,8 @@ Partial Public Class grdView
                             _cursorState.MaxSize.Height = _cursorState.MinHeight
                         Else
                             If candidate <> _emptyIndex Then
-                                _cursorState.MaxSize.Width = _mergedRanges(_rows(_rowOrder(candidate)).CellDetails(_columnOrder(_cursorState.MinHeight)).Offset).Bounds.StartRow
-                                _cursorState.MaxSize.Height = _mergedRanges(_rows(_rowOrder(candidate)).CellDetails(_columnOrder(_cursorState.MinHeight)).Offset).Bounds.StartColumn
+                                _cursorState.MaxSize.Width = _mergedRanges(_rows(_rowOrder(candidate)).CellDetails(_columnOrder(_cursorState.MinHeight)).Offset).Range.StartRow
+                                _cursorState.MaxSize.Height = _mergedRanges(_rows(_rowOrder(candidate)).CellDetails(_columnOrder(_cursorState.MinHeight)).Offset).Range.StartColumn
 
                                 ' A recomputed MaxSize equal to MinSize is cleared, so the same
                                 ' cell is not held in both.
@@ -332,7 +332,7 @@ Partial Public Class grdView
                 ElseIf index = selRange.FirstCol AndAlso index = selRange.LastCol Then
                     ' A range that was only the removed column resets the selection, and no
                     ' further ranges are adjusted.
-                    ResetSelection(_currentRow, newColumn)
+                    SetCurrentCell(_currentRow, newColumn)
                     Exit For
                 End If
             Next selRange
@@ -363,7 +363,7 @@ Partial Public Class grdView
 
         If redraw = True AndAlso _autoRedraw = True Then
 
-            RepaintGrid(True)
+            RedrawGrid(True)
 
         End If
 
@@ -388,7 +388,7 @@ Partial Public Class grdView
                         _rows(_rowOrder(start)).CellDetails(_columnOrder(col)).Caption = Nothing
                     Next
                     If _autoRedraw = True Then
-                        RepaintGrid(True)
+                        RedrawGrid(True)
                     End If
                 Else
                     For col = _firstRow To _columnCount - 1
@@ -401,9 +401,9 @@ Partial Public Class grdView
                     Else
                         _currentRow = -1
                     End If
-                    ResetSelection(_currentRow, _currentColumn)
+                    SetCurrentCell(_currentRow, _currentColumn)
                     If _autoRedraw = True Then
-                        RepaintGrid(True)
+                        RedrawGrid(True)
                     End If
 
                     _editActive = False
@@ -424,21 +424,21 @@ Partial Public Class grdView
         ' EndRow by count, and a block covering the range's tail cuts EndRow to start - 1.
         For idx = 0 To UBound(_mergedRanges, 1)
             If _mergedRanges(idx).IsAnchored = True Then
-                If start < _mergedRanges(idx).Bounds.StartRow AndAlso start + count <= _mergedRanges(idx).Bounds.StartRow Then
-                    _mergedRanges(idx).Bounds.StartRow -= count
-                    _mergedRanges(idx).Bounds.EndRow -= count
-                ElseIf start <= _mergedRanges(idx).Bounds.StartRow AndAlso start + count > _mergedRanges(idx).Bounds.StartRow Then
+                If start < _mergedRanges(idx).Range.StartRow AndAlso start + count <= _mergedRanges(idx).Range.StartRow Then
+                    _mergedRanges(idx).Range.StartRow -= count
+                    _mergedRanges(idx).Range.EndRow -= count
+                ElseIf start <= _mergedRanges(idx).Range.StartRow AndAlso start + count > _mergedRanges(idx).Range.StartRow Then
                     _mergedRanges(idx).IsAnchored = False
 
-                    For row = _mergedRanges(idx).Bounds.StartRow To _mergedRanges(idx).Bounds.EndRow
-                        For col = _mergedRanges(idx).Bounds.StartColumn To _mergedRanges(idx).Bounds.EndColumn
+                    For row = _mergedRanges(idx).Range.StartRow To _mergedRanges(idx).Range.EndRow
+                        For col = _mergedRanges(idx).Range.StartColumn To _mergedRanges(idx).Range.EndColumn
                             _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset = -1
                         Next
                     Next
-                ElseIf start > _mergedRanges(idx).Bounds.StartRow AndAlso start + count <= _mergedRanges(idx).Bounds.EndRow Then
-                    _mergedRanges(idx).Bounds.EndRow -= count
-                ElseIf start <= _mergedRanges(idx).Bounds.EndRow AndAlso start + count > _mergedRanges(idx).Bounds.EndRow Then
-                    _mergedRanges(idx).Bounds.EndRow = start - 1
+                ElseIf start > _mergedRanges(idx).Range.StartRow AndAlso start + count <= _mergedRanges(idx).Range.EndRow Then
+                    _mergedRanges(idx).Range.EndRow -= count
+                ElseIf start <= _mergedRanges(idx).Range.EndRow AndAlso start + count > _mergedRanges(idx).Range.EndRow Then
+                    _mergedRanges(idx).Range.EndRow = start - 1
                 End If
             End If
         Next idx
@@ -594,7 +594,7 @@ Partial Public Class grdView
                 Else
                     newRow = -1
                 End If
-                ResetSelection(newRow, _currentColumn)
+                SetCurrentCell(newRow, _currentColumn)
             Else
                 SortRowsByOrder(SortOrder.Ascending)
 
@@ -663,11 +663,11 @@ Partial Public Class grdView
 
                     ElseIf start <= selRange.FirstRow AndAlso start + count > selRange.LastRow Then
                         ' The last remaining range is not removed but replaced through
-                        ' ResetSelection.
+                        ' SetCurrentCell.
                         If _selectedRanges.Count > 1 Then
                             _selectedRanges.Remove(selRange.Label)
                         Else
-                            ResetSelection(newRow, _currentColumn)
+                            SetCurrentCell(newRow, _currentColumn)
                         End If
                     End If
                 Next selRange
@@ -712,7 +712,7 @@ Partial Public Class grdView
         End If
 
         If _autoRedraw = True Then
-            RepaintGrid(True)
+            RedrawGrid(True)
         End If
     End Sub
 

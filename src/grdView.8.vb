@@ -55,7 +55,7 @@ Partial Public Class grdView
                     If row >= _firstRow AndAlso col >= _firstColumn AndAlso _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
                         mergeRow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).range.StartRow
                         mergeCol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).range.StartColumn
-                        If CellEditable(mergeRow, mergeCol) Then
+                        If CanEditCell(mergeRow, mergeCol) Then
                             ' While a combo list is dropped down, hovering leaves the edit, the
                             ' scroll position and the hover cell untouched.
                             If _comboDropped Then
@@ -115,7 +115,7 @@ Partial Public Class grdView
                             mergeCol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).range.StartColumn
                             row = mergeRow
                             col = mergeCol
-                            If CellEditable(mergeRow, mergeCol) Then
+                            If CanEditCell(mergeRow, mergeCol) Then
                                 If mergeRow < _scrollTopRow AndAlso mergeRow >= _firstRow + _fixedRowCount AndAlso VerticalScrollEnabled Then
                                     ScrollRowToOffset(mergeRow)
                                 End If
@@ -135,7 +135,7 @@ Partial Public Class grdView
                         End If
                         ' A cell that is not editable can only act as a link. Any other kind of
                         ' cell that is not editable ignores the click.
-                        If Not CellEditable(row, col) Then
+                        If Not CanEditCell(row, col) Then
                             If cellKind = CellType.HyperLink Then
                                 Dim linkValue As Object
                                 ' The link text comes from GetCellValue for columns marked
@@ -361,7 +361,7 @@ Partial Public Class grdView
                             mergeCol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).range.StartColumn
                             row = mergeRow
                             col = mergeCol
-                            If CellEditable(mergeRow, mergeCol) Then
+                            If CanEditCell(mergeRow, mergeCol) Then
                                 If mergeRow < _scrollTopRow AndAlso mergeRow >= _firstRow + _fixedRowCount AndAlso VerticalScrollEnabled Then
                                     ScrollRowToOffset(mergeRow)
                                 End If
@@ -376,7 +376,7 @@ Partial Public Class grdView
                         Else
                             cellKind = _columns(_columnOrder(col)).Kind
                         End If
-                        If Not CellEditable(row, col) Then
+                        If Not CanEditCell(row, col) Then
                             If cellKind = CellType.HyperLink Then
                                 Dim linkValue As Object
                                 If _columns(_columnOrder(col)).IsSelected Then
@@ -582,7 +582,7 @@ Partial Public Class grdView
                             mergeCol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).range.StartColumn
                             row = mergeRow
                             col = mergeCol
-                            If CellEditable(mergeRow, mergeCol) Then
+                            If CanEditCell(mergeRow, mergeCol) Then
                                 If mergeRow < _scrollTopRow AndAlso mergeRow >= _firstRow + _fixedRowCount AndAlso VerticalScrollEnabled Then
                                     ScrollRowToOffset(mergeRow)
                                 End If
@@ -597,7 +597,7 @@ Partial Public Class grdView
                         Else
                             cellKind = _columns(_columnOrder(col)).Kind
                         End If
-                        If Not CellEditable(row, col) Then
+                        If Not CanEditCell(row, col) Then
                             If cellKind = CellType.HyperLink Then
                                 Dim linkValue As Object
                                 If _columns(_columnOrder(col)).IsSelected Then

@@ -88,7 +88,7 @@ Partial Public Class grdView
                 End If
                 If _autoRedraw Then
                     _rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).IsVisible = True
-                    RedrawSelection(False)
+                    RedrawGrid(False)
                 End If
                 If valueChanged Then RaiseEvent CellValueChanged(Me, New CellEventArgs(rowIndex, colIndex))
 
@@ -402,7 +402,7 @@ ApplyValue:  If valueChanged Then
 
         If _autoRedraw = True Then
             _rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).IsVisible = True
-            RedrawSelection(False)
+            RedrawGrid(False)
         End If
 
         ' AfterEdit fires on every successful commit, and CellValueChanged only when the stored
@@ -444,7 +444,7 @@ ApplyValue:  If valueChanged Then
                     _columns(h).ForeColor = newForeColor : Next
                 _cellForeColor = newForeColor
             End If
-            Dim defaultStyle As Integer = GetDefaultStyleIndex()
+            Dim defaultStyle As Integer = GetDefaultFormatIndex()
             'Если меняется количество столбцов
             Dim lastVisibleColumn As Integer, columnsChanged As Boolean = False
 
@@ -733,7 +733,7 @@ ApplyValue:  If valueChanged Then
                 Next
             End If
 
-            If _autoRedraw Then RedrawSelection(True)
+            If _autoRedraw Then RedrawGrid(True)
 
         Catch ex As Exception
             ' Any failure above comes out as a plain Exception carrying the message for code 610,

@@ -30,7 +30,7 @@ Partial Public Class grdView
                 MyBase.WndProc(m)
 
             Case 794 ' WM_THEMECHANGED
-                If _autoRedraw Then Call RedrawSelection(True)
+                If _autoRedraw Then Call RedrawGrid(True)
                 MyBase.WndProc(m)
 
             ' A wParam of 1 means the window is being activated. The grid's input context is
@@ -112,9 +112,9 @@ Partial Public Class grdView
         _defaultFillColor = Color.White
         _defaultForeColor = Color.Black
         _defaultWorkspaceColor = SystemColors.AppWorkspace
-        _defaultAltBackColor = Color.Empty
-        _defaultAltForeColor = Color.Empty
-        _defaultHeaderBackColor = Color.Empty
+        _defaultFixedForeColor = Color.Empty
+        _defaultFrozenBackColor = Color.Empty
+        _defaultFrozenForeColor = Color.Empty
         _defaultSelectionBackColor = SystemColors.Highlight
         _defaultSelectionForeColor = SystemColors.HighlightText
         _defaultGridLineColor = ColorTranslator.FromOle(12566463)
@@ -217,17 +217,17 @@ Partial Public Class grdView
         ResizeBehavior = _defaultResizeMode
         _extendToLastRow = _defaultAllowBigSelection
         _multiSelect = _defaultAllowSelection
-        _useAlternateBackColor = _defaultUseAlternate
+        _alternateRows = _defaultUseAlternate
         _selectionMode = _defaultSelectionMode
         _cellBackColor = _defaultBackColor
         _workspaceColor = _defaultWorkspaceColor
-        _cellFillColor = _defaultFillColor
+        _cellBackColorAlt = _defaultFillColor
         _selectionBackColor = _defaultSelectionBackColor
-        _altForeColor = _defaultAltForeColor
+        _frozenBackColor = _defaultFrozenBackColor
         _cellForeColor = _defaultForeColor
-        _headerBackColor = _defaultHeaderBackColor
+        _frozenForeColor = _defaultFrozenForeColor
         _selectionForeColor = _defaultSelectionForeColor
-        _altBackColor = _defaultAltBackColor
+        _fixedForeColor = _defaultFixedForeColor
         _gridLineColor = _defaultGridLineColor
         _gridLines = _defaultGridLines
         _gridLineWidth = _defaultGridLineWidth
@@ -620,7 +620,7 @@ Partial Public Class grdView
     ''' </summary>
     Private Sub DrawVerticalDashes(ByRef g As Graphics, ByRef x As Integer, ByRef y As Integer, ByRef limit As Integer, ByRef vertical As Boolean, ByRef skipPrevious As Boolean, ByRef skipCurrent As Boolean)
         Dim i As Integer
-        Dim hdc As Integer = CInt(g.GetHdc())
+        Dim hdc As IntPtr = g.GetHdc()
         ' SetROP2 returns the previous mix mode, or 0 if it fails, so the mode is restored
         ' only when a real previous value came back.
         Dim oldRop As Integer = modWin32API.SetROP2(CType(hdc, IntPtr), 10)
@@ -662,7 +662,7 @@ Partial Public Class grdView
     ''' </summary>
     Private Sub DrawHorizontalDashes(ByRef g As Graphics, ByRef x As Integer, ByRef y As Integer, ByRef limit As Integer, ByRef vertical As Boolean, ByRef skipPrevious As Boolean, ByRef skipCurrent As Boolean)
         Dim i As Integer
-        Dim hdc As Integer = CInt(g.GetHdc())
+        Dim hdc As IntPtr = g.GetHdc()
         Dim oldRop As Integer = modWin32API.SetROP2(CType(hdc, IntPtr), 10)
         If Not skipPrevious Then
             If vertical Then
