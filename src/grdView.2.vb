@@ -104,15 +104,18 @@ Partial Public Class grdView
         brush.Dispose()
     End Sub
     Private Sub ScrollDeviceContext(ByRef g As Graphics, ByRef dx As Integer, ByRef dy As Integer, ByRef scrollRect As modWin32API.Rect, ByRef clipRect As modWin32API.Rect)
-        Dim hdc As IntPtr
-        ' Do not draw through g until ReleaseHdc, because GDI+ calls fail while the handle is
-        ' held.
-        hdc = g.GetHdc()
-        Dim updateRect As New modWin32API.Rect
-        ' The area left uncovered by the scroll is not reported back, so the caller must repaint
-        ' it.
-        modWin32API.ScrollDC(hdc, dx, dy, scrollRect, clipRect, 0, updateRect)
-        g.ReleaseHdc(hdc)
+        ' The buffer's pixels in scrollRect move by dx, dy, clipped to clipRect. A device-context
+        ' scroll moves nothing where GDI+ draws the buffer itself (Mono), so a snapshot of the
+        ' buffer is drawn back shifted. The area left uncovered is not reported back, so the
+        ' caller must repaint it.
+        Using snapshot As New Bitmap(Math.Max(1, Width), Math.Max(1, Height))
+            Using snapshotGraphics As Graphics = Graphics.FromImage(snapshot)
+                DragBuffer.Render(snapshotGraphics)
+            End Using
+            g.SetClip(Rectangle.FromLTRB(clipRect.Left, clipRect.Top, clipRect.Right, clipRect.Bottom))
+            g.DrawImage(snapshot, scrollRect.Left + dx, scrollRect.Top + dy, Rectangle.FromLTRB(scrollRect.Left, scrollRect.Top, scrollRect.Right, scrollRect.Bottom), GraphicsUnit.Pixel)
+            g.ResetClip()
+        End Using
     End Sub
 #End Region
 End Class

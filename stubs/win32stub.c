@@ -58,10 +58,29 @@ int GetLocaleInfoA(int locale, int lctype, char *data, int cch)
 }
 
 /* user32: timers. Each SetTimer starts a thread that posts WM_TIMER (wParam = the id) to the
- * window at the interval; SetTimer on the same window and id replaces it, KillTimer stops it. */
+ * window at the interval; SetTimer on the same window and id replaces it, KillTimer stops it,
+ * and so does the window's end, as DestroyWindow ends its timers. */
 #define MAX_TIMERS 64
 static struct { intptr_t hwnd; int id, ms, on; uint32_t gen; } timers[MAX_TIMERS];
 static pthread_mutex_t timer_lock = PTHREAD_MUTEX_INITIALIZER;
+
+/* Whether the driver still holds the window (System.Windows.Forms.Hwnd.ObjectFromHandle) and has
+ * not destroyed it (its zombie flag). */
+static int window_alive(intptr_t hwnd)
+{
+    MonoImage *image = mono_image_loaded("System.Windows.Forms");
+    MonoClass *hwndclass = image ? mono_class_from_name(image, "System.Windows.Forms", "Hwnd") : NULL;
+    MonoMethod *find = hwndclass ? mono_class_get_method_from_name(hwndclass, "ObjectFromHandle", 1) : NULL;
+    MonoClassField *zombie = hwndclass ? mono_class_get_field_from_name(hwndclass, "zombie") : NULL;
+    MonoObject *exc = NULL, *found;
+    MonoBoolean dead = 0;
+    void *args[] = { &hwnd };
+    if (!find) return 1;
+    found = mono_runtime_invoke(find, NULL, args, &exc);
+    if (exc) return 1;
+    if (found && zombie) mono_field_get_value(found, zombie, &dead);
+    return found && !dead;
+}
 
 static void *timer_thread(void *arg)
 {
@@ -82,6 +101,12 @@ static void *timer_thread(void *arg)
         hwnd = timers[slot].hwnd;
         wparam = timers[slot].id;
         pthread_mutex_unlock(&timer_lock);
+        if (live && !window_alive(hwnd)) {
+            pthread_mutex_lock(&timer_lock);
+            if (timers[slot].gen == gen) timers[slot].on = 0;
+            pthread_mutex_unlock(&timer_lock);
+            live = 0;
+        }
         if (!live) break;
         void *args[] = { &hwnd, &msg, &wparam, &lparam };
         xplatui("PostMessage", 4, args);
@@ -209,7 +234,6 @@ int SetRect(RECT *rc, int left, int top, int right, int bottom)
 
 /* Drawing straight on a device context: a renderer's work, nothing is drawn here. */
 int DrawFocusRect(intptr_t hdc, RECT *rc) { return 1; }
-int ScrollDC(intptr_t hdc, int dx, int dy, RECT *scroll, RECT *clip, int rgn, RECT *update) { return 1; }
 int SetPixel(intptr_t hdc, int x, int y, int color) { return color; }
 int SetROP2(intptr_t hdc, int mode) { return 13; /* R2_COPYPEN */ }
 int GetDeviceCaps(intptr_t hdc, int index) { return 0; /* PHYSICALOFFSETX/Y */ }
