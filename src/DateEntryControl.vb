@@ -96,6 +96,27 @@ Partial Friend Class DateEntryControl : Inherits UserControl
     Private _bufferContext As BufferedGraphicsContext
     Private _buffer As BufferedGraphics
 
+    ''' <summary>
+    ''' Sets what the control reads before any value or drop-down: the buffer context and a first
+    ''' buffer at the designer size of the popup (the first drop-down replaces it at 256 by 188),
+    ''' the 42 calendar cells, the "-" separator that the designer labels and the Value setter
+    ''' write, and no pressed cell. The buffer is freed with the control.
+    ''' </summary>
+    Public Sub New()
+        ' The cells come first: InitializeComponent sizes the popup, and its Resize lays them out.
+        ReDim _days(41)
+        InitializeComponent()
+        _bufferContext = BufferedGraphicsManager.Current
+        _buffer = _bufferContext.Allocate(CalendarPopup.CreateGraphics(), CalendarPopup.ClientRectangle)
+        _dateSeparator = "-"
+        _value = ""
+        _pressedDayIndex = -1
+        _activeField = 1
+        _isDateField = True
+        _raiseEvents = True
+        AddHandler Me.Disposed, AddressOf PopupCloseTimer_Tick
+    End Sub
+
     Private Sub PopupCloseTimer_Tick(sender As Object, e As EventArgs)
         RepeatTimer.Enabled = False
         _buffer.Dispose()
@@ -1980,7 +2001,24 @@ Partial Friend Class DateEntryControl : Inherits UserControl
 
     End Sub
 
+    ''' <summary>
+    ''' Lays out what DrawCalendar and the mouse handlers test, around the fixed text positions
+    ''' of DrawCalendar: the header band with the month (x 55) and year (x 165) and an up/down
+    ''' pair right of each, the body below it, six rows of seven 36 px day cells under the weekday
+    ''' line at y 57, and the today link under them.
+    ''' </summary>
     Private Sub CalendarPopup_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles CalendarPopup.Resize
+        Dim index As Integer
+        _headerRect = New Rectangle(0, 0, CalendarPopup.Width - 1, 35)
+        _bodyRect = New Rectangle(0, 35, CalendarPopup.Width - 1, CalendarPopup.Height - 36)
+        _nextMonthRect = New Rectangle(150, 10, 14, 9)
+        _previousMonthRect = New Rectangle(150, 20, 14, 9)
+        _nextYearRect = New Rectangle(201, 10, 14, 9)
+        _previousYearRect = New Rectangle(201, 20, 14, 9)
+        For index = 0 To 41
+            _days(index).Bounds = New Rectangle((index Mod 7) * 36, 60 + (index \ 7) * 17, 36, 17)
+        Next index
+        _todayRect = New Rectangle(10, 167, 150, 15)
     End Sub
 
     Private Sub DrawNavigationButtons(ByRef g As Graphics)

@@ -141,6 +141,9 @@ Friend Class MaskedTextInput
             ' filtered text inserted below reaches the box. It is set even when the paste is
             ' refused or the box is read-only.
             _cntrlkey = True
+            ' Handled keeps the box's own shortcut handling (Mono's TextBoxBase runs it after
+            ' KeyDown) from pasting a second time, unfiltered. The same holds for C, X and A.
+            e.Handled = True
             If Me.ReadOnly = True Then Exit Sub
             s = My.Computer.Clipboard.GetText
             For i = 1 To s.Length
@@ -198,12 +201,15 @@ Friend Class MaskedTextInput
             End If
             Me.SelectedText = s
         ElseIf e.KeyCode = Keys.C And e.Control Then
+            e.Handled = True
             If Not String.IsNullOrEmpty(Me.SelectedText) Then My.Computer.Clipboard.SetText(Me.SelectedText)
         ElseIf e.KeyCode = Keys.X And e.Control Then
             ' Cut only removes the selection when the box is editable. Copy works even when
             ' read-only.
+            e.Handled = True
             If Not String.IsNullOrEmpty(Me.SelectedText) And Me.ReadOnly = False Then My.Computer.Clipboard.SetText(Me.SelectedText) : Me.SelectedText = ""
         ElseIf e.KeyCode = Keys.A And e.Control Then
+            e.Handled = True
             Me.SelectionStart = 0
             Me.SelectionLength = Len(Me.Text)
         End If

@@ -23,7 +23,7 @@ Partial Friend Class PageSetupDialog
   _grid = grid
   ' Stays 0 unless OkButton_Click passes every check; Cancel or closing the window leaves it 0, so
   ' after the dialog closes 1 means the settings were applied.
-  _grid.btb = 0
+  _grid.PageSetupApplied = 0
 
   'Set language
   PageTab.Text = GetProfileString("PageSetupDlg", "Page", "Page", _grid.LanguageConfig)
@@ -516,7 +516,7 @@ Partial Friend Class PageSetupDialog
   _grid.RightFooterFont = RightFooterBox.Font.Clone
 
   ' Set last, after every value is written.
-  _grid.btb = 1
+  _grid.PageSetupApplied = 1
   Close()
  End Sub
 

@@ -49,7 +49,7 @@ Friend Class PrintDialog
         PrinterComboBox.SelectedIndex = m_IndxSelectPrinter
 
         ' The From box keeps its designer default of 1.
-        ToPageTextBox.Text = m_Grid.zf
+        ToPageTextBox.Text = m_Grid.PageCount
 
         CopiesNumericUpDown.Value = 1
 
@@ -147,16 +147,16 @@ Friend Class PrintDialog
             ' Val gives 0 for empty or non-numeric text, so an empty box fails the "< 1" test.
             ' Checks run From bounds, then order, then To bounds. For example, From 5 and To 3
             ' gets the 'From' message and focus moves to To.
-            If Val(FromPageTextBox.Text) < 1 Or Val(FromPageTextBox.Text) > m_Grid.zf Then
-                MsgBox("This value is not within the page range." & vbNewLine & "Enter a number between 1 and " & m_Grid.zf & ".", MsgBoxStyle.OkOnly + MsgBoxStyle.Critical, "RenteTia")
+            If Val(FromPageTextBox.Text) < 1 Or Val(FromPageTextBox.Text) > m_Grid.PageCount Then
+                MsgBox("This value is not within the page range." & vbNewLine & "Enter a number between 1 and " & m_Grid.PageCount & ".", MsgBoxStyle.OkOnly + MsgBoxStyle.Critical, "RenteTia")
                 FromPageTextBox.Focus()
                 Exit Sub
             ElseIf Val(FromPageTextBox.Text) > Val(ToPageTextBox.Text) Then
                 MsgBox("The 'From' value cannot be greater than the 'To' value.", MsgBoxStyle.OkOnly + MsgBoxStyle.Critical, "RenteTia")
                 ToPageTextBox.Focus()
                 Exit Sub
-            ElseIf Val(ToPageTextBox.Text) < 1 Or Val(ToPageTextBox.Text) > m_Grid.zf Then
-                MsgBox("This value is not within the page range." & vbNewLine & "Enter a number between 1 and " & m_Grid.zf & ".", MsgBoxStyle.OkOnly + MsgBoxStyle.Critical, "RenteTia")
+            ElseIf Val(ToPageTextBox.Text) < 1 Or Val(ToPageTextBox.Text) > m_Grid.PageCount Then
+                MsgBox("This value is not within the page range." & vbNewLine & "Enter a number between 1 and " & m_Grid.PageCount & ".", MsgBoxStyle.OkOnly + MsgBoxStyle.Critical, "RenteTia")
                 ToPageTextBox.Focus()
                 Exit Sub
             End If
@@ -165,11 +165,11 @@ Friend Class PrintDialog
 
         If AllRadio.Checked Then
             ' The copies control has a minimum of 1, so at least one copy is requested.
-            m_Grid.PrintPages(1, m_Grid.zf, CopiesNumericUpDown.Value, CollateCheckBox.Checked)
+            m_Grid.PrintPages(1, m_Grid.PageCount, CopiesNumericUpDown.Value, CollateCheckBox.Checked)
         Else
             If CurrentPageRadio.Checked Then
                 ' The same page is passed as both bounds, so a single page prints.
-                m_Grid.PrintPages(My.Forms.xv.getCurrentPage, My.Forms.xv.getCurrentPage, CopiesNumericUpDown.Value, CollateCheckBox.Checked)
+                m_Grid.PrintPages(My.Forms.PrintPreviewForm.getCurrentPage, My.Forms.PrintPreviewForm.getCurrentPage, CopiesNumericUpDown.Value, CollateCheckBox.Checked)
             Else
                 m_Grid.PrintPages(Val(FromPageTextBox.Text), Val(ToPageTextBox.Text), CopiesNumericUpDown.Value, CollateCheckBox.Checked)
             End If
@@ -199,14 +199,14 @@ Friend Class PrintDialog
         Dim oProp As Management.PropertyDataCollection.PropertyDataEnumerator
         Dim objPrintCap As Object = ""
 
-        ' This is the local machine's default WMI namespace, where Win32_Printer lists the
-        ' printers.
-        objTemp.Scope = New Management.ManagementScope("\\" & "." & "\root\cimv2")
         oPlatform = _
         New Management.ManagementObjectSearcher("SELECT * FROM  " & "Win32_Printer")
-        oPlatform.Scope = objTemp.Scope
 
         Try
+            ' This is the local machine's default WMI namespace, where Win32_Printer lists the
+            ' printers. Where WMI is missing (Mono), setting the scope throws and the labels stay empty.
+            objTemp.Scope = New Management.ManagementScope("\\" & "." & "\root\cimv2")
+            oPlatform.Scope = objTemp.Scope
             oCol = oPlatform.Get
             For Each oObj In oCol
                 'loop through all the properties of this System item

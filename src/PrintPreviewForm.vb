@@ -181,7 +181,7 @@ Friend Class PrintPreviewForm
         ElseIf bShowPrintButton And Not bShowPageSetupButton Then
             PageSetupButton.Visible = False
         End If
-        PageCountBox.Text = "/" & grid.zf
+        PageCountBox.Text = "/" & grid.PageCount
         ' A width or height of zero or less maximizes the window, and the position arguments are
         ' then ignored.
         If intWidth <= 0 Or intHeight <= 0 Then
@@ -198,16 +198,16 @@ Friend Class PrintPreviewForm
         currentPage = 1
         RefreshPreview()
 
-        ' Rule for the navigation buttons: both are off when grid.zf is 1 or less; Previous is off
-        ' on page 1; Next is off on page grid.zf. The same block appears in three handlers and
+        ' Rule for the navigation buttons: both are off when grid.PageCount is 1 or less; Previous is off
+        ' on page 1; Next is off on page grid.PageCount. The same block appears in three handlers and
         ' must be kept in sync.
-        If grid.zf <= 1 Then
+        If grid.PageCount <= 1 Then
             PreviousPageButton.Enabled = False
             NextPageButton.Enabled = False
         ElseIf currentPage = 1 Then
             PreviousPageButton.Enabled = False
             NextPageButton.Enabled = True
-        ElseIf currentPage = grid.zf Then
+        ElseIf currentPage = grid.PageCount Then
             PreviousPageButton.Enabled = True
             NextPageButton.Enabled = False
         Else
@@ -329,9 +329,9 @@ Friend Class PrintPreviewForm
             Exit Sub
         ElseIf keyCode = Asc(Chr(8)) Then
         ElseIf keyCode = Asc(Chr(13)) Then  'VK_RETURN
-            ' Val gives 0 for empty or non-numeric text, so such input falls outside 1 to grid.zf
+            ' Val gives 0 for empty or non-numeric text, so such input falls outside 1 to grid.PageCount
             ' and reverts to the current page.
-            If Val(PageNumberBox.Text) < 1 Or Val(PageNumberBox.Text) > grid.zf Then
+            If Val(PageNumberBox.Text) < 1 Or Val(PageNumberBox.Text) > grid.PageCount Then
                 PageNumberBox.Text = currentPage
                 PageNumberBox.SelectionStart = 0
                 PageNumberBox.SelectionLength = PageNumberBox.Text.Length
@@ -342,16 +342,16 @@ Friend Class PrintPreviewForm
                 ' recomputed either way.
                 If currentPage <> Val(PageNumberBox.Text) Then
                     currentPage = Val(PageNumberBox.Text)
-                    grid.bnh(backBuffer.Graphics, currentPage, zoomRate, 1)
+                    grid.DrawPrintPage(backBuffer.Graphics, currentPage, zoomRate, 1)
                     backBuffer.Render(PagePreview.CreateGraphics)
                 End If
-                If grid.zf <= 1 Then
+                If grid.PageCount <= 1 Then
                     PreviousPageButton.Enabled = False
                     NextPageButton.Enabled = False
                 ElseIf currentPage = 1 Then
                     PreviousPageButton.Enabled = False
                     NextPageButton.Enabled = True
-                ElseIf currentPage = grid.zf Then
+                ElseIf currentPage = grid.PageCount Then
                     PreviousPageButton.Enabled = True
                     NextPageButton.Enabled = False
                 Else
@@ -374,10 +374,10 @@ Friend Class PrintPreviewForm
         ' the page has been drawn into the buffer.
         PagePreview.Visible = False
         ShadowPage.Visible = False
-        ' The preview's width comes from grid.yy and its height from grid.yx, scaled by zoomRate /
+        ' The preview's width comes from grid.PageWidthPixels and its height from grid.PageHeightPixels, scaled by zoomRate /
         ' 100 and rounded to whole pixels.
-        PagePreview.Width = grid.yy * scale
-        PagePreview.Height = grid.yx * scale
+        PagePreview.Width = grid.PageWidthPixels * scale
+        PagePreview.Height = grid.PageHeightPixels * scale
         bufferContext.MaximumBuffer = New Size(PagePreview.Width + 1, PagePreview.Height + 1)
         If Not backBuffer Is Nothing Then
             backBuffer.Dispose()
@@ -429,7 +429,7 @@ Friend Class PrintPreviewForm
         ShadowPage.Top = PagePreview.Top + 3
         ' The page is drawn once into the back buffer. After that, Paint only copies the buffer,
         ' so repaints do not redraw the grid.
-        grid.bnh(backBuffer.Graphics, currentPage, zoomRate, 1)
+        grid.DrawPrintPage(backBuffer.Graphics, currentPage, zoomRate, 1)
         backBuffer.Render(PagePreview.CreateGraphics)
         PagePreview.Visible = True
         ShadowPage.Visible = True
@@ -449,18 +449,18 @@ Friend Class PrintPreviewForm
         End If
         NextPageButton.Enabled = True
         PageNumberBox.Text = currentPage
-        grid.bnh(backBuffer.Graphics, currentPage, zoomRate, 1)
+        grid.DrawPrintPage(backBuffer.Graphics, currentPage, zoomRate, 1)
         backBuffer.Render(PagePreview.CreateGraphics)
     End Sub
     Private Sub NextPageButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles NextPageButton.Click
         currentPage = currentPage + 1
-        ' Next is disabled on reaching grid.zf, so currentPage cannot pass it through this button.
-        If currentPage = grid.zf Then
+        ' Next is disabled on reaching grid.PageCount, so currentPage cannot pass it through this button.
+        If currentPage = grid.PageCount Then
             NextPageButton.Enabled = False
         End If
         PreviousPageButton.Enabled = True
         PageNumberBox.Text = currentPage
-        grid.bnh(backBuffer.Graphics, currentPage, zoomRate, 1)
+        grid.DrawPrintPage(backBuffer.Graphics, currentPage, zoomRate, 1)
         backBuffer.Render(PagePreview.CreateGraphics)
     End Sub
     Private Sub PageSetupButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles PageSetupButton.Click
@@ -481,32 +481,32 @@ Friend Class PrintPreviewForm
             grid.PrinterName = document.PrinterSettings.PrinterName
         End If
 
-        xt.ads(grid)
+        My.Forms.PageSetupDialog.LoadGridSettings(grid)
 
-        xt.ShowDialog()
+        My.Forms.PageSetupDialog.ShowDialog()
 
-        ' When grid.btb or grid.PageCount is 0 after the dialog, the preview is left exactly as it
+        ' When grid.PageSetupApplied or grid.PageCount is 0 after the dialog, the preview is left exactly as it
         ' was.
-        If grid.btb = 0 Then
+        If grid.PageSetupApplied = 0 Then
             Exit Sub
         End If
         If grid.PageCount = 0 Then
             Exit Sub
         End If
-        PageCountBox.Text = "/" & grid.zf
-        ' Page setup can reduce grid.zf, so the current page is clamped to the new last page.
-        If currentPage > grid.zf Then
-            currentPage = grid.zf
+        PageCountBox.Text = "/" & grid.PageCount
+        ' Page setup can reduce grid.PageCount, so the current page is clamped to the new last page.
+        If currentPage > grid.PageCount Then
+            currentPage = grid.PageCount
         End If
         PageNumberBox.Text = currentPage
         RefreshPreview()
-        If grid.zf <= 1 Then
+        If grid.PageCount <= 1 Then
             PreviousPageButton.Enabled = False
             NextPageButton.Enabled = False
         ElseIf currentPage = 1 Then
             PreviousPageButton.Enabled = False
             NextPageButton.Enabled = True
-        ElseIf currentPage = grid.zf Then
+        ElseIf currentPage = grid.PageCount Then
             PreviousPageButton.Enabled = True
             NextPageButton.Enabled = False
         Else
@@ -554,10 +554,10 @@ Friend Class PrintPreviewForm
         Dim intY As Integer
 
         ' The / is floating-point division, and the result rounds on assignment to Integer. For
-        ' example, a 600 by 500 panel with grid.yy 800 and grid.yx 1000 gives intX 69 and intY 45,
+        ' example, a 600 by 500 panel with grid.PageWidthPixels 800 and grid.PageHeightPixels 1000 gives intX 69 and intY 45,
         ' so the zoom is 45%. Fifty pixels are reserved in each direction.
-        intX = (PreviewPanel.Width - 50) / grid.yy * 100
-        intY = (PreviewPanel.Height - 50) / grid.yx * 100
+        intX = (PreviewPanel.Width - 50) / grid.PageWidthPixels * 100
+        intY = (PreviewPanel.Height - 50) / grid.PageHeightPixels * 100
         If intX < intY Then
             zoomRate = intX
         Else
@@ -577,12 +577,12 @@ Friend Class PrintPreviewForm
             Exit Sub
         End If
 
-        xu.ads(grid)
+        My.Forms.PrintDialog.LoadGrid(grid)
 
-        xu.ShowDialog()
+        My.Forms.PrintDialog.ShowDialog()
     End Sub
     Private Sub PagePreview_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles PagePreview.Paint
-        ' The content changes only where grid.bnh redraws the buffer. This handler just puts the
+        ' The content changes only where grid.DrawPrintPage redraws the buffer. This handler just puts the
         ' current buffer on screen.
         backBuffer.Render(e.Graphics)
     End Sub

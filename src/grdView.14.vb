@@ -816,8 +816,8 @@ Partial Public Class grdView
         SetDataSource(_dataSource, _dataMember)
     End Sub
     ''' <summary>
-    ''' A Nothing source is accepted, which allows unbinding. A non-empty data member must name a
-    ''' property of the source's items.
+    ''' True when a new source must start with an empty data member: a Nothing source (unbinding),
+    ''' or a member that names no property of the source's items. A member that fits is kept.
     ''' </summary>
     Private Function CanBindDataSource(ByVal source As Object) As Boolean
         If Not Me.Created Then
@@ -836,7 +836,7 @@ Partial Public Class grdView
 
             Dim p As PropertyDescriptorCollection = lm.GetItemProperties()
             If _dataMember.Length <> 0 AndAlso _
-               p(_dataMember) Is Nothing Then
+               p(_dataMember) IsNot Nothing Then
                 Return False
             End If
         End If

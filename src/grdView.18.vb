@@ -704,7 +704,7 @@ Partial Public Class grdView
                         End If
                     Next
                     If Not skipTimer Then
-                        ResizeMousePosition = MousePosition
+                        _dragMousePosition = MousePosition
                         StartTimer(_dragStartCode, 500)
                     End If
                 End If
@@ -724,7 +724,7 @@ Partial Public Class grdView
                         End If
                     Next
                     If Not skipTimer Then
-                        ResizeMousePosition = MousePosition
+                        _dragMousePosition = MousePosition
                         StartTimer(_dragStartCode, 500)
                     End If
                 End If
@@ -1256,7 +1256,7 @@ Partial Public Class grdView
                         End If
                     Next
                     If Not skipTimer Then
-                        ResizeMousePosition = MousePosition
+                        _dragMousePosition = MousePosition
                         StartTimer(_dragStartCode, 500)
                     End If
                 End If
@@ -1277,7 +1277,7 @@ Partial Public Class grdView
                         End If
                     Next
                     If Not skipTimer Then
-                        ResizeMousePosition = MousePosition
+                        _dragMousePosition = MousePosition
                         StartTimer(_dragStartCode, 500)
                     End If
                 End If

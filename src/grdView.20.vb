@@ -81,7 +81,7 @@ Partial Public Class grdView
                 DragBuffer.Render(CreateGraphics())
                 ' If the width is unchanged, no width is written and nothing is redrawn, but
                 ' AfterUserResize is still raised.
-                If ColumnResizeWidth <> _columns(_columnOrder(ColumnResizeStart)).Height Then
+                If ColumnResizeDelta <> _columns(_columnOrder(ColumnResizeStart)).Height Then
                     ' The new width spreads only over the first selected range, and only if the
                     ' dragged column lies inside it. Example: range columns 2..4, drag column 3 to
                     ' 80, and columns 2, 3 and 4 all become 80. Drag column 6 and only column 6
@@ -90,16 +90,16 @@ Partial Public Class grdView
                         If _selectedRanges.Count > 0 Then
                             If ColumnResizeStart >= _selectedRanges(1).FirstCol AndAlso ColumnResizeStart <= _selectedRanges(1).LastCol Then
                                 For a = _selectedRanges(1).FirstCol To _selectedRanges(1).LastCol
-                                    _columns(_columnOrder(a)).Height = ColumnResizeWidth
+                                    _columns(_columnOrder(a)).Height = ColumnResizeDelta
                                 Next
                             Else
-                                _columns(_columnOrder(ColumnResizeStart)).Height = ColumnResizeWidth
+                                _columns(_columnOrder(ColumnResizeStart)).Height = ColumnResizeDelta
                             End If
                         Else
-                            _columns(_columnOrder(ColumnResizeStart)).Height = ColumnResizeWidth
+                            _columns(_columnOrder(ColumnResizeStart)).Height = ColumnResizeDelta
                         End If
                     Else
-                        _columns(_columnOrder(ColumnResizeStart)).Height = ColumnResizeWidth
+                        _columns(_columnOrder(ColumnResizeStart)).Height = ColumnResizeDelta
                     End If
                     UpdateScrollBars()
                     If _autoRedraw Then

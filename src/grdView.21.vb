@@ -479,10 +479,10 @@ Partial Public Class grdView
 			_selectedRanges.Clear()
 			_selectedRanges.Add(selectionItem, selectionItem.Label)
 			needRedraw = True
-			' Down scrolls by one step whenever the new row is not hidden and the bar is below
+			' Down scrolls by one step when the new row is not in view and the bar is below
 			' its maximum, rather than testing the row map as Up does. RedrawGrid is
 			' skipped then.
-			If VerticalScrollEnabled AndAlso Not IsRowHidden(newRow) AndAlso _verticalScrollBar.Value < _verticalScrollBar.Maxinum Then
+			If VerticalScrollEnabled AndAlso Not IsRowInView(newRow) AndAlso _verticalScrollBar.Value < _verticalScrollBar.Maxinum Then
 				_verticalScrollBar.Value = _verticalScrollBar.Value + 1
 				needRedraw = False
 			End If
@@ -558,7 +558,7 @@ Partial Public Class grdView
 			_selectedRanges.Clear()
 			_selectedRanges.Add(selectionItem, selectionItem.Label)
 			needRedraw = True
-			If VerticalScrollEnabled AndAlso Not IsRowHidden(newRow) AndAlso _verticalScrollBar.Value < _verticalScrollBar.Maxinum Then
+			If VerticalScrollEnabled AndAlso Not IsRowInView(newRow) AndAlso _verticalScrollBar.Value < _verticalScrollBar.Maxinum Then
 				_verticalScrollBar.Value = _verticalScrollBar.Value + 1
 				needRedraw = False
 			End If

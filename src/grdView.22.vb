@@ -973,6 +973,10 @@ Partial Public Class grdView
     ''' reset.
     ''' </summary>
     Protected Overrides Sub OnEnter(ByVal e As EventArgs)
+        ' Mono raises Enter again whenever focus moves between the grid and its own editors; only
+        ' the first Enter after a Leave enters the grid.
+        If _focusEntered Then Return
+        _focusEntered = True
         If Not _skipEnterFocus Then
             MyBase.OnEnter(e)
             If _currentRow >= 0 AndAlso _currentRow < _rowCount AndAlso _currentColumn >= 0 AndAlso _currentColumn < _columnCount Then

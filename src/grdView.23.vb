@@ -28,6 +28,7 @@ Partial Public Class grdView
     ''' here runs while CausesValidation is True.
     ''' </summary>
     Protected Overrides Sub OnLeave(ByVal e As EventArgs)
+        _focusEntered = False
 
         If Not CausesValidation Then
 

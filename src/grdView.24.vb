@@ -745,6 +745,9 @@ Partial Public Class grdView
             ' The range is widened to include any merged range before merging.
             ExpandRangeToMerged(MergeArea)
             MergeInRange(MergeArea.StartRow, MergeArea.StartColumn, MergeArea.EndRow, MergeArea.EndColumn)
+            ' A current cell inside the new block gets the whole block selected, as SelectCell
+            ' gives it when the block is picked.
+            If IsCellInRange(_currentRow, _currentColumn, MergeArea) Then SetCurrentCell(_currentRow, _currentColumn)
 #End Region
         End If
     End Sub

@@ -539,7 +539,7 @@ Partial Public Class grdView
                 Case DateSeparator.Dash
                     xmlChildNode.InnerText = "Dash"
                 Case DateSeparator.Slash
-                    xmlChildNode.InnerText = "Slash "
+                    xmlChildNode.InnerText = "Slash"
                 Case DateSeparator.Dot
                     xmlChildNode.InnerText = "Dot"
                 Case DateSeparator.System
@@ -554,7 +554,7 @@ Partial Public Class grdView
                 Case DecimalSeparator.Dot
                     xmlChildNode.InnerText = "Dot"
                 Case DecimalSeparator.Comma
-                    xmlChildNode.InnerText = "Comma "
+                    xmlChildNode.InnerText = "Comma"
                 Case DecimalSeparator.System
                     xmlChildNode.InnerText = "System"
             End Select

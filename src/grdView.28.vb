@@ -33,8 +33,8 @@ Partial Public Class grdView
         startRow = 0
         startCol = 0
         endRow = _rowCount
-        If ExportRowHeader = False Then startRow = _firstRow
-        If ExportColumnHeader = False Then startCol = _firstColumn
+        If ExportColumnHeader = False Then startRow = _firstRow
+        If ExportRowHeader = False Then startCol = _firstColumn
         ' The new-row placeholder at the end is left out.
         If HasNewRow = True Then endRow = _rowCount - 1
 

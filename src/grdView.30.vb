@@ -624,8 +624,8 @@ finded:
         Set(ByVal Value As Object)
             ' Assigning the same object again does not rebind.
             If Value Is _dataSource Then Exit Property
-            ' A source that can be bound starts with an empty DataMember, so a member name from
-            ' the previous source is not carried over.
+            ' A member name from the previous source is carried over only where the new source
+            ' has it; otherwise the new source starts with an empty DataMember.
             If CanBindDataSource(Value) Then _dataMember = ""
             SetDataSource(Value, _dataMember)
         End Set

@@ -281,7 +281,7 @@ Partial Public Class grdView
                 ' With no data rows after _firstRow, the row range and repeated rows are cleared.
                 _fixedColumns = 0
                 _fixedRows = 0
-                _extraRows = 0
+                _extraColumns = 0
             Else
                 ' _fixedColumns is the first row to print. A value of 0, or one outside _firstRow
                 ' up to the last data row, means starting at _firstRow. The last data row leaves
@@ -308,20 +308,21 @@ Partial Public Class grdView
                     Return (0)
                 End If
 
-                ' Repeated rows cannot outnumber the rows from _firstRow to rowEnd. Example:
-                ' _firstRow 1, rowEnd 5 and _extraRows 8 leave _extraRows at 5.
-                If _extraRows > (rowEnd - _firstRow + 1) Then _extraRows = (rowEnd - _firstRow + 1)
+                ' Repeated rows (PrintTitleRows, held in _extraColumns) cannot outnumber the rows from
+                ' _firstRow to rowEnd. Example:
+                ' _firstRow 1, rowEnd 5 and _extraColumns 8 leave _extraColumns at 5.
+                If _extraColumns > (rowEnd - _firstRow + 1) Then _extraColumns = (rowEnd - _firstRow + 1)
             End If
 
             ' Repeated rows already print at the top of every page, so the paged range starts
             ' after them. This also sets rowStart when the row range was cleared above.
-            If (rowStart < _firstRow + _extraRows) Then rowStart = _firstRow + _extraRows
+            If (rowStart < _firstRow + _extraColumns) Then rowStart = _firstRow + _extraColumns
 
             ' Validate the visible Columnar Data
             If _firstColumn = _columnCount Then
                 _rowRangeStart = 0
                 _rowRangeEnd = 0
-                _extraColumns = 0
+                _extraRows = 0
             Else
                 ' Columns mirror the rows: _rowRangeStart and _rowRangeEnd are column indices, and
                 ' 0 or an out-of-range value means the first or the last column.
@@ -345,11 +346,11 @@ Partial Public Class grdView
                     Return (0)
                 End If
 
-                ' Capped the same way as _extraRows.
-                If _extraColumns > (colEnd - _firstColumn + 1) Then _extraColumns = (colEnd - _firstColumn + 1)
+                ' Capped the same way as _extraColumns.
+                If _extraRows > (colEnd - _firstColumn + 1) Then _extraRows = (colEnd - _firstColumn + 1)
             End If
 
-            If (colStart < _firstColumn + _extraColumns) Then colStart = _firstColumn + _extraColumns
+            If (colStart < _firstColumn + _extraRows) Then colStart = _firstColumn + _extraRows
 
             ' Calculate the total width
             printableWidth = _pageWidthPixels - (_leftMargin + _rightMargin) * 10 / 25.4 * dpiX
@@ -368,8 +369,8 @@ Partial Public Class grdView
                         If _columns(_columnOrder(colIndex)).IsHidden = False Then totalWidth += _columns(_columnOrder(colIndex)).Height
                     Next
                 End If
-                If _extraColumns > 0 Then
-                    For colIndex = _firstColumn To _firstColumn + _extraColumns - 1
+                If _extraRows > 0 Then
+                    For colIndex = _firstColumn To _firstColumn + _extraRows - 1
                         If _columns(_columnOrder(colIndex)).IsHidden = False Then totalWidth += _columns(_columnOrder(colIndex)).Height
                     Next
                 End If
@@ -384,8 +385,8 @@ Partial Public Class grdView
                         If _rows(_rowOrder(rowIndex)).IsHidden = False Then totalHeight += _rows(_rowOrder(rowIndex)).Width
                     Next
                 End If
-                If _extraRows > 0 Then
-                    For rowIndex = _firstRow To _firstRow + _extraRows - 1
+                If _extraColumns > 0 Then
+                    For rowIndex = _firstRow To _firstRow + _extraColumns - 1
                         If _rows(_rowOrder(rowIndex)).IsHidden = False Then totalHeight += _rows(_rowOrder(rowIndex)).Width
                     Next
                 End If
@@ -435,8 +436,8 @@ Partial Public Class grdView
             If fixedWidth >= printableWidth Then
                 pagesAcross = 1
             Else
-                If (_extraColumns > 0) Then
-                    For colIndex = _firstColumn To _firstColumn + _extraColumns - 1
+                If (_extraRows > 0) Then
+                    For colIndex = _firstColumn To _firstColumn + _extraRows - 1
                         If _columns(_columnOrder(colIndex)).IsHidden = False Then fixedWidth += _columns(_columnOrder(colIndex)).Height * scaleFactor
                         If fixedWidth >= printableWidth Then Exit For
                     Next
@@ -493,8 +494,8 @@ Partial Public Class grdView
             If fixedHeight >= printableHeight Then
                 pagesDown = 1
             Else
-                If (_extraRows > 0) Then
-                    For rowIndex = _firstRow To _firstRow + _extraRows - 1
+                If (_extraColumns > 0) Then
+                    For rowIndex = _firstRow To _firstRow + _extraColumns - 1
                         If _rows(_rowOrder(rowIndex)).IsHidden = False Then fixedHeight += _rows(_rowOrder(rowIndex)).Width * scaleFactor
                         If fixedHeight >= printableHeight Then Exit For
                     Next
@@ -538,7 +539,7 @@ Partial Public Class grdView
             ' pageIndex ends at pagesAcross - 1. Left and Right are inclusive column indices and
             ' are copied to every page down. They stay 0 when the fixed columns alone fill the
             ' page or when no columns follow the repeated ones.
-            If fixedWidth < printableWidth AndAlso (_firstColumn + _extraColumns) <> _columnCount Then
+            If fixedWidth < printableWidth AndAlso (_firstColumn + _extraRows) <> _columnCount Then
                 'Column format
                 usedWidth = fixedWidth
                 colsOnPage = 0
@@ -578,7 +579,7 @@ Partial Public Class grdView
             ' Same pass for rows: pageIndex now counts pages down, and Top and Bottom are
             ' inclusive row indices copied to every page across. It is skipped when the fixed rows
             ' fill the page or when no rows follow the repeated ones.
-            If fixedHeight < printableHeight AndAlso (_firstRow + _extraRows) <> IIf(HasNewRow, _rowCount - 1, _rowCount) Then
+            If fixedHeight < printableHeight AndAlso (_firstRow + _extraColumns) <> IIf(HasNewRow, _rowCount - 1, _rowCount) Then
                 'Row Format
                 usedHeight = fixedHeight
                 rowsOnPage = 0

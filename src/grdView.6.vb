@@ -101,14 +101,14 @@ Partial Public Class grdView
                     _cursorState.MinSize.Width = _emptyIndex
                     _cursorState.MinSize.Height = _emptyIndex
 
-                    If _firstColumn > 0 Then
+                    If _firstRow > 0 Then
                         Dim candidate As Integer
                         candidate = _emptyIndex
-                        ' Walks up from the row above _firstColumn, skipping hidden rows, to the
+                        ' Walks up from the row above _firstRow, skipping hidden rows, to the
                         ' nearest row whose cell in this column is not merged (Offset -1). The
                         ' first visible merged row met on the way is kept in candidate, and its
                         ' merge start is used if no unmerged row exists.
-                        For row = _firstColumn - 1 To 0 Step -1
+                        For row = _firstRow - 1 To 0 Step -1
                             If _rows(_rowOrder(row)).IsHidden = False Then
                                 If _rows(_rowOrder(row)).CellDetails(_columnOrder(_cursorState.MinWidth)).Offset = -1 Then
                                     Exit For
@@ -146,10 +146,10 @@ Partial Public Class grdView
                     _cursorState.MaxSize.Width = _emptyIndex
                     _cursorState.MaxSize.Height = _emptyIndex
 
-                    If _firstColumn > 0 Then
+                    If _firstRow > 0 Then
                         Dim candidate As Integer
                         candidate = _emptyIndex
-                        For row = _firstColumn - 1 To 0 Step -1
+                        For row = _firstRow - 1 To 0 Step -1
                             If _rows(_rowOrder(row)).IsHidden = False Then
                                 If _rows(_rowOrder(row)).CellDetails(_columnOrder(_cursorState.MinHeight)).Offset = -1 Then
                                     Exit For
@@ -236,22 +236,22 @@ Partial Public Class grdView
 
         Next
 
-        ' _firstRow and _fixedColumnCount are used here as column counts, so the first scrollable
-        ' column is _firstRow + _fixedColumnCount. Removing a column in either block moves that
+        ' _firstColumn and _fixedColumnCount count header and frozen columns, so the first scrollable
+        ' column is _firstColumn + _fixedColumnCount. Removing a column in either block moves that
         ' start and forces the scroll bar back to its minimum.
-        If index < _firstRow Then
+        If index < _firstColumn Then
 
-            _firstRow -= 1
+            _firstColumn -= 1
 
-            _scrollLeftColumn = _firstRow + _fixedColumnCount
+            _scrollLeftColumn = _firstColumn + _fixedColumnCount
 
             resetScroll = True
 
-        ElseIf index < _firstRow + _fixedColumnCount Then
+        ElseIf index < _firstColumn + _fixedColumnCount Then
 
             _fixedColumnCount -= 1
 
-            _scrollLeftColumn = _firstRow + _fixedColumnCount
+            _scrollLeftColumn = _firstColumn + _fixedColumnCount
 
             resetScroll = True
 
@@ -266,7 +266,7 @@ Partial Public Class grdView
 
             ' If the current column itself was removed, the cursor goes to the first visible
             ' column now at or after its position. If there is none, it goes to the nearest
-            ' visible one to the left, not before _firstRow, and then to -1. Otherwise the current
+            ' visible one to the left, not before _firstColumn, and then to -1. Otherwise the current
             ' column's position has dropped by one.
             If index <= _currentColumn Then
                 If index = _currentColumn AndAlso _currentColumn < _columnCount Then
@@ -277,14 +277,14 @@ Partial Public Class grdView
                             End If
                         Next
                         If col > _columnCount - 1 Then
-                            If _currentColumn > _firstRow Then
+                            If _currentColumn > _firstColumn Then
                                 If _columns(_columnOrder(_currentColumn - 1)).IsHidden = True Then
-                                    For col = _currentColumn - 1 To _firstRow Step -1
+                                    For col = _currentColumn - 1 To _firstColumn Step -1
                                         If _columns(_columnOrder(col)).IsHidden = False Then
                                             Exit For
                                         End If
                                     Next
-                                    If col < _firstRow Then
+                                    If col < _firstColumn Then
                                         newColumn = -1
                                     Else
                                         newColumn = col
@@ -299,14 +299,14 @@ Partial Public Class grdView
                             newColumn = col
                         End If
                     End If
-                ElseIf _currentColumn > _firstRow Then
+                ElseIf _currentColumn > _firstColumn Then
                     If _columns(_columnOrder(_currentColumn - 1)).IsHidden = True Then
-                        For col = _currentColumn - 1 To _firstRow Step -1
+                        For col = _currentColumn - 1 To _firstColumn Step -1
                             If _columns(_columnOrder(col)).IsHidden = False Then
                                 Exit For
                             End If
                         Next
-                        If col < _firstRow Then
+                        If col < _firstColumn Then
                             newColumn = -1
                         Else
                             newColumn = col
@@ -384,19 +384,19 @@ Partial Public Class grdView
         If HasNewRow = True Then
             If start = _rowCount - 1 Then
                 If keepSelection = True Then
-                    For col = _firstRow To _columnCount - 1
+                    For col = _firstColumn To _columnCount - 1
                         _rows(_rowOrder(start)).CellDetails(_columnOrder(col)).Caption = Nothing
                     Next
                     If _autoRedraw = True Then
                         RedrawGrid(True)
                     End If
                 Else
-                    For col = _firstRow To _columnCount - 1
+                    For col = _firstColumn To _columnCount - 1
                         _rows(_rowOrder(start)).CellDetails(_columnOrder(col)).Caption = Nothing
                     Next
-                    ' At least two rows from _firstColumn on means a data row exists above the
+                    ' At least two rows from _firstRow on means a data row exists above the
                     ' placeholder to take the cursor; otherwise the cursor is cleared to -1.
-                    If _rowCount - _firstColumn >= 2 Then
+                    If _rowCount - _firstRow >= 2 Then
                         _currentRow = _rowCount - 2
                     Else
                         _currentRow = -1
@@ -483,31 +483,31 @@ Partial Public Class grdView
             ReDim Preserve _rows(_allocatedRows), _rowOrder(_allocatedRows)
         End If
 
-        ' Rows before _firstColumn and the _fixedRowCount rows after them are shrunk by however
-        ' many removed rows fall in each. The first scrollable row is _firstColumn +
-        ' _fixedRowCount. Example: _firstColumn 2, _fixedRowCount 3, start 1, count 3 gives
-        ' _firstColumn 1 and _fixedRowCount 1.
-        If start < _firstColumn Then
-            If start + count <= _firstColumn Then
-                _firstColumn -= count
-            ElseIf start + count <= _firstColumn + _fixedRowCount Then
-                _fixedRowCount = _firstColumn + _fixedRowCount - (start + count)
-                _firstColumn = start
+        ' Rows before _firstRow and the _fixedRowCount rows after them are shrunk by however
+        ' many removed rows fall in each. The first scrollable row is _firstRow +
+        ' _fixedRowCount. Example: _firstRow 2, _fixedRowCount 3, start 1, count 3 gives
+        ' _firstRow 1 and _fixedRowCount 1.
+        If start < _firstRow Then
+            If start + count <= _firstRow Then
+                _firstRow -= count
+            ElseIf start + count <= _firstRow + _fixedRowCount Then
+                _fixedRowCount = _firstRow + _fixedRowCount - (start + count)
+                _firstRow = start
             Else
-                _firstColumn = start
+                _firstRow = start
                 _fixedRowCount = 0
             End If
 
-            _scrollTopRow = _firstColumn + _fixedRowCount
+            _scrollTopRow = _firstRow + _fixedRowCount
             resetScroll = True
-        ElseIf start < _firstColumn + _fixedRowCount Then
-            If start + count <= _firstColumn + _fixedRowCount Then
+        ElseIf start < _firstRow + _fixedRowCount Then
+            If start + count <= _firstRow + _fixedRowCount Then
                 _fixedRowCount -= count
             Else
-                _fixedRowCount = start - _firstColumn
+                _fixedRowCount = start - _firstRow
             End If
 
-            _scrollTopRow = _firstColumn + _fixedRowCount
+            _scrollTopRow = _firstRow + _fixedRowCount
             resetScroll = True
 
         End If
@@ -523,7 +523,7 @@ Partial Public Class grdView
             newRow = _currentRow
             ' If the current row was removed, the cursor goes to the first visible row at start or
             ' after it. If there is none, it goes to the nearest visible row above, not before
-            ' _firstColumn, and then to -1.
+            ' _firstRow, and then to -1.
             If start <= _currentRow Then
                 If _currentRow < start + count AndAlso start < _rowCount Then
                     If _rows(_rowOrder(start)).IsHidden = True Then
@@ -534,15 +534,15 @@ Partial Public Class grdView
                         Next
 
                         If row > _rowCount - 1 Then
-                            If start > _firstColumn Then
+                            If start > _firstRow Then
                                 If _rows(_rowOrder(start - 1)).IsHidden = True Then
-                                    For row = start - 1 To _firstColumn Step -1
+                                    For row = start - 1 To _firstRow Step -1
                                         If _rows(_rowOrder(row)).IsHidden = False Then
                                             Exit For
                                         End If
                                     Next
 
-                                    If row < _firstColumn Then
+                                    If row < _firstRow Then
                                         newRow = -1
                                     Else
                                         newRow = row
@@ -560,16 +560,16 @@ Partial Public Class grdView
                         newRow = start
                     End If
                 ElseIf _currentRow < start + count AndAlso start = _rowCount Then
-                    If start > _firstColumn Then
+                    If start > _firstRow Then
                         If _rows(_rowOrder(start - 1)).IsHidden = True Then
 
-                            For row = start - 1 To _firstColumn Step -1
+                            For row = start - 1 To _firstRow Step -1
                                 If _rows(_rowOrder(row)).IsHidden = False Then
                                     Exit For
                                 End If
                             Next
 
-                            If row < _firstColumn Then
+                            If row < _firstRow Then
                                 newRow = -1
                             Else
                                 newRow = row
@@ -589,7 +589,7 @@ Partial Public Class grdView
             ' The cursor may not land on the placeholder row; it moves to the row above it or to
             ' -1.
             If HasNewRow = True AndAlso newRow = _rowCount - 1 Then
-                If _rowCount - _firstColumn >= 2 Then
+                If _rowCount - _firstRow >= 2 Then
                     newRow = _rowCount - 2
                 Else
                     newRow = -1
@@ -695,7 +695,7 @@ Partial Public Class grdView
 
         ' Leaves the placeholder row blank after rows were moved under it.
         If HasNewRow = True Then
-            For col = _firstRow To _columnCount - 1
+            For col = _firstColumn To _columnCount - 1
                 _rows(_rowOrder(_rowCount - 1)).CellDetails(_columnOrder(col)).Caption = Nothing
             Next
         End If
@@ -718,23 +718,23 @@ Partial Public Class grdView
 
 
     ''' <summary>
-    ''' Splits rows from _firstColumn up to the last data row into runs of equal caption in
+    ''' Splits rows from _firstRow up to the last data row into runs of equal caption in
     ''' groupColumn and sorts each run of two or more rows by sortColumn in that column's own
     ''' SortOrder. On the last row, an unchanged caption extends the run to include it.
     ''' </summary>
     Private Sub SortColumnGroups(ByVal groupColumn As Integer, ByVal sortColumn As Integer)
         Dim row As Integer
-        Dim groupStart As Integer = _firstColumn
+        Dim groupStart As Integer = _firstRow
         ' The placeholder row is excluded from grouping.
         Dim lastRow As Integer = CType(IIf(HasNewRow = False, _rowCount - 1, _rowCount - 2), Integer)
         Dim changed As Boolean
         Dim previous As String = ""
 
-        For row = _firstColumn To lastRow
+        For row = _firstRow To lastRow
             changed = Not _rows(_rowOrder(row)).CellDetails(_columnOrder(groupColumn)).Caption = previous
             If changed = True OrElse row = lastRow Then
-                If row > 1 Then
-                    If row - groupStart > 1 Then
+                If row > _firstRow Then
+                    If row - groupStart > 1 OrElse (row = lastRow AndAlso changed = False) Then
 
                         If row = lastRow AndAlso changed = False Then
 
