@@ -22,6 +22,9 @@ Partial Public Class grdView
         Try
 
             fileNumber = FreeFile()
+            ' Binary mode writes over an existing file without shortening it, so an older file
+            ' goes first; otherwise its tail would stay behind the new text.
+            System.IO.File.Delete(FileName)
             FileOpen(fileNumber, FileName, OpenMode.Binary, OpenAccess.Write)
         Catch ex As Exception
             ' fileNumber is non-zero only if FreeFile succeeded.

@@ -8,6 +8,7 @@
  * return what the callers expect. VB Integer is int, IntPtr is intptr_t, ByRef is a pointer. */
 #include <langinfo.h>
 #include <pthread.h>
+#include <errno.h>
 #include <stdint.h>
 #include <string.h>
 #include <time.h>
@@ -82,6 +83,9 @@ static int window_alive(intptr_t hwnd)
     return found && !dead;
 }
 
+extern void *mono_threads_enter_gc_safe_region_unbalanced(void **stackdata);
+extern void mono_threads_exit_gc_safe_region_unbalanced(void *cookie, void **stackdata);
+
 static void *timer_thread(void *arg)
 {
     int slot = (int)((uintptr_t)arg % MAX_TIMERS);
@@ -95,7 +99,12 @@ static void *timer_thread(void *arg)
         ts.tv_sec = timers[slot].ms / 1000;
         ts.tv_nsec = (long)(timers[slot].ms % 1000) * 1000000;
         pthread_mutex_unlock(&timer_lock);
-        nanosleep(&ts, NULL);
+        {
+            void *stackdata;
+            void *cookie = mono_threads_enter_gc_safe_region_unbalanced(&stackdata);
+            while (nanosleep(&ts, &ts) != 0 && errno == EINTR) ;
+            mono_threads_exit_gc_safe_region_unbalanced(cookie, &stackdata);
+        }
         pthread_mutex_lock(&timer_lock);
         live = timers[slot].on && timers[slot].gen == gen;
         hwnd = timers[slot].hwnd;

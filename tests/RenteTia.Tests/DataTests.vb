@@ -65,16 +65,19 @@ Public Class DataTests
         GetType(Control).GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, New Object() {m})
     End Sub
 
-    Private Shared Sub Pump(ByVal ms As Integer)
-        Dim sw As Stopwatch = Stopwatch.StartNew()
-        While sw.ElapsedMilliseconds < ms
-            Application.DoEvents()
-            Threading.Thread.Sleep(5)
-        End While
-    End Sub
-
     Private Shared Function TempFile(ByVal ext As String) As String
         Return Path.Combine(Path.GetTempPath(), "rentetia-data-" & Guid.NewGuid().ToString("N") & ext)
+    End Function
+
+    Private Shared Function Fruit() As DataTable
+        Dim table As New DataTable("Fruit")
+        table.Columns.Add("Name", GetType(String))
+        table.Columns.Add("Qty", GetType(Integer))
+        table.Columns.Add("Picked", GetType(Date))
+        table.Rows.Add("Pears", 7, #2/11/2026#)
+        table.Rows.Add("Apples", 12, #1/5/2026#)
+        table.Rows.Add("Plums", 30, #3/20/2026#)
+        Return table
     End Function
 
     ''' <summary>Fills the data cells row by row from "a|b;c|d" text.</summary>
@@ -113,25 +116,25 @@ Public Class DataTests
     End Sub
 
     Private Shared Sub AddSettings(ByVal doc As XmlDocument, ByVal gridSettings As String, ByVal sortTypes As String())
-            Dim gridNode As XmlNode = doc.DocumentElement.SelectSingleNode("Grid")
-            If gridSettings <> "" Then
-                Dim extra As XmlDocumentFragment = doc.CreateDocumentFragment()
-                extra.InnerXml = gridSettings
-                gridNode.InsertAfter(extra, gridNode.SelectSingleNode("ColCount"))
-            End If
-            If sortTypes.Length > 0 Then
-                Dim cols As XmlElement = doc.CreateElement("Columns")
-                For i As Integer = 0 To sortTypes.Length - 1
-                    If sortTypes(i) <> "" Then
-                        Dim col As XmlElement = doc.CreateElement("Column")
-                        col.SetAttribute("Col", CStr(i))
-                        col.InnerXml = "<Width>80</Width><Hidden>False</Hidden><Locked>False</Locked><FixedAlignment>CenterCenter</FixedAlignment>" &
-                                       "<ComboID>-1</ComboID><DateStyle>flexDate</DateStyle><SortType>" & sortTypes(i) & "</SortType>"
-                        cols.AppendChild(col)
-                    End If
-                Next
-                doc.DocumentElement.InsertAfter(cols, doc.DocumentElement.SelectSingleNode("PageSetup"))
-            End If
+        Dim gridNode As XmlNode = doc.DocumentElement.SelectSingleNode("Grid")
+        If gridSettings <> "" Then
+            Dim extra As XmlDocumentFragment = doc.CreateDocumentFragment()
+            extra.InnerXml = gridSettings
+            gridNode.InsertAfter(extra, gridNode.SelectSingleNode("ColCount"))
+        End If
+        If sortTypes.Length > 0 Then
+            Dim cols As XmlElement = doc.CreateElement("Columns")
+            For i As Integer = 0 To sortTypes.Length - 1
+                If sortTypes(i) <> "" Then
+                    Dim col As XmlElement = doc.CreateElement("Column")
+                    col.SetAttribute("Col", CStr(i))
+                    col.InnerXml = "<Width>80</Width><Hidden>False</Hidden><Locked>False</Locked><FixedAlignment>CenterCenter</FixedAlignment>" &
+                                   "<ComboID>-1</ComboID><DateStyle>flexDate</DateStyle><SortType>" & sortTypes(i) & "</SortType>"
+                    cols.AppendChild(col)
+                End If
+            Next
+            doc.DocumentElement.InsertAfter(cols, doc.DocumentElement.SelectSingleNode("PageSetup"))
+        End If
     End Sub
 
     ''' <summary>Gives the listed cells (row, col, row, col, ...) in the file a format that differs from the default in one element.</summary>
@@ -204,26 +207,16 @@ Public Class DataTests
     End Function
 
     ''' <summary>
-    ''' Moves the mouse to a point of a cell and waits for the popup that the hover delay brings;
-    ''' its text, or Nothing when none came.
+    ''' Moves the mouse to a point of a cell and lets the hover delay run out (the grid's hover
+    ''' timer message, sent at once); the popup's text, or Nothing when the move started no hover.
     ''' </summary>
     Private Shared Function HoverPopup(ByVal grid As grdView, ByVal row As Integer, ByVal col As Integer, ByVal dx As Integer, ByVal dy As Integer) As String
         Dim popup As PictureBox = CType(Field(grid, "CommentIcon"), PictureBox)
-        ' The real pointer moves there, and the grid gets the move from the display as from a user.
-        Dim cell As RectangleF = CType(Invoke(grid, "GetCellBounds", row, col), RectangleF)
-        Cursor.Position = grid.PointToScreen(New Point(CInt(cell.Left) + dx, CInt(cell.Top) + dy))
-        ' A popup still up from the last place goes when the move arrives; the new one comes after
-        ' the hover delay. The waits are long because timer messages under Xvfb can come late.
-        Dim sw As Stopwatch = Stopwatch.StartNew()
-        While popup.Visible AndAlso sw.ElapsedMilliseconds < 2000
-            Application.DoEvents()
-            Threading.Thread.Sleep(5)
-        End While
-        sw.Restart()
-        While Not popup.Visible AndAlso sw.ElapsedMilliseconds < 8000
-            Application.DoEvents()
-            Threading.Thread.Sleep(5)
-        End While
+        Dim hoverTimer As Integer = CInt(Field(grid, "HoverTimerId"))
+        Mouse(grid, &H200, row, col, dx, dy)
+        If Not CType(Field(grid, "TimerRunningFlags"), Boolean())(hoverTimer) Then Return Nothing
+        Dim m As Message = Message.Create(grid.Handle, &H113, New IntPtr(hoverTimer), IntPtr.Zero)
+        GetType(Control).GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, New Object() {m})
         If Not popup.Visible Then Return Nothing
         Return CStr(Field(grid, "HoverText"))
     End Function
@@ -357,17 +350,6 @@ Public Class DataTests
             Assert.Equal(6, RowCount(grid))
         End Using
     End Sub
-
-    Private Shared Function Fruit() As DataTable
-        Dim table As New DataTable("Fruit")
-        table.Columns.Add("Name", GetType(String))
-        table.Columns.Add("Qty", GetType(Integer))
-        table.Columns.Add("Picked", GetType(Date))
-        table.Rows.Add("Pears", 7, #2/11/2026#)
-        table.Rows.Add("Apples", 12, #1/5/2026#)
-        table.Rows.Add("Plums", 30, #3/20/2026#)
-        Return table
-    End Function
 
     <Fact>
     Public Sub BoundTableShowsListChangesAndTakesEditsBack()
@@ -677,6 +659,46 @@ Public Class DataTests
     End Sub
 
     <Fact>
+    Public Sub TipsCommentsAndErrorMarksShowWhereTheEventsGiveText()
+        Using form As New Form()
+            Dim grid As grdView = ShowGrid(form)
+            Dim asked As New HashSet(Of String)
+            AddHandler grid.CellCommentTextNeeded, Sub(s, e)
+                                                        asked.Add("comment " & e.Row & "," & e.Col)
+                                                        If e.Row = 1 AndAlso e.Col = 1 Then e.CommentText = "picked late"
+                                                    End Sub
+            AddHandler grid.CellErrorTextNeeded, Sub(s, e)
+                                                      asked.Add("error " & e.Row & "," & e.Col)
+                                                      If e.Row = 2 AndAlso e.Col = 2 Then e.ErrorText = "too few"
+                                                  End Sub
+            AddHandler grid.CellToolTipTextNeeded, Sub(s, e) If e.Row = 3 AndAlso e.Col = 1 Then e.ToolTipText = "from the south"
+            AddHandler grid.RowErrorTextNeeded, Sub(s, e) If e.Row = 3 Then e.ErrorText = "row incomplete"
+            grid.DataSource = Fruit()
+            grid.Refresh()
+            Assert.Contains("comment 3,3", asked)
+            Assert.Contains("error 3,3", asked)
+
+            ' The comment indicator: a triangle in the comment colour in the cell's top-right corner.
+            Dim cell As RectangleF = CType(Invoke(grid, "GetCellBounds", 1, 1), RectangleF)
+            Using bmp As Bitmap = Snapshot(grid)
+                Assert.Equal(Color.Red.ToArgb(), bmp.GetPixel(CInt(cell.Right) - 2, CInt(cell.Top) + 1).ToArgb())
+                Dim other As RectangleF = CType(Invoke(grid, "GetCellBounds", 1, 2), RectangleF)
+                Assert.NotEqual(Color.Red.ToArgb(), bmp.GetPixel(CInt(other.Right) - 2, CInt(other.Top) + 1).ToArgb())
+            End Using
+
+            ' Hovering over a mark pops its text up after the hover delay.
+            Assert.Equal("picked late", HoverPopup(grid, 1, 1, CInt(cell.Width) - 3, 1))
+            Assert.Equal("too few", HoverPopup(grid, 2, 2, CInt(cell.Width) - 10, CInt(cell.Height) \ 2))
+            Assert.Equal("from the south", HoverPopup(grid, 3, 1, 10, 8))
+            Dim header As RectangleF = CType(Invoke(grid, "GetCellBounds", 3, 0), RectangleF)
+            Assert.Equal("row incomplete", HoverPopup(grid, 3, 0, CInt(header.Width) - 11, CInt(header.Height) \ 2))
+            ' A plain cell shows nothing.
+            Assert.Null(HoverPopup(grid, 2, 3, 10, 8))
+            Assert.False(CType(Field(grid, "CommentIcon"), PictureBox).Visible)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub FormatsShapeTheShownValues()
         Using form As New Form()
             Dim grid As grdView = SmallGrid(form, 2, 3)
@@ -906,14 +928,14 @@ Public Class DataTests
             grid.AllowUserToAddRows = True
             Dim file As String = TempFile(".csv")
             Try
-                ' Commas and quotes get quotes (inner quotes doubled); line breaks do not.
-                Assert.True(grid.ExportToCSV(file))
-                Assert.Equal("""a,b"",""say """"hi""""""" & vbCrLf & """""""x"""",y"",two" & vbLf & "lines" & vbCrLf & "end,", System.IO.File.ReadAllText(file))
-                System.IO.File.Delete(file)
                 ' Hidden rows and columns come along only when asked; the new-entry row never does.
                 Assert.True(grid.ExportToCSV(file, False, False, True))
                 Assert.Equal("""a,b"",""say """"hi"""""",plain" & vbCrLf & """""""x"""",y"",two" & vbLf & "lines," & vbCrLf &
                              "keep,me,out" & vbCrLf & "end,,", System.IO.File.ReadAllText(file))
+                ' Commas and quotes get quotes (inner quotes doubled); line breaks do not. The
+                ' shorter export replaces the file whole.
+                Assert.True(grid.ExportToCSV(file))
+                Assert.Equal("""a,b"",""say """"hi""""""" & vbCrLf & """""""x"""",y"",two" & vbLf & "lines" & vbCrLf & "end,", System.IO.File.ReadAllText(file))
             Finally
                 System.IO.File.Delete(file)
             End Try
