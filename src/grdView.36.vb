@@ -494,188 +494,105 @@ Partial Public Class grdView
         RedrawGrid(False)
     End Sub
 
+    ''' <summary>
+    ''' Runs setCell on every cell from startRow, startCol to endRow, endCol between
+    ''' BeginRangeUpdate and EndRangeUpdate; nothing runs when BeginRangeUpdate refuses the range.
+    ''' </summary>
+    Private Sub UpdateRange(ByVal startRow As Integer, ByVal startCol As Integer, ByVal endRow As Integer, ByVal endCol As Integer, ByVal setCell As Action(Of Integer, Integer))
+        Dim row, col As Integer
+        If Not BeginRangeUpdate(startRow, startCol, endRow, endCol) Then Exit Sub
+        For row = startRow To endRow
+            For col = startCol To endCol
+                setCell(row, col)
+            Next
+        Next
+        EndRangeUpdate(startRow, startCol, endRow, endCol)
+    End Sub
+
     Private WriteOnly Property RangeTextAlignment(ByVal startRow As Integer, ByVal startCol As Integer, ByVal endRow As Integer, ByVal endCol As Integer) As TextAlignment
         Set(ByVal value As TextAlignment)
-            Dim row, col As Integer
-            If Not BeginRangeUpdate(startRow, startCol, endRow, endCol) Then Exit Property
-            For row = startRow To endRow
-                For col = startCol To endCol
-                    TextBoxAlignment(row, col) = value
-                Next
-            Next
-            EndRangeUpdate(startRow, startCol, endRow, endCol)
+            UpdateRange(startRow, startCol, endRow, endCol, Sub(row, col) TextBoxAlignment(row, col) = value)
         End Set
     End Property
 
     Private WriteOnly Property RangePictureAlignment(ByVal startRow As Integer, ByVal startCol As Integer, ByVal endRow As Integer, ByVal endCol As Integer) As PictureAlignment
         Set(ByVal value As PictureAlignment)
-            Dim row, col As Integer
-            If Not BeginRangeUpdate(startRow, startCol, endRow, endCol) Then Exit Property
-            For row = startRow To endRow
-                For col = startCol To endCol
-                    PictureBoxAlignment(row, col) = value
-                Next
-            Next
-            EndRangeUpdate(startRow, startCol, endRow, endCol)
+            UpdateRange(startRow, startCol, endRow, endCol, Sub(row, col) PictureBoxAlignment(row, col) = value)
         End Set
     End Property
 
     Private WriteOnly Property RangeBackColor(ByVal startRow As Integer, ByVal startCol As Integer, ByVal endRow As Integer, ByVal endCol As Integer) As Color
         Set(ByVal value As Color)
-            Dim row, col As Integer
-            If Not BeginRangeUpdate(startRow, startCol, endRow, endCol) Then Exit Property
-            For row = startRow To endRow
-                For col = startCol To endCol
-                    TextBoxBackColor(row, col) = value
-                Next
-            Next
-            EndRangeUpdate(startRow, startCol, endRow, endCol)
+            UpdateRange(startRow, startCol, endRow, endCol, Sub(row, col) TextBoxBackColor(row, col) = value)
         End Set
     End Property
 
     Private WriteOnly Property RangeForeColor(ByVal startRow As Integer, ByVal startCol As Integer, ByVal endRow As Integer, ByVal endCol As Integer) As Color
         Set(ByVal value As Color)
-            Dim row, col As Integer
-            If Not BeginRangeUpdate(startRow, startCol, endRow, endCol) Then Exit Property
-            For row = startRow To endRow
-                For col = startCol To endCol
-                    TextBoxForeColor(row, col) = value
-                Next
-            Next
-            EndRangeUpdate(startRow, startCol, endRow, endCol)
+            UpdateRange(startRow, startCol, endRow, endCol, Sub(row, col) TextBoxForeColor(row, col) = value)
         End Set
     End Property
 
     Private WriteOnly Property RangeFont(ByVal startRow As Integer, ByVal startCol As Integer, ByVal endRow As Integer, ByVal endCol As Integer) As Font
         Set(ByVal value As Font)
-            Dim row, col As Integer
-            If Not BeginRangeUpdate(startRow, startCol, endRow, endCol) Then Exit Property
-            For row = startRow To endRow
-                For col = startCol To endCol
-                    TextBoxFont(row, col) = value
-                Next
-            Next
-            EndRangeUpdate(startRow, startCol, endRow, endCol)
+            UpdateRange(startRow, startCol, endRow, endCol, Sub(row, col) TextBoxFont(row, col) = value)
         End Set
     End Property
 
     Private WriteOnly Property RangeFontName(ByVal startRow As Integer, ByVal startCol As Integer, ByVal endRow As Integer, ByVal endCol As Integer) As String
         Set(ByVal value As String)
-            Dim row, col As Integer
-            If Not BeginRangeUpdate(startRow, startCol, endRow, endCol) Then Exit Property
-            For row = startRow To endRow
-                For col = startCol To endCol
-                    TextBoxFontFamily(row, col) = value
-                Next
-            Next
-            EndRangeUpdate(startRow, startCol, endRow, endCol)
+            UpdateRange(startRow, startCol, endRow, endCol, Sub(row, col) TextBoxFontFamily(row, col) = value)
         End Set
     End Property
 
     Private WriteOnly Property RangeFontSize(ByVal startRow As Integer, ByVal startCol As Integer, ByVal endRow As Integer, ByVal endCol As Integer) As Single
         Set(ByVal value As Single)
-            Dim row, col As Integer
-            If Not BeginRangeUpdate(startRow, startCol, endRow, endCol) Then Exit Property
-            For row = startRow To endRow
-                For col = startCol To endCol
-                    TextBoxFontSize(row, col) = value
-                Next
-            Next
-            EndRangeUpdate(startRow, startCol, endRow, endCol)
+            UpdateRange(startRow, startCol, endRow, endCol, Sub(row, col) TextBoxFontSize(row, col) = value)
         End Set
     End Property
 
     Private WriteOnly Property RangeFontBold(ByVal startRow As Integer, ByVal startCol As Integer, ByVal endRow As Integer, ByVal endCol As Integer) As Boolean
         Set(ByVal value As Boolean)
-            Dim row, col As Integer
-            If Not BeginRangeUpdate(startRow, startCol, endRow, endCol) Then Exit Property
-            For row = startRow To endRow
-                For col = startCol To endCol
-                    TextBoxFontBold(row, col) = value
-                Next
-            Next
-            EndRangeUpdate(startRow, startCol, endRow, endCol)
+            UpdateRange(startRow, startCol, endRow, endCol, Sub(row, col) TextBoxFontBold(row, col) = value)
         End Set
     End Property
 
     Private WriteOnly Property RangeFontItalic(ByVal startRow As Integer, ByVal startCol As Integer, ByVal endRow As Integer, ByVal endCol As Integer) As Boolean
         Set(ByVal value As Boolean)
-            Dim row, col As Integer
-            If Not BeginRangeUpdate(startRow, startCol, endRow, endCol) Then Exit Property
-            For row = startRow To endRow
-                For col = startCol To endCol
-                    TextBoxFontItalic(row, col) = value
-                Next
-            Next
-            EndRangeUpdate(startRow, startCol, endRow, endCol)
+            UpdateRange(startRow, startCol, endRow, endCol, Sub(row, col) TextBoxFontItalic(row, col) = value)
         End Set
     End Property
 
     Private WriteOnly Property RangeFontUnderline(ByVal startRow As Integer, ByVal startCol As Integer, ByVal endRow As Integer, ByVal endCol As Integer) As Boolean
         Set(ByVal value As Boolean)
-            Dim row, col As Integer
-            If Not BeginRangeUpdate(startRow, startCol, endRow, endCol) Then Exit Property
-            For row = startRow To endRow
-                For col = startCol To endCol
-                    TextBoxFontUnderSingleline(row, col) = value
-                Next
-            Next
-            EndRangeUpdate(startRow, startCol, endRow, endCol)
+            UpdateRange(startRow, startCol, endRow, endCol, Sub(row, col) TextBoxFontUnderSingleline(row, col) = value)
         End Set
     End Property
 
     Private WriteOnly Property RangeFontStrikethrough(ByVal startRow As Integer, ByVal startCol As Integer, ByVal endRow As Integer, ByVal endCol As Integer) As Boolean
         Set(ByVal value As Boolean)
-            Dim row, col As Integer
-            If Not BeginRangeUpdate(startRow, startCol, endRow, endCol) Then Exit Property
-            For row = startRow To endRow
-                For col = startCol To endCol
-                    TextBoxFontStrikeOut(row, col) = value
-                Next
-            Next
-            EndRangeUpdate(startRow, startCol, endRow, endCol)
+            UpdateRange(startRow, startCol, endRow, endCol, Sub(row, col) TextBoxFontStrikeOut(row, col) = value)
         End Set
     End Property
 
     ''' <summary>The number or date format string of the cells (CellStyle.Format, property 6).</summary>
     Private WriteOnly Property RangeFormatString(ByVal startRow As Integer, ByVal startCol As Integer, ByVal endRow As Integer, ByVal endCol As Integer) As String
         Set(ByVal value As String)
-            Dim row, col As Integer
-            If Not BeginRangeUpdate(startRow, startCol, endRow, endCol) Then Exit Property
-            For row = startRow To endRow
-                For col = startCol To endCol
-                    SetCellProperty(row, col, CellProperty.Redo, value)
-                Next
-            Next
-            EndRangeUpdate(startRow, startCol, endRow, endCol)
+            UpdateRange(startRow, startCol, endRow, endCol, Sub(row, col) SetCellProperty(row, col, CellProperty.Redo, value))
         End Set
     End Property
 
     ''' <summary>Word wrap of the cells' text (CellStyle.WordWrap, property 9).</summary>
     Private WriteOnly Property RangeWrapText(ByVal startRow As Integer, ByVal startCol As Integer, ByVal endRow As Integer, ByVal endCol As Integer) As Boolean
         Set(ByVal value As Boolean)
-            Dim row, col As Integer
-            If Not BeginRangeUpdate(startRow, startCol, endRow, endCol) Then Exit Property
-            For row = startRow To endRow
-                For col = startCol To endCol
-                    SetCellProperty(row, col, CellProperty.Paste, value)
-                Next
-            Next
-            EndRangeUpdate(startRow, startCol, endRow, endCol)
+            UpdateRange(startRow, startCol, endRow, endCol, Sub(row, col) SetCellProperty(row, col, CellProperty.Paste, value))
         End Set
     End Property
 
     ''' <summary>Locks the cells against editing (CellStyle.IsReadOnly, property 10, read by CanEditCell).</summary>
     Private WriteOnly Property RangeLocked(ByVal startRow As Integer, ByVal startCol As Integer, ByVal endRow As Integer, ByVal endCol As Integer) As Boolean
         Set(ByVal value As Boolean)
-            Dim row, col As Integer
-            If Not BeginRangeUpdate(startRow, startCol, endRow, endCol) Then Exit Property
-            For row = startRow To endRow
-                For col = startCol To endCol
-                    SetCellProperty(row, col, CellProperty.Find, value)
-                Next
-            Next
-            EndRangeUpdate(startRow, startCol, endRow, endCol)
+            UpdateRange(startRow, startCol, endRow, endCol, Sub(row, col) SetCellProperty(row, col, CellProperty.Find, value))
         End Set
     End Property
 #End Region
@@ -746,21 +663,7 @@ Partial Public Class grdView
     ''' by one. Only the display order changes.
     ''' </summary>
     Private Sub MoveColumn(ByVal fromCol As Integer, ByVal toCol As Integer)
-        Dim moved As Integer = _columnOrder(fromCol)
-        Dim i As Integer
-
-        If fromCol = toCol Then Return
-        If fromCol < toCol Then
-            For i = fromCol To toCol - 1
-                _columnOrder(i) = _columnOrder(i + 1)
-            Next
-        Else
-            For i = fromCol To toCol + 1 Step -1
-                _columnOrder(i) = _columnOrder(i - 1)
-            Next
-        End If
-        _columnOrder(toCol) = moved
-        UpdateScrollBars()
+        MoveInOrder(_columnOrder, fromCol, toCol)
     End Sub
 
     ''' <summary>
@@ -768,20 +671,28 @@ Partial Public Class grdView
     ''' one. Only the display order changes.
     ''' </summary>
     Private Sub MoveRow(ByVal fromRow As Integer, ByVal toRow As Integer)
-        Dim moved As Integer = _rowOrder(fromRow)
+        MoveInOrder(_rowOrder, fromRow, toRow)
+    End Sub
+
+    ''' <summary>
+    ''' Moves the entry at position fromIndex of a display order to toIndex; the entries between
+    ''' shift by one.
+    ''' </summary>
+    Private Sub MoveInOrder(ByVal order() As Integer, ByVal fromIndex As Integer, ByVal toIndex As Integer)
+        Dim moved As Integer = order(fromIndex)
         Dim i As Integer
 
-        If fromRow = toRow Then Return
-        If fromRow < toRow Then
-            For i = fromRow To toRow - 1
-                _rowOrder(i) = _rowOrder(i + 1)
+        If fromIndex = toIndex Then Return
+        If fromIndex < toIndex Then
+            For i = fromIndex To toIndex - 1
+                order(i) = order(i + 1)
             Next
         Else
-            For i = fromRow To toRow + 1 Step -1
-                _rowOrder(i) = _rowOrder(i - 1)
+            For i = fromIndex To toIndex + 1 Step -1
+                order(i) = order(i - 1)
             Next
         End If
-        _rowOrder(toRow) = moved
+        order(toIndex) = moved
         UpdateScrollBars()
     End Sub
 #End Region
