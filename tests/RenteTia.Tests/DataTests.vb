@@ -10,14 +10,6 @@ Imports System.Xml
 ''' </summary>
 Public Class DataTests
 
-    Private Shared Function Field(ByVal grid As grdView, ByVal name As String) As Object
-        Return GetType(grdView).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(grid)
-    End Function
-
-    Private Shared Function Invoke(ByVal grid As grdView, ByVal name As String, ByVal ParamArray args As Object()) As Object
-        Return GetType(grdView).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, args)
-    End Function
-
     Private Shared Function ShowGrid(ByVal form As Form) As grdView
         Dim grid As New grdView()
         grid.Dock = DockStyle.Fill

@@ -118,10 +118,6 @@ Public Class KeyboardEditTests
     End Sub
 
     ''' <summary>A private field of the grid (its editors).</summary>
-    Private Shared Function Field(ByVal grid As grdView, ByVal name As String) As Object
-        Return GetType(grdView).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(grid)
-    End Function
-
     ''' <summary>A mouse message straight to a control's WndProc, as under the pointer.</summary>
     Private Shared Sub Mouse(ByVal target As Control, ByVal msg As Integer, ByVal x As Integer, ByVal y As Integer)
         Dim m As Message = Message.Create(target.Handle, msg, New IntPtr(If(msg = &H201, 1, 0)), New IntPtr((y << 16) Or x))

@@ -32,18 +32,6 @@ Public Class MouseTests
         Return grid
     End Function
 
-    Private Shared Function Field(ByVal grid As grdView, ByVal name As String) As Object
-        Return GetType(grdView).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(grid)
-    End Function
-
-    Private Shared Sub SetField(ByVal grid As grdView, ByVal name As String, ByVal value As Object)
-        GetType(grdView).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(grid, value)
-    End Sub
-
-    Private Shared Function Invoke(ByVal grid As grdView, ByVal name As String, ByVal ParamArray args As Object()) As Object
-        Return GetType(grdView).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, args)
-    End Function
-
     ''' <summary>
     ''' Hands a mouse message to the grid's WndProc. The pointer is put there first for a press or a
     ''' move with no button held, since the grid also reads Control.MousePosition. During a drag it

@@ -12,10 +12,6 @@ Imports System.Reflection
 <Collection("Printing")>
 Public Class PrintTests
 
-    Private Shared Function Field(ByVal grid As grdView, ByVal name As String) As Object
-        Return GetType(grdView).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(grid)
-    End Function
-
     Private Shared Function ShowGrid(ByVal form As Form, ByVal extraRows As Integer) As grdView
         Dim grid As New grdView()
         grid.Dock = DockStyle.Fill
