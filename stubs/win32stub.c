@@ -13,6 +13,7 @@
 #include <string.h>
 #include <time.h>
 #include <mono/jit/jit.h>
+#include <mono/metadata/appdomain.h>
 #include <mono/metadata/threads.h>
 
 typedef struct { int left, top, right, bottom; } RECT;
@@ -60,7 +61,8 @@ int GetLocaleInfoA(int locale, int lctype, char *data, int cch)
 
 /* user32: timers. Each SetTimer starts a thread that posts WM_TIMER (wParam = the id) to the
  * window at the interval; SetTimer on the same window and id replaces it, KillTimer stops it,
- * and so does the window's end, as DestroyWindow ends its timers. */
+ * and so does the window's end, as DestroyWindow ends its timers, and the runtime's shutdown
+ * (Main's end or Environment.Exit). */
 #define MAX_TIMERS 64
 static struct { intptr_t hwnd; int id, ms, on; uint32_t gen; } timers[MAX_TIMERS];
 static pthread_mutex_t timer_lock = PTHREAD_MUTEX_INITIALIZER;
@@ -91,6 +93,14 @@ static void *timer_thread(void *arg)
     int slot = (int)((uintptr_t)arg % MAX_TIMERS);
     uint32_t gen = (uint32_t)((uintptr_t)arg / MAX_TIMERS);
     MonoThread *thread = mono_thread_attach(mono_get_root_domain());
+    MonoClass *threadclass = mono_object_get_class((MonoObject *)thread);
+    MonoBoolean background = 1;
+    void *background_args[] = { &background };
+    /* The end of Main does not wait for a background thread. This one ends itself once the runtime
+     * shuts down (Main's end or Environment.Exit): the shutdown's signals interrupt its sleep, which,
+     * resumed under them, would never end. */
+    mono_runtime_invoke(mono_class_get_method_from_name(threadclass, "set_IsBackground", 1), thread,
+                        background_args, NULL);
     for (;;) {
         struct timespec ts;
         intptr_t hwnd, wparam, lparam = 0;
@@ -102,11 +112,11 @@ static void *timer_thread(void *arg)
         {
             void *stackdata;
             void *cookie = mono_threads_enter_gc_safe_region_unbalanced(&stackdata);
-            while (nanosleep(&ts, &ts) != 0 && errno == EINTR) ;
+            while (nanosleep(&ts, &ts) != 0 && errno == EINTR && !mono_runtime_is_shutting_down()) ;
             mono_threads_exit_gc_safe_region_unbalanced(cookie, &stackdata);
         }
         pthread_mutex_lock(&timer_lock);
-        live = timers[slot].on && timers[slot].gen == gen;
+        live = timers[slot].on && timers[slot].gen == gen && !mono_runtime_is_shutting_down();
         hwnd = timers[slot].hwnd;
         wparam = timers[slot].id;
         pthread_mutex_unlock(&timer_lock);
