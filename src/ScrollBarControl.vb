@@ -916,7 +916,9 @@ Partial Friend Class ScrollBarControl
     ''' <summary>
     ''' Lays out the two arrow buttons at the ends and, between them, the track when the thumb fits
     ''' there, else a plain border. A button is as long as the bar is thick, shorter when the bar
-    ''' cannot hold both, and has no length when ShowButtons is off.
+    ''' cannot hold both, and has no length when ShowButtons is off. A thumb drag follows the
+    ''' pointer within rcDragArea: the bar widened by eight thicknesses on each side and lengthened
+    ''' by two at each end.
     ''' </summary>
     Private Sub InitialPosition()
         Dim lThick As Integer
@@ -936,10 +938,12 @@ Partial Friend Class ScrollBarControl
             rcCmdBtnLT = New Rectangle(0, 0, lThick, lBtn)
             rcCmdBtnBR = New Rectangle(0, lLength - lBtn, lThick, lBtn)
             rcBorder = Rectangle.FromLTRB(0, rcCmdBtnLT.Bottom, lThick, rcCmdBtnBR.Top)
+            rcDragArea = Rectangle.Inflate(ClientRectangle, 8 * lThick, 2 * lThick)
         Else
             rcCmdBtnLT = New Rectangle(0, 0, lBtn, lThick)
             rcCmdBtnBR = New Rectangle(lLength - lBtn, 0, lBtn, lThick)
             rcBorder = Rectangle.FromLTRB(rcCmdBtnLT.Right, 0, rcCmdBtnBR.Left, lThick)
+            rcDragArea = Rectangle.Inflate(ClientRectangle, 2 * lThick, 8 * lThick)
         End If
 
         m_bShowCmdButtons = (lLength - 2 * lBtn) >= MIN_THUMB_SIZE

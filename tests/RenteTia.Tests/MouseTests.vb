@@ -213,6 +213,26 @@ Public Class MouseTests
     End Sub
 
     <Fact>
+    Public Sub DraggedThumbsScrollAndTheScrollEventTellsTheNewTopRowOrLeftColumn()
+        Using form As New Form()
+            Dim grid As grdView = ShowGrid(form)
+            Dim seen As New List(Of String)
+            AddHandler grid.Scroll, Sub(s, e) seen.Add(e.Row & "," & e.Col)
+            ' Each thumb starts where the bar's first arrow, as long as the bar is thick, ends.
+            For Each drag In {Tuple.Create("_verticalScrollBar", New Point(8, 20), New Point(8, 120)), Tuple.Create("_horizontalScrollBar", New Point(20, 8), New Point(120, 8))}
+                Dim bar As Control = CType(Field(grid, drag.Item1), Control)
+                Dim barProc As MethodInfo = bar.GetType().GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance)
+                For Each msg In {Tuple.Create(WM_LBUTTONDOWN, drag.Item2), Tuple.Create(WM_MOUSEMOVE, drag.Item3), Tuple.Create(WM_LBUTTONUP, drag.Item3)}
+                    barProc.Invoke(bar, New Object() {Message.Create(bar.Handle, msg.Item1, New IntPtr(1), New IntPtr((msg.Item2.Y << 16) Or msg.Item2.X))})
+                Next
+            Next
+            Assert.Equal({"21,-1", "-1,3"}, seen.ToArray())
+            Assert.Equal(21, CInt(Field(grid, "_scrollTopRow")))
+            Assert.Equal(3, CInt(Field(grid, "_scrollLeftColumn")))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub HoveringHighlightsHeadersAndShowsClippedTextAsATip()
         Using form As New Form()
             Dim grid As grdView = ShowGrid(form)
