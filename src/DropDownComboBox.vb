@@ -43,6 +43,13 @@ Friend Class DropDownComboBox
 
     Private Sub EditBox_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles EditBox.KeyDown
 
+        ' //press Enter key to take the highlighted item and close the dropdown; with none
+        ' //highlighted it only closes. This comes before KeyDown, so its handlers see the choice.
+        If isDroppedDown And e.KeyCode = System.Windows.Forms.Keys.Enter Then
+            ' False keeps CloseDropDown from drawing the arrow pressed or capturing the mouse for
+            ' it.
+            If DropList.SelectedIndex = -1 Then CloseDropDown(False) Else PickItem()
+        End If
         RaiseEvent KeyDown(sender, e)
         ' Only text changes that follow a key press run autocomplete. Text changes made by code
         ' leave keyPressed False.
@@ -56,11 +63,10 @@ Friend Class DropDownComboBox
                 appendText = True
         End Select
 
-        ' //press Enter key to close the dropdown
-        If isDroppedDown And e.KeyCode = System.Windows.Forms.Keys.Enter Then
-            ' False keeps CloseDropDown from drawing the arrow pressed or capturing the mouse for
-            ' it.
-            CloseDropDown(False)
+        ' //Up and Down step through the items of the dropped list, stopping at either end
+        If isDroppedDown And DropList.Items.Count > 0 And (e.KeyCode = System.Windows.Forms.Keys.Up Or e.KeyCode = System.Windows.Forms.Keys.Down) Then
+            DropList.SelectedIndex = Math.Max(0, Math.Min(DropList.Items.Count - 1, DropList.SelectedIndex + If(e.KeyCode = System.Windows.Forms.Keys.Up, -1, 1)))
+            e.Handled = True
         End If
 
     End Sub
@@ -243,13 +249,20 @@ Friend Class DropDownComboBox
     End Sub
 
     Private Sub DropList_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles DropList.MouseUp
-        Dim s As String, v As Object
-
         If e.X < 0 Or e.X > DropList.Width Or e.Y < 0 Or e.Y > DropList.Height Then
             '//user released the mouse, but outside the listbox
             CloseDropDown()
             Return
         End If
+        PickItem()
+    End Sub
+
+    ''' <summary>
+    ''' Takes the highlighted item of the open list as the choice and closes the list, for a click
+    ''' on the list or Enter.
+    ''' </summary>
+    Private Sub PickItem()
+        Dim s As String, v As Object
 
         listIndexValue = DropList.SelectedIndex
 

@@ -109,7 +109,9 @@ Partial Public Class grdView
 #End Region
 #Region "OnMaskEditorKeyDown Event"
     ''' <summary>
-    ''' Same forwarding as the text editor's KeyDown, including the Left/Right exit.
+    ''' Same forwarding as the text editor's KeyDown, including the Left/Right exit, for the combo
+    ''' editors. Enter comes here only from a dropped combo list (ProcessCmdKey keeps it
+    ''' otherwise), which has taken its choice by then, so the edit commits.
     ''' </summary>
     Private Sub OnMaskEditorKeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
         MyBase.OnKeyDown(e)
@@ -120,6 +122,7 @@ Partial Public Class grdView
             Dim ent As New KeyEditEventArgs(_currentCell.Width, _currentCell.Height, e.KeyData)
             RaiseEvent KeyDownEdit(Me, ent)
             e.Handled = ent.Handled
+            If e.KeyCode = Keys.Enter Then CommitEdit(_currentCell.Width, _currentCell.Height, True)
         End If
     End Sub
 #End Region

@@ -11,7 +11,7 @@ Partial Public Class grdView
 	''' so the key counts as handled even when nothing moves.
 	''' </summary>
 	Private Function MoveUp(ByVal keyCode As Keys) As Boolean
-		Dim selectionChanged As Boolean, moveEnd As Boolean
+		Dim moveEnd As Boolean
 		_clickPending = False
 		_charHandled = False
 		' With no rows from _firstRow on, or no columns from _firstColumn on, there is no cell
@@ -20,16 +20,12 @@ Partial Public Class grdView
 			Return True
 		End If
 		Dim rowIndex, targetRow, fromRow As Integer
-		Dim selectionItem As RenteTia.CellRange
-		Dim newCol, newRow, oldCol, oldRow As Integer
+		Dim newCol, newRow, oldCol As Integer
 		Dim selection As CellRange
-		Dim existingItem As RenteTia.CellRange
 		Dim edgeRange As CellRange
-		Dim needRedraw As Boolean
-		Dim rowColArgs As BeforeRowColChangeEventArgs
-		Dim selectionArgs As BeforeSelectionChangeEventArgs
 		' Shift is read from Control.ModifierKeys at the time of the call, not from keyCode.
 		Dim shiftPressed As Boolean = (Control.ModifierKeys And Keys.Shift) = Keys.Shift
+		Dim extend As Boolean = _multiSelect AndAlso shiftPressed AndAlso _selectionMode <> RenteTia.SelectionMode.ByColumn
 		' With no vertical scroll bar, a plain Up on the first row stops here. With Shift, the
 		' later checks decide.
 		If _scrollBars = RenteTia.ScrollBars.None OrElse _scrollBars = RenteTia.ScrollBars.Horizontal Then
@@ -37,37 +33,11 @@ Partial Public Class grdView
 				Return True
 			End If
 		End If
-		oldRow = _currentRow
 		oldCol = _currentColumn
 		newRow = _currentRow
 		newCol = _currentColumn
-		rowColArgs = New BeforeRowColChangeEventArgs()
-		selectionArgs = New BeforeSelectionChangeEventArgs()
-		' The Microsoft.VisualBasic Collection is 1-based, so item 1 is the only range. With
-		' zero or several ranges, the active range is rebuilt from the current cell and the
-		' selection mode.
-		If _selectedRanges.Count = 1 Then
-			_activeRange.StartRow = CInt(_selectedRanges(1).FirstRow)
-			_activeRange.EndRow = CInt(_selectedRanges(1).LastRow)
-			_activeRange.StartColumn = CInt(_selectedRanges(1).FirstCol)
-			_activeRange.EndColumn = CInt(_selectedRanges(1).LastCol)
-		ElseIf _selectionMode = RenteTia.SelectionMode.ByRow OrElse _selectionMode = RenteTia.SelectionMode.ListBox Then
-			_activeRange.StartRow = _currentRow
-			_activeRange.EndRow = _currentRow
-			_activeRange.StartColumn = _firstColumn
-			_activeRange.EndColumn = _columnCount - 1
-		ElseIf _selectionMode = RenteTia.SelectionMode.ByColumn Then
-			_activeRange.StartRow = _firstRow
-			_activeRange.EndRow = _rowCount - 1
-			_activeRange.StartColumn = _currentColumn
-			_activeRange.EndColumn = _currentColumn
-		Else
-			_activeRange.StartRow = _currentRow
-			_activeRange.EndRow = _currentRow
-			_activeRange.StartColumn = _currentColumn
-			_activeRange.EndColumn = _currentColumn
-		End If
-		If _multiSelect AndAlso shiftPressed AndAlso _selectionMode <> RenteTia.SelectionMode.ByColumn Then
+		LoadActiveRange()
+		If extend Then
 			edgeRange.StartRow = _currentRow
 			edgeRange.EndRow = _currentRow
 			edgeRange.StartColumn = _activeRange.StartColumn
@@ -128,7 +98,7 @@ Partial Public Class grdView
 		End If
 		' Without vertical scrolling, a target above the top scrolled row but below the fixed
 		' rows is pulled back by one row. When that lands on the current row, the
-		' unchanged-position check below ends the move.
+		' unchanged-position check in ApplyMove ends the move.
 		If Not VerticalScrollEnabled AndAlso targetRow < _scrollTopRow AndAlso targetRow >= _firstRow + _fixedRowCount Then
 			targetRow = targetRow + 1
 		End If
@@ -150,12 +120,7 @@ Partial Public Class grdView
 		Else
 			newRow = targetRow
 		End If
-		' A pending edit is committed before anything changes. If CommitEdit returns False,
-		' the cursor and selection stay as they were.
-		If _isEditing AndAlso Not CommitEdit(_currentCell.Width, _currentCell.Height, True) Then
-			Return True
-		End If
-		If _multiSelect AndAlso shiftPressed AndAlso _selectionMode <> RenteTia.SelectionMode.ByColumn Then
+		If extend Then
 			If moveEnd Then
 				selection.StartRow = _activeRange.StartRow
 				selection.EndRow = newRow
@@ -165,144 +130,11 @@ Partial Public Class grdView
 			End If
 			selection.StartColumn = _activeRange.StartColumn
 			selection.EndColumn = _activeRange.EndColumn
-			If _selectionMode = RenteTia.SelectionMode.Free Then
-				ExpandRangeToMerged(selection)
-			End If
-			' The new selection counts as changed if it differs from any stored range. With no
-			' stored range the loop does not run, so the key does nothing.
-			For Each existingItem In _selectedRanges
-				If selection.StartRow <> existingItem.FirstRow OrElse selection.StartColumn <> existingItem.FirstCol OrElse selection.EndRow <> existingItem.LastRow OrElse selection.EndColumn <> existingItem.LastCol Then
-					selectionChanged = True
-					Exit For
-				End If
-			Next
-			If Not selectionChanged Then
-				Return True
-			End If
-			selectionArgs = New BeforeSelectionChangeEventArgs(selection.StartRow, selection.StartColumn, selection.EndRow, selection.EndColumn)
-			RaiseEvent BeforeSelectionChange(Me, selectionArgs)
-			If selectionArgs.Cancel Then
-				Return True
-			End If
-			MarkSelectedCells(selection)
-			selectionItem = New RenteTia.CellRange()
-			selectionItem.Label = CStr(selection.StartRow)
-			selectionItem.FirstRow = selection.StartRow
-			selectionItem.LastRow = selection.EndRow
-			selectionItem.FirstCol = selection.StartColumn
-			selectionItem.LastCol = selection.EndColumn
-			' The collection is cleared before Add, so the key (the start row as text) cannot
-			' collide. The selection always ends as exactly one range.
-			_selectedRanges.Clear()
-			_selectedRanges.Add(selectionItem, selectionItem.Label)
-			needRedraw = True
-			' Scrolls only when newRow lies above the row shown at the current scroll value
-			' and not above the row at the minimum. That path takes the place of
-			' RedrawGrid.
-			If VerticalScrollEnabled AndAlso newRow < _scrollRowMap(_verticalScrollBar.Value) AndAlso newRow >= _scrollRowMap(_verticalScrollBar.Mininum) Then
-				ScrollRowToOffset(newRow)
-				needRedraw = False
-			End If
-			If needRedraw AndAlso _autoRedraw Then
-				RedrawGrid(False)
-			End If
-			RaiseEvent AfterSelectionChange(Me, New AfterSelectionChangeEventArgs(selection.StartRow, selection.StartColumn, selection.EndRow, selection.EndColumn))
-			' This branch never updates _currentRow or _currentColumn, so the current cell
-			' stays where it was. newRow and newCol only steer the final EnsureVisible, and
-			' the column comes from the left scrolled column.
+			' A Shift extension never moves the current cell. newRow and newCol only steer the
+			' final EnsureVisible, and the column comes from the left scrolled column.
 			newCol = _scrollLeftColumn
-		Else
-			' If the adjustments above leave the cell where it was, only the view is adjusted
-			' and no events are raised.
-			If newRow = oldRow AndAlso newCol = oldCol Then
-				EnsureVisible(oldRow, oldCol)
-				Return True
-			End If
-			If _selectionMode = RenteTia.SelectionMode.ByRow OrElse _selectionMode = RenteTia.SelectionMode.ListBox Then
-				selection.StartRow = newRow
-				selection.EndRow = newRow
-				selection.StartColumn = _firstColumn
-				selection.EndColumn = _columnCount - 1
-			ElseIf _selectionMode = RenteTia.SelectionMode.ByColumn Then
-				selection.StartRow = _firstRow
-				selection.EndRow = _rowCount - 1
-				selection.StartColumn = newCol
-				selection.EndColumn = newCol
-			Else
-				selection.StartRow = newRow
-				selection.EndRow = newRow
-				selection.StartColumn = newCol
-				selection.EndColumn = newCol
-				If _rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).Offset <> -1 Then
-					selection.StartRow = _mergedRanges(_rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).Offset).range.StartRow
-					selection.EndRow = _mergedRanges(_rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).Offset).range.EndRow
-					selection.StartColumn = _mergedRanges(_rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).Offset).range.StartColumn
-					selection.EndColumn = _mergedRanges(_rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).Offset).range.EndColumn
-				End If
-			End If
-			rowColArgs = New BeforeRowColChangeEventArgs(oldRow, oldCol, newRow, newCol)
-			RaiseEvent BeforeRowColChange(Me, rowColArgs)
-			If rowColArgs.Cancel Then
-				EnsureVisible(oldRow, oldCol)
-				Return True
-			End If
-			' AndAlso binds tighter than OrElse. The test reads: Free mode, or ByColumn with a
-			' column change, or ByRow/ListBox with a row change. Only then are the
-			' selection-change events raised, while the row/col events fire on every move.
-			If _selectionMode = RenteTia.SelectionMode.Free OrElse (_selectionMode = RenteTia.SelectionMode.ByColumn AndAlso newCol <> oldCol OrElse (_selectionMode = RenteTia.SelectionMode.ByRow OrElse _selectionMode = RenteTia.SelectionMode.ListBox) AndAlso newRow <> oldRow) Then
-				selectionChanged = True
-				selectionArgs = New BeforeSelectionChangeEventArgs(selection.StartRow, selection.StartColumn, selection.EndRow, selection.EndColumn)
-				RaiseEvent BeforeSelectionChange(Me, selectionArgs)
-				If selectionArgs.Cancel Then
-					EnsureVisible(oldRow, oldCol)
-					Return True
-				End If
-			End If
-			MarkSelectedCells(selection)
-			' The new cell's IsVisible flag is set unless either index equals _emptyIndex.
-			If newRow <> _emptyIndex AndAlso newCol <> _emptyIndex Then
-				_rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).IsVisible = True
-			End If
-			' Handlers can rely on this order. CellLeave is raised while _currentRow and
-			' _currentColumn still hold the old cell, and CellEnter is raised after they hold
-			' the new one. LeaveCell and EnterCell run only when the row differs.
-			RaiseEvent CellLeave(Me, New CellEventArgs(oldRow, oldCol))
-			If oldRow <> newRow Then
-				LeaveCell(oldRow, oldCol, False)
-			End If
-			_currentRow = newRow
-			_currentColumn = newCol
-			If oldRow <> newRow Then
-				EnterCell(newRow, newCol)
-			End If
-			RaiseEvent CellEnter(Me, New CellEventArgs(newRow, newCol))
-			selectionItem = New RenteTia.CellRange()
-			selectionItem.Label = CStr(selection.StartRow)
-			selectionItem.FirstRow = selection.StartRow
-			selectionItem.LastRow = selection.EndRow
-			selectionItem.FirstCol = selection.StartColumn
-			selectionItem.LastCol = selection.EndColumn
-			_selectedRanges.Clear()
-			_selectedRanges.Add(selectionItem, selectionItem.Label)
-			needRedraw = True
-			If VerticalScrollEnabled AndAlso newRow < _scrollRowMap(_verticalScrollBar.Value) AndAlso newRow >= _scrollRowMap(_verticalScrollBar.Mininum) Then
-				ScrollRowToOffset(newRow)
-				needRedraw = False
-			End If
-			If needRedraw AndAlso _autoRedraw Then
-				RedrawGrid(False)
-			End If
-			RaiseEvent AfterRowColChange(Me, New AfterRowColChangeEventArgs(oldRow, oldCol, newRow, newCol))
-			If selectionChanged Then
-				RaiseEvent AfterSelectionChange(Me, New AfterSelectionChangeEventArgs(selection.StartRow, selection.StartColumn, selection.EndRow, selection.EndColumn))
-			End If
-			' In Free mode with no focus rectangle, the new cell goes straight into edit mode.
-			If _selectionMode = RenteTia.SelectionMode.Free AndAlso _focusRectMode = FocusRectMode.None Then
-				StartEdit(DrawMode2.Text3, ChrW(0), Nothing)
-			End If
 		End If
-		EnsureVisible(newRow, newCol)
-		Return True
+		Return ApplyMove(keyCode, extend, selection, newRow, newCol)
 	End Function
 
 	''' <summary>
@@ -310,22 +142,18 @@ Partial Public Class grdView
 	''' Shift and multi-select, it moves one edge of the selection. Always returns True.
 	''' </summary>
 	Private Function MoveDown(ByVal keyCode As Keys) As Boolean
-		Dim selectionChanged As Boolean, moveEnd As Boolean
+		Dim moveEnd As Boolean
 		_clickPending = False
 		_charHandled = False
 		If _rowCount = _firstRow OrElse _columnCount = _firstColumn Then
 			Return True
 		End If
 		Dim rowIndex, targetRow, fromRow As Integer
-		Dim selectionItem As RenteTia.CellRange
-		Dim newCol, newRow, oldCol, oldRow As Integer
+		Dim newCol, newRow, oldCol As Integer
 		Dim selection As CellRange
-		Dim existingItem As RenteTia.CellRange
 		Dim edgeRange As CellRange
-		Dim needRedraw As Boolean
-		Dim rowColArgs As BeforeRowColChangeEventArgs
-		Dim selectionArgs As BeforeSelectionChangeEventArgs
 		Dim shiftPressed As Boolean = (Control.ModifierKeys And Keys.Shift) = Keys.Shift
+		Dim extend As Boolean = _multiSelect AndAlso shiftPressed AndAlso _selectionMode <> RenteTia.SelectionMode.ByColumn
 		' With no vertical scroll bar, a plain Down at or past the last visible row stops
 		' here.
 		If _scrollBars = RenteTia.ScrollBars.None OrElse _scrollBars = RenteTia.ScrollBars.Horizontal Then
@@ -333,34 +161,11 @@ Partial Public Class grdView
 				Return True
 			End If
 		End If
-		oldRow = _currentRow
 		oldCol = _currentColumn
 		newRow = _currentRow
 		newCol = _currentColumn
-		rowColArgs = New BeforeRowColChangeEventArgs()
-		selectionArgs = New BeforeSelectionChangeEventArgs()
-		If _selectedRanges.Count = 1 Then
-			_activeRange.StartRow = CInt(_selectedRanges(1).FirstRow)
-			_activeRange.EndRow = CInt(_selectedRanges(1).LastRow)
-			_activeRange.StartColumn = CInt(_selectedRanges(1).FirstCol)
-			_activeRange.EndColumn = CInt(_selectedRanges(1).LastCol)
-		ElseIf _selectionMode = RenteTia.SelectionMode.ByRow OrElse _selectionMode = RenteTia.SelectionMode.ListBox Then
-			_activeRange.StartRow = _currentRow
-			_activeRange.EndRow = _currentRow
-			_activeRange.StartColumn = _firstColumn
-			_activeRange.EndColumn = _columnCount - 1
-		ElseIf _selectionMode = RenteTia.SelectionMode.ByColumn Then
-			_activeRange.StartRow = _firstRow
-			_activeRange.EndRow = _rowCount - 1
-			_activeRange.StartColumn = _currentColumn
-			_activeRange.EndColumn = _currentColumn
-		Else
-			_activeRange.StartRow = _currentRow
-			_activeRange.EndRow = _currentRow
-			_activeRange.StartColumn = _currentColumn
-			_activeRange.EndColumn = _currentColumn
-		End If
-		If _multiSelect AndAlso shiftPressed AndAlso _selectionMode <> RenteTia.SelectionMode.ByColumn Then
+		LoadActiveRange()
+		If extend Then
 			edgeRange.StartRow = _currentRow
 			edgeRange.EndRow = _currentRow
 			edgeRange.StartColumn = _activeRange.StartColumn
@@ -439,10 +244,7 @@ Partial Public Class grdView
 		Else
 			newRow = targetRow
 		End If
-		If _isEditing AndAlso Not CommitEdit(_currentCell.Width, _currentCell.Height, True) Then
-			Return True
-		End If
-		If _multiSelect AndAlso shiftPressed AndAlso _selectionMode <> RenteTia.SelectionMode.ByColumn Then
+		If extend Then
 			If moveEnd Then
 				selection.StartRow = newRow
 				selection.EndRow = _activeRange.EndRow
@@ -452,9 +254,119 @@ Partial Public Class grdView
 			End If
 			selection.StartColumn = _activeRange.StartColumn
 			selection.EndColumn = _activeRange.EndColumn
+			' As in MoveUp, the current cell is not moved by a Shift extension. Only the final
+			' EnsureVisible uses newRow and this column.
+			newCol = _scrollLeftColumn
+		End If
+		Return ApplyMove(keyCode, extend, selection, newRow, newCol)
+	End Function
+
+	''' <summary>
+	''' Moves the current cell one visible column left or right (keyCode Left or Right), past
+	''' merged blocks and hidden columns, as MoveUp and MoveDown do for rows; at the first or
+	''' last column it stays. With Shift and multi-select, it moves one edge of the selection
+	''' instead. Always returns True.
+	''' </summary>
+	Private Function MoveLeftOrRight(ByVal keyCode As Keys) As Boolean
+		_clickPending = False
+		_charHandled = False
+		If _rowCount = _firstRow OrElse _columnCount = _firstColumn Then
+			Return True
+		End If
+		Dim stepSize As Integer = If((keyCode And Keys.KeyCode) = Keys.Left, -1, 1)
+		Dim extend As Boolean = _multiSelect AndAlso (Control.ModifierKeys And Keys.Shift) = Keys.Shift AndAlso _selectionMode <> RenteTia.SelectionMode.ByRow AndAlso _selectionMode <> RenteTia.SelectionMode.ListBox
+		Dim moveEnd As Boolean
+		Dim newCol As Integer
+		Dim edgeRange As CellRange
+		Dim selection As CellRange
+		LoadActiveRange()
+		' The step starts from the current cell's merged block. With Shift, the selection's edge
+		' beyond that block on the side the step leaves moves back (moveEnd), or else the edge on
+		' the side it goes to moves on. Example: with columns 2 to 5 selected, Left moves the
+		' right edge to 4 when the current column is 2, and the left edge to 1 when it is 5.
+		edgeRange.StartRow = _currentRow
+		edgeRange.EndRow = _currentRow
+		edgeRange.StartColumn = _currentColumn
+		edgeRange.EndColumn = _currentColumn
+		If extend Then
+			edgeRange.StartRow = _activeRange.StartRow
+			edgeRange.EndRow = _activeRange.EndRow
+		End If
+		ExpandRangeToMerged(edgeRange)
+		If extend Then
+			moveEnd = If(stepSize < 0, _activeRange.EndColumn > edgeRange.EndColumn, _activeRange.StartColumn < edgeRange.StartColumn)
+			edgeRange.StartColumn = If(moveEnd = (stepSize < 0), _activeRange.EndColumn, _activeRange.StartColumn)
+			edgeRange.EndColumn = edgeRange.StartColumn
+			ExpandRangeToMerged(edgeRange)
+		End If
+		newCol = If(stepSize < 0, edgeRange.StartColumn, edgeRange.EndColumn) + stepSize
+		Do While newCol >= _firstColumn AndAlso newCol < _columnCount AndAlso _columns(_columnOrder(newCol)).IsHidden
+			newCol += stepSize
+		Loop
+		' Past the first or last visible column, or without horizontal scrolling past the last
+		' column in view, nothing moves.
+		If newCol < _firstColumn OrElse newCol >= _columnCount OrElse Not HorizontalScrollEnabled AndAlso newCol > GetLastVisibleColumn() Then
+			Return True
+		End If
+		If extend Then
+			selection = _activeRange
+			If moveEnd = (stepSize < 0) Then selection.EndColumn = newCol Else selection.StartColumn = newCol
+		End If
+		Return ApplyMove(keyCode, extend, selection, _currentRow, newCol)
+	End Function
+
+	''' <summary>
+	''' Sets _activeRange to the one selected range. With zero or several ranges, it is rebuilt
+	''' from the current cell and the selection mode.
+	''' </summary>
+	Private Sub LoadActiveRange()
+		' The Microsoft.VisualBasic Collection is 1-based, so item 1 is the only range.
+		If _selectedRanges.Count = 1 Then
+			_activeRange.StartRow = CInt(_selectedRanges(1).FirstRow)
+			_activeRange.EndRow = CInt(_selectedRanges(1).LastRow)
+			_activeRange.StartColumn = CInt(_selectedRanges(1).FirstCol)
+			_activeRange.EndColumn = CInt(_selectedRanges(1).LastCol)
+		ElseIf _selectionMode = RenteTia.SelectionMode.ByRow OrElse _selectionMode = RenteTia.SelectionMode.ListBox Then
+			_activeRange.StartRow = _currentRow
+			_activeRange.EndRow = _currentRow
+			_activeRange.StartColumn = _firstColumn
+			_activeRange.EndColumn = _columnCount - 1
+		ElseIf _selectionMode = RenteTia.SelectionMode.ByColumn Then
+			_activeRange.StartRow = _firstRow
+			_activeRange.EndRow = _rowCount - 1
+			_activeRange.StartColumn = _currentColumn
+			_activeRange.EndColumn = _currentColumn
+		Else
+			_activeRange.StartRow = _currentRow
+			_activeRange.EndRow = _currentRow
+			_activeRange.StartColumn = _currentColumn
+			_activeRange.EndColumn = _currentColumn
+		End If
+	End Sub
+
+	''' <summary>
+	''' Ends the one-step moves of MoveUp, MoveDown and MoveLeftOrRight once they have found the
+	''' target. With extend (Shift), selection becomes the one selected range and the current
+	''' cell stays; otherwise the current cell moves to newRow, newCol. Always returns True.
+	''' </summary>
+	Private Function ApplyMove(ByVal keyCode As Keys, ByVal extend As Boolean, ByVal selection As CellRange, ByVal newRow As Integer, ByVal newCol As Integer) As Boolean
+		Dim selectionChanged, needRedraw As Boolean
+		Dim selectionItem, existingItem As RenteTia.CellRange
+		Dim rowColArgs As BeforeRowColChangeEventArgs
+		Dim selectionArgs As BeforeSelectionChangeEventArgs
+		Dim oldRow As Integer = _currentRow
+		Dim oldCol As Integer = _currentColumn
+		' A pending edit is committed before anything changes. If CommitEdit returns False,
+		' the cursor and selection stay as they were.
+		If _isEditing AndAlso Not CommitEdit(_currentCell.Width, _currentCell.Height, True) Then
+			Return True
+		End If
+		If extend Then
 			If _selectionMode = RenteTia.SelectionMode.Free Then
 				ExpandRangeToMerged(selection)
 			End If
+			' The new selection counts as changed if it differs from any stored range. With no
+			' stored range the loop does not run, so the key does nothing.
 			For Each existingItem In _selectedRanges
 				If selection.StartRow <> existingItem.FirstRow OrElse selection.StartColumn <> existingItem.FirstCol OrElse selection.EndRow <> existingItem.LastRow OrElse selection.EndColumn <> existingItem.LastCol Then
 					selectionChanged = True
@@ -470,30 +382,9 @@ Partial Public Class grdView
 				Return True
 			End If
 			MarkSelectedCells(selection)
-			selectionItem = New RenteTia.CellRange()
-			selectionItem.Label = CStr(selection.StartRow)
-			selectionItem.FirstRow = selection.StartRow
-			selectionItem.LastRow = selection.EndRow
-			selectionItem.FirstCol = selection.StartColumn
-			selectionItem.LastCol = selection.EndColumn
-			_selectedRanges.Clear()
-			_selectedRanges.Add(selectionItem, selectionItem.Label)
-			needRedraw = True
-			' Down scrolls by one step when the new row is not in view and the bar is below
-			' its maximum, rather than testing the row map as Up does. RedrawGrid is
-			' skipped then.
-			If VerticalScrollEnabled AndAlso Not IsRowInView(newRow) AndAlso _verticalScrollBar.Value < _verticalScrollBar.Maxinum Then
-				_verticalScrollBar.Value = _verticalScrollBar.Value + 1
-				needRedraw = False
-			End If
-			If needRedraw AndAlso _autoRedraw Then
-				RedrawGrid(False)
-			End If
-			RaiseEvent AfterSelectionChange(Me, New AfterSelectionChangeEventArgs(selection.StartRow, selection.StartColumn, selection.EndRow, selection.EndColumn))
-			' As in MoveUp, the current cell is not moved by a Shift extension. Only the final
-			' EnsureVisible uses newRow and this column.
-			newCol = _scrollLeftColumn
 		Else
+			' If the adjustments above leave the cell where it was, only the view is adjusted
+			' and no events are raised.
 			If newRow = oldRow AndAlso newCol = oldCol Then
 				EnsureVisible(oldRow, oldCol)
 				Return True
@@ -526,6 +417,9 @@ Partial Public Class grdView
 				EnsureVisible(oldRow, oldCol)
 				Return True
 			End If
+			' AndAlso binds tighter than OrElse. The test reads: Free mode, or ByColumn with a
+			' column change, or ByRow/ListBox with a row change. Only then are the
+			' selection-change events raised, while the row/col events fire on every move.
 			If _selectionMode = RenteTia.SelectionMode.Free OrElse (_selectionMode = RenteTia.SelectionMode.ByColumn AndAlso newCol <> oldCol OrElse (_selectionMode = RenteTia.SelectionMode.ByRow OrElse _selectionMode = RenteTia.SelectionMode.ListBox) AndAlso newRow <> oldRow) Then
 				selectionChanged = True
 				selectionArgs = New BeforeSelectionChangeEventArgs(selection.StartRow, selection.StartColumn, selection.EndRow, selection.EndColumn)
@@ -536,9 +430,13 @@ Partial Public Class grdView
 				End If
 			End If
 			MarkSelectedCells(selection)
+			' The new cell's IsVisible flag is set unless either index equals _emptyIndex.
 			If newRow <> _emptyIndex AndAlso newCol <> _emptyIndex Then
 				_rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).IsVisible = True
 			End If
+			' Handlers can rely on this order. CellLeave is raised while _currentRow and
+			' _currentColumn still hold the old cell, and CellEnter is raised after they hold
+			' the new one. LeaveCell and EnterCell run only when the row differs.
 			RaiseEvent CellLeave(Me, New CellEventArgs(oldRow, oldCol))
 			If oldRow <> newRow Then
 				LeaveCell(oldRow, oldCol, False)
@@ -549,29 +447,45 @@ Partial Public Class grdView
 				EnterCell(newRow, newCol)
 			End If
 			RaiseEvent CellEnter(Me, New CellEventArgs(newRow, newCol))
-			selectionItem = New RenteTia.CellRange()
-			selectionItem.Label = CStr(selection.StartRow)
-			selectionItem.FirstRow = selection.StartRow
-			selectionItem.LastRow = selection.EndRow
-			selectionItem.FirstCol = selection.StartColumn
-			selectionItem.LastCol = selection.EndColumn
-			_selectedRanges.Clear()
-			_selectedRanges.Add(selectionItem, selectionItem.Label)
-			needRedraw = True
+		End If
+		selectionItem = New RenteTia.CellRange()
+		selectionItem.Label = CStr(selection.StartRow)
+		selectionItem.FirstRow = selection.StartRow
+		selectionItem.LastRow = selection.EndRow
+		selectionItem.FirstCol = selection.StartColumn
+		selectionItem.LastCol = selection.EndColumn
+		' The collection is cleared before Add, so the key (the start row as text) cannot
+		' collide. The selection always ends as exactly one range.
+		_selectedRanges.Clear()
+		_selectedRanges.Add(selectionItem, selectionItem.Label)
+		needRedraw = True
+		' Up scrolls only when newRow lies above the row shown at the current scroll value and
+		' not above the row at the minimum. Down scrolls by one step when the new row is not in
+		' view and the bar is below its maximum. Either scroll takes the place of RedrawGrid;
+		' Left and Right leave the column to the final EnsureVisible.
+		If (keyCode And Keys.KeyCode) = Keys.Up Then
+			If VerticalScrollEnabled AndAlso newRow < _scrollRowMap(_verticalScrollBar.Value) AndAlso newRow >= _scrollRowMap(_verticalScrollBar.Mininum) Then
+				ScrollRowToOffset(newRow)
+				needRedraw = False
+			End If
+		ElseIf (keyCode And Keys.KeyCode) = Keys.Down Then
 			If VerticalScrollEnabled AndAlso Not IsRowInView(newRow) AndAlso _verticalScrollBar.Value < _verticalScrollBar.Maxinum Then
 				_verticalScrollBar.Value = _verticalScrollBar.Value + 1
 				needRedraw = False
 			End If
-			If needRedraw AndAlso _autoRedraw Then
-				RedrawGrid(False)
-			End If
+		End If
+		If needRedraw AndAlso _autoRedraw Then
+			RedrawGrid(False)
+		End If
+		If Not extend Then
 			RaiseEvent AfterRowColChange(Me, New AfterRowColChangeEventArgs(oldRow, oldCol, newRow, newCol))
-			If selectionChanged Then
-				RaiseEvent AfterSelectionChange(Me, New AfterSelectionChangeEventArgs(selection.StartRow, selection.StartColumn, selection.EndRow, selection.EndColumn))
-			End If
-			If _selectionMode = RenteTia.SelectionMode.Free AndAlso _focusRectMode = FocusRectMode.None Then
-				StartEdit(DrawMode2.Text3, ChrW(0), Nothing)
-			End If
+		End If
+		If selectionChanged Then
+			RaiseEvent AfterSelectionChange(Me, New AfterSelectionChangeEventArgs(selection.StartRow, selection.StartColumn, selection.EndRow, selection.EndColumn))
+		End If
+		' In Free mode with no focus rectangle, the new cell goes straight into edit mode.
+		If Not extend AndAlso _selectionMode = RenteTia.SelectionMode.Free AndAlso _focusRectMode = FocusRectMode.None Then
+			StartEdit(DrawMode2.Text3, ChrW(0), Nothing)
 		End If
 		EnsureVisible(newRow, newCol)
 		Return True

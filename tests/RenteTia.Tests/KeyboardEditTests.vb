@@ -15,9 +15,9 @@ Public Class KeyboardEditTests
     ''' <summary>
     ''' The grid file that OpenFile reads: 30 rows under one header row; columns 1 to 7 are
     ''' TextBox, HyperLink, Button, Calendar, ComboBox (list 1), CheckBox and a Numeric text box
-    ''' with two decimals. Row 1 holds values.
+    ''' with two decimals. Row 1 holds values. hiddenColumn, where given, is hidden.
     ''' </summary>
-    Private Shared Function GridFile(ByVal gridSettings As String) As String
+    Private Shared Function GridFile(ByVal gridSettings As String, ByVal hiddenColumn As Integer) As String
         Dim kinds() As String = {"TextBox", "TextBox", "HyperLink", "Button", "Calendar", "ComboBox", "CheckBox", "TextBox"}
         Dim values() As String = {"", "alpha", "http://x.org", "btn", "2026-03-05", "Apple", "True", "1.5"}
         Dim sb As New StringBuilder()
@@ -35,7 +35,7 @@ Public Class KeyboardEditTests
         Next
         sb.Append("</Formats><Columns>")
         For c As Integer = 1 To 7
-            sb.Append("<Column Col=""" & c & """><Width>90</Width><Hidden>False</Hidden><FixedAlignment>CenterCenter</FixedAlignment>")
+            sb.Append("<Column Col=""" & c & """><Width>90</Width><Hidden>" & (c = hiddenColumn) & "</Hidden><FixedAlignment>CenterCenter</FixedAlignment>")
             sb.Append("<ComboID>" & If(c = 5, 1, -1) & "</ComboID><DateStyle>flexDate</DateStyle><Locked>False</Locked><SortType>ByString</SortType></Column>")
         Next
         sb.Append("</Columns><Cells>")
@@ -50,12 +50,12 @@ Public Class KeyboardEditTests
         Return path
     End Function
 
-    Private Shared Function ShowGrid(ByVal form As Form, Optional ByVal gridSettings As String = "") As grdView
+    Private Shared Function ShowGrid(ByVal form As Form, Optional ByVal gridSettings As String = "", Optional ByVal hiddenColumn As Integer = 0) As grdView
         Dim grid As New grdView()
         grid.Dock = DockStyle.Fill
         form.ClientSize = New Size(760, 200)
         form.Controls.Add(grid)
-        Dim path As String = GridFile(gridSettings)
+        Dim path As String = GridFile(gridSettings, hiddenColumn)
         grid.OpenFile(path)
         File.Delete(path)
         form.Show()
@@ -108,6 +108,18 @@ Public Class KeyboardEditTests
         For Each ch As Char In text
             Send(root, WM_CHAR, AscW(ch))
         Next
+    End Sub
+
+    ''' <summary>Keys with Shift held, which the move routines read from the keyboard state.</summary>
+    Private Shared Sub ShiftPress(ByVal root As Control, ByVal ParamArray pressed() As Keys)
+        Hold(Keys.ShiftKey, True)
+        Try
+            For Each key As Keys In pressed
+                Press(root, key)
+            Next
+        Finally
+            Hold(Keys.ShiftKey, False)
+        End Try
     End Sub
 
     ''' <summary>A key with Ctrl, which PreProcessMessage would read from the keyboard state.</summary>
@@ -196,6 +208,59 @@ Public Class KeyboardEditTests
     End Sub
 
     <Fact>
+    Public Sub LeftAndRightMoveOneVisibleColumnOrExtendWithShift()
+        Using form As New Form()
+            Dim grid As grdView = ShowGrid(form, "", 3)
+            grid.MergeCells(1, 5, 1, 6)
+            Dim seen As New StringBuilder()
+            Dim cancel As Boolean
+            AddHandler grid.BeforeRowColChange, Sub(s, e)
+                                                    seen.Append("B" & e.NewRow & e.NewCol & " ")
+                                                    e.Cancel = cancel
+                                                End Sub
+            AddHandler grid.CellLeave, Sub(s, e) seen.Append("L" & e.Row & e.Col & " ")
+            AddHandler grid.CellEnter, Sub(s, e) seen.Append("E" & e.Row & e.Col & " ")
+            AddHandler grid.AfterRowColChange, Sub(s, e) seen.Append("A" & e.OldRow & e.OldCol & ">" & e.NewRow & e.NewCol & " ")
+            Press(grid, Keys.Left)
+            Press(grid, Keys.Right)
+            Assert.Equal("B12 L11 E12 A11>12 ", seen.ToString())
+            ' Hidden column 3 is skipped, the merged block 5 to 6 stepped over; the first and the
+            ' last column stay.
+            Dim path As New List(Of String)
+            For Each key As Keys In {Keys.Right, Keys.Right, Keys.Right, Keys.Right, Keys.Left, Keys.Left, Keys.Left, Keys.Left, Keys.Left}
+                Press(grid, key)
+                path.Add(Current(grid).Split(","c)(1))
+            Next
+            Assert.Equal("4 5 7 7 6 4 2 1 1", String.Join(" ", path))
+            cancel = True
+            Press(grid, Keys.Right)
+            Assert.Equal("1,1", Current(grid))
+            cancel = False
+
+            ' Shift moves the selection's edge: on past the hidden column, then back.
+            Press(grid, Keys.Right)
+            ShiftPress(grid, Keys.Right)
+            Assert.Equal("1,2-1,4", Selection(grid))
+            ShiftPress(grid, Keys.Left, Keys.Left)
+            Assert.Equal("1,1-1,2", Selection(grid))
+            Assert.Equal("1,2", Current(grid))
+
+            ' An open editor keeps them for its caret.
+            Type(grid, "ab")
+            Press(grid, Keys.Left)
+            Assert.Equal(1, grid.EditSelectionStart)
+            Press(grid, Keys.Enter)
+            ' A column out of view is scrolled to.
+            form.ClientSize = New Size(300, 200)
+            For i As Integer = 1 To 3
+                Press(grid, Keys.Right)
+            Next
+            Assert.Equal("1,7", Current(grid))
+            Assert.True(CInt(Field(grid, "_scrollLeftColumn")) > 1)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TypingOpensEachEditorAndTheNextKeyCommitsIt()
         Using form As New Form()
             Dim grid As grdView = ShowGrid(form, "<TabKeyBehavior>NextCol</TabKeyBehavior>")
@@ -279,6 +344,67 @@ Public Class KeyboardEditTests
             Press(grid, Keys.Enter)
             Assert.Equal("Banana", CStr(grid.Cell(2, 5).Value))
             Assert.Equal("open25 closed open25 closed index ", seen.ToString())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ADroppedComboListTakesUpDownAndEnter()
+        Using form As New Form()
+            Dim grid As grdView = ShowGrid(form)
+            Dim seen As New StringBuilder()
+            AddHandler grid.ComboDropDownClosed, Sub(s, e) seen.Append("closed ")
+            AddHandler grid.ComboSelectedIndexChanged, Sub(s, e) seen.Append("index ")
+            For i As Integer = 1 To 4
+                Press(grid, Keys.Right)
+            Next
+            ' Typing drops the list on Cherry, the last item: Down stays there, Up goes to Banana.
+            Type(grid, "C")
+            Press(grid, Keys.Down)
+            Press(grid, Keys.Up)
+            Press(grid, Keys.Enter)
+            Assert.Equal("Banana", CStr(grid.Cell(1, 5).Value))
+            Assert.Equal("closed index ", seen.ToString())
+            ' With no item highlighted, Enter closes the list and commits the typed text.
+            Type(grid, "Z")
+            Press(grid, Keys.Enter)
+            Assert.Equal("Z", CStr(grid.Cell(1, 5).Value))
+            Assert.Equal("1,5", Current(grid))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ClipboardKeysCopyCutAndPasteCells()
+        Using form As New Form()
+            Dim grid As grdView = ShowGrid(form)
+            Dim errors As Integer
+            AddHandler grid.ErrorInfo, Sub(s, e) errors += 1
+            grid.Cell(2, 1).Value = "b1"
+            ShiftPress(grid, Keys.Right, Keys.Down)
+            Command(grid, Keys.Control Or Keys.C)
+            Assert.Equal("alpha" & vbTab & "http://x.org" & Environment.NewLine & "b1" & vbTab, My.Computer.Clipboard.GetText())
+            ' The paste starts at the current cell and stops at the last row and column.
+            Command(grid, Keys.Control Or Keys.End)
+            For i As Integer = 1 To 5
+                Press(grid, Keys.Right)
+            Next
+            Command(grid, Keys.Control Or Keys.V)
+            Assert.Equal("alpha|http://x.org", grid.Cell(30, 6).Value & "|" & grid.Cell(30, 7).Value)
+            Assert.Equal(0, errors)
+            ' Cut clears as Delete does: a check box turns False.
+            Command(grid, Keys.Control Or Keys.Home)
+            Command(grid, Keys.Control Or Keys.X)
+            Assert.Equal("True", My.Computer.Clipboard.GetText())
+            Assert.Equal("False", CStr(grid.Cell(1, 6).Value))
+
+            ' Neither without AutoClipboard nor in an open editor do the keys touch the cells.
+            grid.AutoClipboard = False
+            Command(grid, Keys.Control Or Keys.V)
+            Assert.Equal("False", CStr(grid.Cell(1, 6).Value))
+            grid.AutoClipboard = True
+            Press(grid, Keys.Right)
+            Type(grid, "x")
+            Command(grid, Keys.Control Or Keys.C)
+            Assert.Equal("True", My.Computer.Clipboard.GetText())
         End Using
     End Sub
 

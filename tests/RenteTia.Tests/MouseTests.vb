@@ -72,26 +72,6 @@ Public Class MouseTests
         End While
     End Sub
 
-    ''' <summary>
-    ''' Holds a modifier key (Keys.ShiftKey or Keys.ControlKey) down or lets it go in the key state
-    ''' that Control.ModifierKeys reads: Mono's X11 keyboard table.
-    ''' </summary>
-    Private Shared Sub Hold(ByVal key As Keys, ByVal down As Boolean)
-        Dim x11 As Type = GetType(Control).Assembly.GetType("System.Windows.Forms.XplatUIX11")
-        Dim keyboard As Object = x11.GetField("Keyboard", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
-        Dim table As Byte() = CType(keyboard.GetType().GetField("key_state_table", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(keyboard), Byte())
-        table(key) = If(down, CByte(&H80), CByte(0))
-    End Sub
-
-    ''' <summary>The selected ranges as "firstRow,firstCol-lastRow,lastCol" joined by spaces.</summary>
-    Private Shared Function Selection(ByVal grid As grdView) As String
-        Dim parts As New List(Of String)
-        For Each r As RenteTia.CellRange In CType(Field(grid, "_selectedRanges"), Collection)
-            parts.Add(r.FirstRow & "," & r.FirstCol & "-" & r.LastRow & "," & r.LastCol)
-        Next
-        Return String.Join(" ", parts)
-    End Function
-
     Private Shared Function Current(ByVal grid As grdView) As String
         Return Field(grid, "_currentRow") & "," & Field(grid, "_currentColumn")
     End Function
