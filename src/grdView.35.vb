@@ -70,28 +70,7 @@ Partial Public Class grdView
     ''' above the scrollable area. Hidden rows take no space.
     ''' </summary>
     Private Function GetRowTop(ByVal row As Integer) As Integer
-        Dim i As Integer
-        Dim y As Integer
-        Dim firstScroll As Integer = _firstRow + _fixedRowCount
-
-        If row <= firstScroll Then
-            For i = 0 To Math.Min(row, _rowCount) - 1
-                If Not _rows(_rowOrder(i)).IsHidden Then y += _rows(_rowOrder(i)).Width
-            Next
-            Return y
-        End If
-
-        y = GetRowTop(firstScroll)
-        If row >= _scrollTopRow Then
-            For i = _scrollTopRow To Math.Min(row, _rowCount) - 1
-                If Not _rows(_rowOrder(i)).IsHidden Then y += _rows(_rowOrder(i)).Width
-            Next
-        Else
-            For i = row To _scrollTopRow - 1
-                If Not _rows(_rowOrder(i)).IsHidden Then y -= _rows(_rowOrder(i)).Width
-            Next
-        End If
-        Return y
+        Return TrackStart(True, row)
     End Function
 
     ''' <summary>
@@ -99,48 +78,17 @@ Partial Public Class grdView
     ''' rows.
     ''' </summary>
     Private Function GetColumnLeft(ByVal col As Integer) As Integer
-        Dim i As Integer
-        Dim x As Integer
-        Dim firstScroll As Integer = _firstColumn + _fixedColumnCount
-
-        If col <= firstScroll Then
-            For i = 0 To Math.Min(col, _columnCount) - 1
-                If Not _columns(_columnOrder(i)).IsHidden Then x += _columns(_columnOrder(i)).Height
-            Next
-            Return x
-        End If
-
-        x = GetColumnLeft(firstScroll)
-        If col >= _scrollLeftColumn Then
-            For i = _scrollLeftColumn To Math.Min(col, _columnCount) - 1
-                If Not _columns(_columnOrder(i)).IsHidden Then x += _columns(_columnOrder(i)).Height
-            Next
-        Else
-            For i = col To _scrollLeftColumn - 1
-                If Not _columns(_columnOrder(i)).IsHidden Then x -= _columns(_columnOrder(i)).Height
-            Next
-        End If
-        Return x
+        Return TrackStart(False, col)
     End Function
 
     ''' <summary>Height of all rows that are not hidden.</summary>
     Private Function GetGridHeight() As Integer
-        Dim i As Integer
-        Dim h As Integer
-        For i = 0 To _rowCount - 1
-            If Not _rows(_rowOrder(i)).IsHidden Then h += _rows(_rowOrder(i)).Width
-        Next
-        Return h
+        Return ShownLength(True, 0, _rowCount)
     End Function
 
     ''' <summary>Width of all columns that are not hidden.</summary>
     Private Function GetGridWidth() As Integer
-        Dim i As Integer
-        Dim w As Integer
-        For i = 0 To _columnCount - 1
-            If Not _columns(_columnOrder(i)).IsHidden Then w += _columns(_columnOrder(i)).Height
-        Next
-        Return w
+        Return ShownLength(False, 0, _columnCount)
     End Function
 
     ''' <summary>
@@ -148,22 +96,12 @@ Partial Public Class grdView
     ''' when row can be the top scrolled row with nothing left below the view.
     ''' </summary>
     Private Function ShowRow(ByVal row As Integer) As Boolean
-        Dim i As Integer
-        Dim h As Integer = GetRowTop(_firstRow + _fixedRowCount)
-        For i = row To _rowCount - 1
-            If Not _rows(_rowOrder(i)).IsHidden Then h += _rows(_rowOrder(i)).Width
-        Next
-        Return h <= ClientBounds.Height
+        Return GetRowTop(_firstRow + _fixedRowCount) + ShownLength(True, row, _rowCount) <= ClientBounds.Height
     End Function
 
     ''' <summary>The column counterpart of ShowRow.</summary>
     Private Function ShowCol(ByVal col As Integer) As Boolean
-        Dim i As Integer
-        Dim w As Integer = GetColumnLeft(_firstColumn + _fixedColumnCount)
-        For i = col To _columnCount - 1
-            If Not _columns(_columnOrder(i)).IsHidden Then w += _columns(_columnOrder(i)).Height
-        Next
-        Return w <= ClientBounds.Width
+        Return GetColumnLeft(_firstColumn + _fixedColumnCount) + ShownLength(False, col, _columnCount) <= ClientBounds.Width
     End Function
 
     ''' <summary>
@@ -172,38 +110,12 @@ Partial Public Class grdView
     ''' when the grid has no rows.
     ''' </summary>
     Private Function GetLastVisibleRow() As Integer
-        Dim i As Integer
-        Dim y As Integer
-        Do While i < _rowCount
-            If i = _firstRow + _fixedRowCount AndAlso _scrollTopRow > i Then
-                i = _scrollTopRow
-                If i >= _rowCount Then Exit Do
-            End If
-            If Not _rows(_rowOrder(i)).IsHidden Then
-                y += _rows(_rowOrder(i)).Width
-                If y >= ClientBounds.Height Then Return i
-            End If
-            i += 1
-        Loop
-        Return _rowCount - 1
+        Return LastShownTrack(True)
     End Function
 
     ''' <summary>The column counterpart of GetLastVisibleRow.</summary>
     Private Function GetLastVisibleColumn() As Integer
-        Dim i As Integer
-        Dim x As Integer
-        Do While i < _columnCount
-            If i = _firstColumn + _fixedColumnCount AndAlso _scrollLeftColumn > i Then
-                i = _scrollLeftColumn
-                If i >= _columnCount Then Exit Do
-            End If
-            If Not _columns(_columnOrder(i)).IsHidden Then
-                x += _columns(_columnOrder(i)).Height
-                If x >= ClientBounds.Width Then Return i
-            End If
-            i += 1
-        Loop
-        Return _columnCount - 1
+        Return LastShownTrack(False)
     End Function
 
     ''' <summary>
@@ -212,20 +124,12 @@ Partial Public Class grdView
     ''' scrolled to.
     ''' </summary>
     Private Function IsRowInView(ByVal row As Integer) As Boolean
-        If row >= _firstRow + _fixedRowCount Then
-            If row < _scrollTopRow Then Return False
-            If row = _scrollTopRow Then Return True
-        End If
-        Return GetRowTop(row) + _rows(_rowOrder(row)).Width <= ClientBounds.Height
+        Return IsTrackInView(True, row)
     End Function
 
     ''' <summary>The column counterpart of IsRowInView.</summary>
     Private Function IsColumnInView(ByVal col As Integer) As Boolean
-        If col >= _firstColumn + _fixedColumnCount Then
-            If col < _scrollLeftColumn Then Return False
-            If col = _scrollLeftColumn Then Return True
-        End If
-        Return GetColumnLeft(col) + _columns(_columnOrder(col)).Height <= ClientBounds.Width
+        Return IsTrackInView(False, col)
     End Function
 
     ''' <summary>False for a row the user has hidden.</summary>
@@ -243,6 +147,76 @@ Partial Public Class grdView
         Return _rows(_rowOrder(row)).IsHidden
     End Function
 
+    ' The row and column members above and in hit testing share one implementation each, on
+    ' the rows (vertical) or the columns: a row's size is its Width, a column's its Height.
+
+    Private Function TrackLength(ByVal vertical As Boolean, ByVal index As Integer) As Integer
+        Return If(vertical, _rows(_rowOrder(index)).Width, _columns(_columnOrder(index)).Height)
+    End Function
+
+    Private Function FirstScrollTrack(ByVal vertical As Boolean) As Integer
+        Return If(vertical, _firstRow + _fixedRowCount, _firstColumn + _fixedColumnCount)
+    End Function
+
+    Private Function ScrollStartTrack(ByVal vertical As Boolean) As Integer
+        Return If(vertical, _scrollTopRow, _scrollLeftColumn)
+    End Function
+
+    ''' <summary>Summed size of the tracks from first up to, not including, upTo that are not hidden.</summary>
+    Private Function ShownLength(ByVal vertical As Boolean, ByVal first As Integer, ByVal upTo As Integer) As Integer
+        Dim i As Integer
+        Dim total As Integer
+        For i = first To upTo - 1
+            If Not If(vertical, _rows(_rowOrder(i)).IsHidden, _columns(_columnOrder(i)).IsHidden) Then total += TrackLength(vertical, i)
+        Next
+        Return total
+    End Function
+
+    ''' <summary>GetRowTop and GetColumnLeft.</summary>
+    Private Function TrackStart(ByVal vertical As Boolean, ByVal index As Integer) As Integer
+        Dim firstScroll As Integer = FirstScrollTrack(vertical)
+        Dim scrollStart As Integer = ScrollStartTrack(vertical)
+        If index <= firstScroll Then Return ShownLength(vertical, 0, Math.Min(index, If(vertical, _rowCount, _columnCount)))
+        If index >= scrollStart Then Return TrackStart(vertical, firstScroll) + ShownLength(vertical, scrollStart, Math.Min(index, If(vertical, _rowCount, _columnCount)))
+        Return TrackStart(vertical, firstScroll) - ShownLength(vertical, index, scrollStart)
+    End Function
+
+    ''' <summary>
+    ''' The tracks in screen order in the current scroll position: the fixed ones, then those from
+    ''' _scrollTopRow or _scrollLeftColumn on; hidden ones are left out.
+    ''' </summary>
+    Private Iterator Function ShownTracks(ByVal vertical As Boolean) As IEnumerable(Of Integer)
+        Dim count As Integer = If(vertical, _rowCount, _columnCount)
+        Dim i As Integer
+        Do While i < count
+            If i = FirstScrollTrack(vertical) AndAlso ScrollStartTrack(vertical) > i Then
+                i = ScrollStartTrack(vertical)
+                If i >= count Then Exit Do
+            End If
+            If Not If(vertical, _rows(_rowOrder(i)).IsHidden, _columns(_columnOrder(i)).IsHidden) Then Yield i
+            i += 1
+        Loop
+    End Function
+
+    ''' <summary>GetLastVisibleRow and GetLastVisibleColumn.</summary>
+    Private Function LastShownTrack(ByVal vertical As Boolean) As Integer
+        Dim edge As Integer
+        For Each i As Integer In ShownTracks(vertical)
+            edge += TrackLength(vertical, i)
+            If edge >= If(vertical, ClientBounds.Height, ClientBounds.Width) Then Return i
+        Next
+        Return If(vertical, _rowCount, _columnCount) - 1
+    End Function
+
+    ''' <summary>IsRowInView and IsColumnInView.</summary>
+    Private Function IsTrackInView(ByVal vertical As Boolean, ByVal index As Integer) As Boolean
+        If index >= FirstScrollTrack(vertical) Then
+            If index < ScrollStartTrack(vertical) Then Return False
+            If index = ScrollStartTrack(vertical) Then Return True
+        End If
+        Return TrackStart(vertical, index) + TrackLength(vertical, index) <= If(vertical, ClientBounds.Height, ClientBounds.Width)
+    End Function
+
 #End Region
 
 #Region " Hit testing "
@@ -252,21 +226,7 @@ Partial Public Class grdView
     ''' last row.
     ''' </summary>
     Private Function GetRowAt(ByVal y As Integer) As Integer
-        Dim i As Integer
-        Dim top As Integer = _gridBounds.Y
-        If y < ClientBounds.Top OrElse y >= ClientBounds.Bottom Then Return _emptyIndex
-        Do While i < _rowCount
-            If i = _firstRow + _fixedRowCount AndAlso _scrollTopRow > i Then
-                i = _scrollTopRow
-                If i >= _rowCount Then Exit Do
-            End If
-            If Not _rows(_rowOrder(i)).IsHidden Then
-                If y >= top AndAlso y < top + _rows(_rowOrder(i)).Width Then Return i
-                top += _rows(_rowOrder(i)).Width
-            End If
-            i += 1
-        Loop
-        Return _emptyIndex
+        Return TrackAt(True, y)
     End Function
 
     ''' <summary>
@@ -274,21 +234,7 @@ Partial Public Class grdView
     ''' the last column.
     ''' </summary>
     Private Function GetColumnAt(ByVal x As Integer) As Integer
-        Dim i As Integer
-        Dim left As Integer = _gridBounds.X
-        If x < ClientBounds.Left OrElse x >= ClientBounds.Right Then Return _emptyIndex
-        Do While i < _columnCount
-            If i = _firstColumn + _fixedColumnCount AndAlso _scrollLeftColumn > i Then
-                i = _scrollLeftColumn
-                If i >= _columnCount Then Exit Do
-            End If
-            If Not _columns(_columnOrder(i)).IsHidden Then
-                If x >= left AndAlso x < left + _columns(_columnOrder(i)).Height Then Return i
-                left += _columns(_columnOrder(i)).Height
-            End If
-            i += 1
-        Loop
-        Return _emptyIndex
+        Return TrackAt(False, x)
     End Function
 
     ''' <summary>
@@ -296,53 +242,42 @@ Partial Public Class grdView
     ''' resizes, or _emptyIndex. RowResizeEdge is set to that row's top in client coordinates.
     ''' </summary>
     Private Function GetRowResizeIndex(ByVal y As Integer) As Integer
-        Dim i As Integer
-        Dim top As Integer = _gridBounds.Y
-        Dim bottom As Integer
-        If y < ClientBounds.Top OrElse y >= ClientBounds.Bottom Then Return _emptyIndex
-        Do While i < _rowCount
-            If i = _firstRow + _fixedRowCount AndAlso _scrollTopRow > i Then
-                i = _scrollTopRow
-                If i >= _rowCount Then Exit Do
-            End If
-            If Not _rows(_rowOrder(i)).IsHidden Then
-                bottom = top + _rows(_rowOrder(i)).Width
-                If y >= bottom - 2 AndAlso y <= bottom + 2 Then
-                    RowResizeEdge = top
-                    Return i
-                End If
-                If bottom > ClientBounds.Bottom Then Exit Do
-                top = bottom
-            End If
-            i += 1
-        Loop
-        Return _emptyIndex
+        Return TrackResizeIndex(True, y, RowResizeEdge)
     End Function
 
     ''' <summary>
     ''' The column counterpart of GetRowResizeIndex; ColumnResizeEdge is set to the column's left.
     ''' </summary>
     Private Function GetColumnResizeIndex(ByVal x As Integer) As Integer
-        Dim i As Integer
-        Dim left As Integer = _gridBounds.X
-        Dim right As Integer
-        If x < ClientBounds.Left OrElse x >= ClientBounds.Right Then Return _emptyIndex
-        Do While i < _columnCount
-            If i = _firstColumn + _fixedColumnCount AndAlso _scrollLeftColumn > i Then
-                i = _scrollLeftColumn
-                If i >= _columnCount Then Exit Do
+        Return TrackResizeIndex(False, x, ColumnResizeEdge)
+    End Function
+
+    ''' <summary>GetRowAt and GetColumnAt, for a client coordinate along the tracks.</summary>
+    Private Function TrackAt(ByVal vertical As Boolean, ByVal position As Integer) As Integer
+        Dim start As Integer = If(vertical, _gridBounds.Y, _gridBounds.X)
+        If position < If(vertical, ClientBounds.Top, ClientBounds.Left) OrElse position >= If(vertical, ClientBounds.Bottom, ClientBounds.Right) Then Return _emptyIndex
+        For Each i As Integer In ShownTracks(vertical)
+            If position >= start AndAlso position < start + TrackLength(vertical, i) Then Return i
+            start += TrackLength(vertical, i)
+        Next
+        Return _emptyIndex
+    End Function
+
+    ''' <summary>GetRowResizeIndex and GetColumnResizeIndex; edge is set to the found track's start.</summary>
+    Private Function TrackResizeIndex(ByVal vertical As Boolean, ByVal position As Integer, ByRef edge As Integer) As Integer
+        Dim start As Integer = If(vertical, _gridBounds.Y, _gridBounds.X)
+        Dim finish As Integer
+        Dim viewEnd As Integer = If(vertical, ClientBounds.Bottom, ClientBounds.Right)
+        If position < If(vertical, ClientBounds.Top, ClientBounds.Left) OrElse position >= viewEnd Then Return _emptyIndex
+        For Each i As Integer In ShownTracks(vertical)
+            finish = start + TrackLength(vertical, i)
+            If position >= finish - 2 AndAlso position <= finish + 2 Then
+                edge = start
+                Return i
             End If
-            If Not _columns(_columnOrder(i)).IsHidden Then
-                right = left + _columns(_columnOrder(i)).Height
-                If x >= right - 2 AndAlso x <= right + 2 Then
-                    ColumnResizeEdge = left
-                    Return i
-                End If
-                If right > ClientBounds.Right Then Exit Do
-                left = right
-            End If
-            i += 1
-        Loop
+            If finish > viewEnd Then Exit For
+            start = finish
+        Next
         Return _emptyIndex
     End Function
 
