@@ -50,36 +50,9 @@ Partial Public Class grdView
                     Case RenteTia.ThemeStyle.Office
                         cellBackColor = _borderColor
                 End Select
-                If _fixedForeColor = _defaultFixedForeColor Then
-                    cellForeColor = CType(IIf(_currencyManager Is Nothing, _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).ForeColor, _columns(_columnOrder(col)).ForeColor), Color)
-                Else
-                    cellForeColor = _fixedForeColor
-                End If
+                cellForeColor = HeaderForeColor(row, col)
             End If
-            Select Case _headerAutoText
-                Case HeaderAutoText.None
-                    cellText = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Caption
-                Case HeaderAutoText.Both
-                    If col = 0 And row > 0 Then
-                        cellText = row
-                    ElseIf row = 0 And col > 0 Then
-                        cellText = ColumnNameFromIndex(col)
-                    Else
-                        cellText = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Caption
-                    End If
-                Case HeaderAutoText.RowHeader
-                    If col = 0 And row > 0 Then
-                        cellText = row
-                    Else
-                        cellText = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Caption
-                    End If
-                Case Else
-                    If row = 0 And col > 0 Then
-                        cellText = ColumnNameFromIndex(col)
-                    Else
-                        cellText = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Caption
-                    End If
-            End Select
+            cellText = HeaderText(row, col)
             textAlign = _columns(_columnOrder(col)).Alignment
             If _currencyManager Is Nothing Then
                 picAlign = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).PictureAlign
@@ -860,6 +833,46 @@ Partial Public Class grdView
             End If
         End If
     End Sub
+
+    ''' <summary>
+    ''' Text of a fixed (header) cell: its caption, or the row number and column letter where
+    ''' HeaderAutoText asks for them. The screen and the print path both paint it.
+    ''' </summary>
+    Private Function HeaderText(ByVal row As Integer, ByVal col As Integer) As Object
+        Select Case _headerAutoText
+            Case HeaderAutoText.None
+                HeaderText = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Caption
+            Case HeaderAutoText.Both
+                If col = 0 And row > 0 Then
+                    HeaderText = row
+                ElseIf row = 0 And col > 0 Then
+                    HeaderText = ColumnNameFromIndex(col)
+                Else
+                    HeaderText = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Caption
+                End If
+            Case HeaderAutoText.RowHeader
+                If col = 0 And row > 0 Then
+                    HeaderText = row
+                Else
+                    HeaderText = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Caption
+                End If
+            Case Else
+                If row = 0 And col > 0 Then
+                    HeaderText = ColumnNameFromIndex(col)
+                Else
+                    HeaderText = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Caption
+                End If
+        End Select
+    End Function
+
+    ''' <summary>Text color of a fixed (header) cell: FixedForeColor, or the cell's own while it is the default.</summary>
+    Private Function HeaderForeColor(ByVal row As Integer, ByVal col As Integer) As Color
+        If _fixedForeColor = _defaultFixedForeColor Then
+            Return CType(IIf(_currencyManager Is Nothing, _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).ForeColor, _columns(_columnOrder(col)).ForeColor), Color)
+        Else
+            Return _fixedForeColor
+        End If
+    End Function
 
 #End Region
 

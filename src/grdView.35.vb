@@ -560,38 +560,9 @@ Partial Public Class grdView
                 DrawHeaderCell(g, state, horizontal)
         End Select
 
-        ' Text as the print path chooses it: the caption, or row numbers and column letters
-        ' under HeaderAutoText.
-        Select Case _headerAutoText
-            Case HeaderAutoText.Both
-                If col = 0 And row > 0 Then
-                    cellText = row
-                ElseIf row = 0 And col > 0 Then
-                    cellText = ColumnNameFromIndex(col)
-                Else
-                    cellText = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Caption
-                End If
-            Case HeaderAutoText.RowHeader
-                If col = 0 And row > 0 Then
-                    cellText = row
-                Else
-                    cellText = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Caption
-                End If
-            Case HeaderAutoText.ColHeader
-                If row = 0 And col > 0 Then
-                    cellText = ColumnNameFromIndex(col)
-                Else
-                    cellText = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Caption
-                End If
-            Case Else
-                cellText = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Caption
-        End Select
-
-        If _fixedForeColor = _defaultFixedForeColor Then
-            textColor = CType(IIf(_currencyManager Is Nothing, _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).ForeColor, _columns(_columnOrder(col)).ForeColor), Color)
-        Else
-            textColor = _fixedForeColor
-        End If
+        ' Text and color as the print path chooses them.
+        cellText = HeaderText(row, col)
+        textColor = HeaderForeColor(row, col)
         If _currencyManager Is Nothing Then
             picAlign = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).PictureAlign
             imageIndex = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Indent
