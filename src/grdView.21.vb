@@ -389,28 +389,7 @@ Partial Public Class grdView
 				EnsureVisible(oldRow, oldCol)
 				Return True
 			End If
-			If _selectionMode = RenteTia.SelectionMode.ByRow OrElse _selectionMode = RenteTia.SelectionMode.ListBox Then
-				selection.StartRow = newRow
-				selection.EndRow = newRow
-				selection.StartColumn = _firstColumn
-				selection.EndColumn = _columnCount - 1
-			ElseIf _selectionMode = RenteTia.SelectionMode.ByColumn Then
-				selection.StartRow = _firstRow
-				selection.EndRow = _rowCount - 1
-				selection.StartColumn = newCol
-				selection.EndColumn = newCol
-			Else
-				selection.StartRow = newRow
-				selection.EndRow = newRow
-				selection.StartColumn = newCol
-				selection.EndColumn = newCol
-				If _rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).Offset <> -1 Then
-					selection.StartRow = _mergedRanges(_rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).Offset).range.StartRow
-					selection.EndRow = _mergedRanges(_rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).Offset).range.EndRow
-					selection.StartColumn = _mergedRanges(_rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).Offset).range.StartColumn
-					selection.EndColumn = _mergedRanges(_rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).Offset).range.EndColumn
-				End If
-			End If
+			selection = CellSelection(newRow, newCol)
 			rowColArgs = New BeforeRowColChangeEventArgs(oldRow, oldCol, newRow, newCol)
 			RaiseEvent BeforeRowColChange(Me, rowColArgs)
 			If rowColArgs.Cancel Then
@@ -532,28 +511,7 @@ Partial Public Class grdView
 			ScrollRowToOffset(newRow)
 			Return True
 		End If
-		If _selectionMode = RenteTia.SelectionMode.ByRow OrElse _selectionMode = RenteTia.SelectionMode.ListBox Then
-			selection.StartRow = newRow
-			selection.EndRow = newRow
-			selection.StartColumn = _firstColumn
-			selection.EndColumn = _columnCount - 1
-		ElseIf _selectionMode = RenteTia.SelectionMode.ByColumn Then
-			selection.StartRow = _firstRow
-			selection.EndRow = _rowCount - 1
-			selection.StartColumn = newCol
-			selection.EndColumn = newCol
-		Else
-			selection.StartRow = newRow
-			selection.EndRow = newRow
-			selection.StartColumn = newCol
-			selection.EndColumn = newCol
-			If _rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).Offset <> -1 Then
-				selection.StartRow = _mergedRanges(_rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).Offset).range.StartRow
-				selection.EndRow = _mergedRanges(_rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).Offset).range.EndRow
-				selection.StartColumn = _mergedRanges(_rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).Offset).range.StartColumn
-				selection.EndColumn = _mergedRanges(_rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).Offset).range.EndColumn
-			End If
-		End If
+		selection = CellSelection(newRow, newCol)
 		rowColArgs = New BeforeRowColChangeEventArgs(oldRow, oldCol, newRow, newCol)
 		RaiseEvent BeforeRowColChange(Me, rowColArgs)
 		If rowColArgs.Cancel Then
@@ -648,28 +606,7 @@ Partial Public Class grdView
 			ScrollRowToOffset(_scrollTopRow)
 			Return True
 		End If
-		If _selectionMode = RenteTia.SelectionMode.ByRow OrElse _selectionMode = RenteTia.SelectionMode.ListBox Then
-			selection.StartRow = newRow
-			selection.EndRow = newRow
-			selection.StartColumn = _firstColumn
-			selection.EndColumn = _columnCount - 1
-		ElseIf _selectionMode = RenteTia.SelectionMode.ByColumn Then
-			selection.StartRow = _firstRow
-			selection.EndRow = _rowCount - 1
-			selection.StartColumn = newCol
-			selection.EndColumn = newCol
-		Else
-			selection.StartRow = newRow
-			selection.EndRow = newRow
-			selection.StartColumn = newCol
-			selection.EndColumn = newCol
-			If _rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).Offset <> -1 Then
-				selection.StartRow = _mergedRanges(_rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).Offset).range.StartRow
-				selection.EndRow = _mergedRanges(_rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).Offset).range.EndRow
-				selection.StartColumn = _mergedRanges(_rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).Offset).range.StartColumn
-				selection.EndColumn = _mergedRanges(_rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).Offset).range.EndColumn
-			End If
-		End If
+		selection = CellSelection(newRow, newCol)
 		rowColArgs = New BeforeRowColChangeEventArgs(oldRow, oldCol, newRow, newCol)
 		RaiseEvent BeforeRowColChange(Me, rowColArgs)
 		If rowColArgs.Cancel Then

@@ -137,31 +137,7 @@ Partial Public Class grdView
             ScrollRowToOffset(newRow)
             Return True
         End If
-        If _selectionMode = SelectionMode.ByRow OrElse _selectionMode = SelectionMode.ListBox Then
-            selection.StartRow = newRow
-            selection.EndRow = newRow
-            selection.StartColumn = _firstColumn
-            selection.EndColumn = _columnCount - 1
-        ElseIf _selectionMode = SelectionMode.ByColumn Then
-            selection.StartRow = _firstRow
-            selection.EndRow = _rowCount - 1
-            selection.StartColumn = newCol
-            selection.EndColumn = newCol
-        Else
-            selection.StartRow = newRow
-            selection.EndRow = newRow
-            selection.StartColumn = newCol
-            selection.EndColumn = newCol
-            ' Offset -1 marks a cell outside any merge. Any other value indexes _mergedRanges, and
-            ' the selection grows to the whole merged block, so part of a merge is never selected
-            ' alone.
-            If _rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).Offset <> -1 Then
-                selection.StartRow = _mergedRanges(_rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).Offset).Range.StartRow
-                selection.EndRow = _mergedRanges(_rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).Offset).Range.EndRow
-                selection.StartColumn = _mergedRanges(_rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).Offset).Range.StartColumn
-                selection.EndColumn = _mergedRanges(_rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).Offset).Range.EndColumn
-            End If
-        End If
+        selection = CellSelection(newRow, newCol)
         beforeRowCol = New BeforeRowColChangeEventArgs(oldRow, oldCol, newRow, newCol)
         RaiseEvent BeforeRowColChange(Me, beforeRowCol)
         If beforeRowCol.Cancel Then
@@ -257,28 +233,7 @@ Partial Public Class grdView
             ScrollRowToOffset(_scrollTopRow)
             Return True
         End If
-        If _selectionMode = SelectionMode.ByRow OrElse _selectionMode = SelectionMode.ListBox Then
-            selection.StartRow = newRow
-            selection.EndRow = newRow
-            selection.StartColumn = _firstColumn
-            selection.EndColumn = _columnCount - 1
-        ElseIf _selectionMode = SelectionMode.ByColumn Then
-            selection.StartRow = _firstRow
-            selection.EndRow = _rowCount - 1
-            selection.StartColumn = newCol
-            selection.EndColumn = newCol
-        Else
-            selection.StartRow = newRow
-            selection.EndRow = newRow
-            selection.StartColumn = newCol
-            selection.EndColumn = newCol
-            If _rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).Offset <> -1 Then
-                selection.StartRow = _mergedRanges(_rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).Offset).Range.StartRow
-                selection.EndRow = _mergedRanges(_rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).Offset).Range.EndRow
-                selection.StartColumn = _mergedRanges(_rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).Offset).Range.StartColumn
-                selection.EndColumn = _mergedRanges(_rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).Offset).Range.EndColumn
-            End If
-        End If
+        selection = CellSelection(newRow, newCol)
         beforeRowCol = New BeforeRowColChangeEventArgs(oldRow, oldCol, newRow, newCol)
         RaiseEvent BeforeRowColChange(Me, beforeRowCol)
         If beforeRowCol.Cancel Then
@@ -685,28 +640,7 @@ Partial Public Class grdView
             If newRow = oldRow AndAlso newCol = oldCol Then
                 Return
             End If
-            If _selectionMode = SelectionMode.ByRow OrElse _selectionMode = SelectionMode.ListBox Then
-                selection.StartRow = newRow
-                selection.EndRow = newRow
-                selection.StartColumn = _firstColumn
-                selection.EndColumn = _columnCount - 1
-            ElseIf _selectionMode = SelectionMode.ByColumn Then
-                selection.StartRow = _firstRow
-                selection.EndRow = _rowCount - 1
-                selection.StartColumn = newCol
-                selection.EndColumn = newCol
-            Else
-                selection.StartRow = newRow
-                selection.EndRow = newRow
-                selection.StartColumn = newCol
-                selection.EndColumn = newCol
-                If _rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).Offset <> -1 Then
-                    selection.StartRow = _mergedRanges(_rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).Offset).Range.StartRow
-                    selection.EndRow = _mergedRanges(_rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).Offset).Range.EndRow
-                    selection.StartColumn = _mergedRanges(_rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).Offset).Range.StartColumn
-                    selection.EndColumn = _mergedRanges(_rows(_rowOrder(newRow)).CellDetails(_columnOrder(newCol)).Offset).Range.EndColumn
-                End If
-            End If
+            selection = CellSelection(newRow, newCol)
             beforeRowCol = New BeforeRowColChangeEventArgs(oldRow, oldCol, newRow, newCol)
             RaiseEvent BeforeRowColChange(Me, beforeRowCol)
             If beforeRowCol.Cancel Then

@@ -329,44 +329,55 @@ Partial Public Class grdView
     End Function
 
     ''' <summary>
-    ''' Makes the cell at row, col the whole selection, widened as the selection mode wants: the
-    ''' row (ByRow, ListBox), the column (ByColumn) or the cell's merged range. The current cell
-    ''' itself is not moved. A row or column outside the data cells (-1 for none) leaves nothing
-    ''' selected.
+    ''' Makes the cell at row, col the whole selection (CellSelection). The current cell itself is
+    ''' not moved. A row or column outside the data cells (-1 for none) leaves nothing selected.
     ''' </summary>
     Private Sub SetCurrentCell(ByVal row As Integer, ByVal col As Integer)
         Dim area As New RenteTia.CellRange
-        Dim merge As Integer
+        Dim selection As CellRange
 
         _selectedRanges.Clear()
         If row < _firstRow OrElse row >= _rowCount OrElse col < _firstColumn OrElse col >= _columnCount Then Return
 
-        If _selectionMode = RenteTia.SelectionMode.ByRow OrElse _selectionMode = RenteTia.SelectionMode.ListBox Then
-            area.FirstRow = row
-            area.LastRow = row
-            area.FirstCol = _firstColumn
-            area.LastCol = _columnCount - 1
-        ElseIf _selectionMode = RenteTia.SelectionMode.ByColumn Then
-            area.FirstRow = _firstRow
-            area.LastRow = _rowCount - 1
-            area.FirstCol = col
-            area.LastCol = col
-        Else
-            area.FirstRow = row
-            area.LastRow = row
-            area.FirstCol = col
-            area.LastCol = col
-            merge = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset
-            If merge <> -1 Then
-                area.FirstRow = _mergedRanges(merge).Range.StartRow
-                area.LastRow = _mergedRanges(merge).Range.EndRow
-                area.FirstCol = _mergedRanges(merge).Range.StartColumn
-                area.LastCol = _mergedRanges(merge).Range.EndColumn
-            End If
-        End If
+        selection = CellSelection(row, col)
+        area.FirstRow = selection.StartRow
+        area.LastRow = selection.EndRow
+        area.FirstCol = selection.StartColumn
+        area.LastCol = selection.EndColumn
         area.Label = CStr(area.FirstRow)
         _selectedRanges.Add(area, area.Label)
     End Sub
+
+    ''' <summary>
+    ''' The selection that the cell at row, col makes, widened as the selection mode wants: the
+    ''' row (ByRow, ListBox), the column (ByColumn) or else the cell's merged range. Offset -1
+    ''' marks a cell outside any merge; any other value indexes _mergedRanges, so part of a merge
+    ''' is never selected alone.
+    ''' </summary>
+    Private Function CellSelection(ByVal row As Integer, ByVal col As Integer) As CellRange
+        Dim area As CellRange
+        Dim merge As Integer
+
+        If _selectionMode = RenteTia.SelectionMode.ByRow OrElse _selectionMode = RenteTia.SelectionMode.ListBox Then
+            area.StartRow = row
+            area.EndRow = row
+            area.StartColumn = _firstColumn
+            area.EndColumn = _columnCount - 1
+        ElseIf _selectionMode = RenteTia.SelectionMode.ByColumn Then
+            area.StartRow = _firstRow
+            area.EndRow = _rowCount - 1
+            area.StartColumn = col
+            area.EndColumn = col
+        Else
+            area.StartRow = row
+            area.EndRow = row
+            area.StartColumn = col
+            area.EndColumn = col
+            merge = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset
+            If merge <> -1 Then area = _mergedRanges(merge).Range
+        End If
+        Return area
+    End Function
 #End Region
 
 #Region " Merged Ranges "
