@@ -49,6 +49,10 @@ Friend Class DropDownComboBox
             ' False keeps CloseDropDown from drawing the arrow pressed or capturing the mouse for
             ' it.
             If DropList.SelectedIndex = -1 Then CloseDropDown(False) Else PickItem()
+            ' The grid commits the edit on this Enter and hides the editor before the key is
+            ' released, so KeyUp would not clear keyPressed: this key leaves it as it is.
+            RaiseEvent KeyDown(sender, e)
+            Exit Sub
         End If
         RaiseEvent KeyDown(sender, e)
         ' Only text changes that follow a key press run autocomplete. Text changes made by code

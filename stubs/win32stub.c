@@ -18,15 +18,20 @@
 
 typedef struct { int left, top, right, bottom; } RECT;
 
-/* Calls the static System.Windows.Forms.XplatUI.<name> with argc arguments; NULL if it is
+/* Calls the static System.Windows.Forms.<klassname>.<name> with argc arguments; NULL if it is
  * not there. Exceptions are caught and dropped. */
-static MonoObject *xplatui(const char *name, int argc, void **args)
+static MonoObject *swf_call(const char *klassname, const char *name, int argc, void **args)
 {
     MonoImage *image = mono_image_loaded("System.Windows.Forms");
-    MonoClass *klass = image ? mono_class_from_name(image, "System.Windows.Forms", "XplatUI") : NULL;
+    MonoClass *klass = image ? mono_class_from_name(image, "System.Windows.Forms", klassname) : NULL;
     MonoMethod *method = klass ? mono_class_get_method_from_name(klass, name, argc) : NULL;
     MonoObject *exc = NULL, *ret = method ? mono_runtime_invoke(method, NULL, args, &exc) : NULL;
     return exc ? NULL : ret;
+}
+
+static MonoObject *xplatui(const char *name, int argc, void **args)
+{
+    return swf_call("XplatUI", name, argc, args);
 }
 
 /* kernel32 */
@@ -175,8 +180,17 @@ int KillTimer(intptr_t hwnd, int id)
 }
 
 /* user32: mouse capture and parents, through XplatUI's GrabInfo, GrabWindow, UngrabWindow and
- * SetParent. */
-intptr_t GetCapture(void)
+ * SetParent. Windows hands the capture holder all mouse input with coordinates relative to itself.
+ * The driver's GrabWindow also hands it the moves that the driver makes up for other windows (one
+ * shown under a still pointer), with those windows' coordinates. So a capture taken while no mouse
+ * button is down is the driver's X pointer grab alone, under which the X server reports every
+ * pointer event relative to the holder. One taken while a button is down is handed on to
+ * GrabWindow, which also sends the holder the release that is already on its way, as Windows does;
+ * the driver ends that one with the button. The driver ends its X grab at any control's button
+ * release; a capture taken here lasts until ReleaseCapture, so GetCapture grabs again. */
+static intptr_t captured;
+
+static intptr_t driver_capture(void)
 {
     intptr_t handle = 0;
     MonoBoolean confined = 0;
@@ -186,18 +200,78 @@ intptr_t GetCapture(void)
     return handle;
 }
 
+/* The driver's record of a window (System.Windows.Forms.Hwnd), its X11 class and display; NULL
+ * if the driver is not Mono's X11 one or holds no such window. */
+static MonoObject *x11_window(intptr_t handle, MonoClass **x11, MonoClass **hwndclass, intptr_t *display)
+{
+    MonoImage *image = mono_image_loaded("System.Windows.Forms");
+    MonoMethod *find;
+    MonoObject *hwnd, *exc = NULL;
+    void *args[] = { &handle };
+    *x11 = image ? mono_class_from_name(image, "System.Windows.Forms", "XplatUIX11") : NULL;
+    *hwndclass = image ? mono_class_from_name(image, "System.Windows.Forms", "Hwnd") : NULL;
+    if (!*x11 || !*hwndclass) return NULL;
+    find = mono_class_get_method_from_name(*hwndclass, "ObjectFromHandle", 1);
+    hwnd = find ? mono_runtime_invoke(find, NULL, args, &exc) : NULL;
+    if (!hwnd || exc) return NULL;
+    *display = 0;
+    mono_field_static_get_value(mono_class_vtable(mono_domain_get(), *x11),
+                                mono_class_get_field_from_name(*x11, "DisplayHandle"), display);
+    return *display ? hwnd : NULL;
+}
+
+/* XplatUIX11.XGrabPointer on the window's client area, as GrabWindow calls it, under the driver's
+ * Xlib lock: button press and release, leave and motion events, asynchronous, not confined. */
+static void x11_grab(intptr_t handle)
+{
+    MonoClass *x11, *hwndclass;
+    intptr_t display, client = 0, none = 0;
+    MonoObject *hwnd = x11_window(handle, &x11, &hwndclass, &display), *lock = NULL, *exc = NULL;
+    MonoMethod *grab = hwnd ? mono_class_get_method_from_name(x11, "XGrabPointer", 9) : NULL;
+    MonoBoolean owner_events = 0;
+    int mask = 8428, async = 1;
+    void *args[] = { &display, &client, &owner_events, &mask, &async, &async, &none, &none, &none };
+    if (!grab) return;
+    mono_field_static_get_value(mono_class_vtable(mono_domain_get(), x11),
+                                mono_class_get_field_from_name(x11, "XlibLock"), &lock);
+    mono_field_get_value(hwnd, mono_class_get_field_from_name(hwndclass, "client_window"), &client);
+    if (!client || !lock) return;
+    mono_monitor_enter(lock);
+    mono_runtime_invoke(grab, NULL, args, &exc);
+    mono_monitor_exit(lock);
+}
+
+intptr_t GetCapture(void)
+{
+    intptr_t handle = driver_capture();
+    if (handle) return handle;
+    if (captured && !window_alive(captured)) captured = 0;
+    if (captured) x11_grab(captured);
+    return captured;
+}
+
 int SetCapture(intptr_t hwnd)
 {
-    intptr_t previous = GetCapture(), confine = 0;
+    intptr_t previous = driver_capture(), confine = 0;
+    MonoObject *buttons = swf_call("Control", "get_MouseButtons", 0, NULL);
     void *args[] = { &hwnd, &confine };
-    xplatui("GrabWindow", 2, args);
+    if (!previous) previous = captured;
+    captured = 0;
+    if (buttons && *(int *)mono_object_unbox(buttons))
+        xplatui("GrabWindow", 2, args);
+    else {
+        captured = hwnd;
+        x11_grab(hwnd);
+    }
     return (int)previous;
 }
 
 int ReleaseCapture(void)
 {
-    intptr_t hwnd = GetCapture();
+    intptr_t hwnd = driver_capture();
     void *args[] = { &hwnd };
+    if (!hwnd) hwnd = captured;
+    captured = 0;
     if (hwnd) xplatui("UngrabWindow", 1, args);
     return 1;
 }
@@ -207,27 +281,19 @@ int ReleaseCapture(void)
  * at the same place, through the driver's own XReparentWindow. */
 static void x11_to_root(intptr_t child)
 {
-    MonoImage *image = mono_image_loaded("System.Windows.Forms");
-    MonoClass *x11 = image ? mono_class_from_name(image, "System.Windows.Forms", "XplatUIX11") : NULL;
-    MonoClass *hwndclass = image ? mono_class_from_name(image, "System.Windows.Forms", "Hwnd") : NULL;
-    MonoMethod *find, *reparent;
-    MonoObject *hwnd, *exc = NULL;
-    intptr_t display = 0, root = 0, whole = 0;
+    MonoClass *x11, *hwndclass;
+    intptr_t display, root = 0, whole = 0;
+    MonoObject *hwnd = x11_window(child, &x11, &hwndclass, &display), *exc = NULL;
+    MonoMethod *reparent = hwnd ? mono_class_get_method_from_name(x11, "XReparentWindow", 5) : NULL;
     int x = 0, y = 0;
-    if (!x11 || !hwndclass) return;
-    find = mono_class_get_method_from_name(hwndclass, "ObjectFromHandle", 1);
-    reparent = mono_class_get_method_from_name(x11, "XReparentWindow", 5);
-    void *findargs[] = { &child };
-    hwnd = find ? mono_runtime_invoke(find, NULL, findargs, &exc) : NULL;
-    if (!hwnd || exc || !reparent) return;
-    MonoVTable *vtable = mono_class_vtable(mono_domain_get(), x11);
-    mono_field_static_get_value(vtable, mono_class_get_field_from_name(x11, "DisplayHandle"), &display);
-    mono_field_static_get_value(vtable, mono_class_get_field_from_name(x11, "RootWindow"), &root);
+    if (!reparent) return;
+    mono_field_static_get_value(mono_class_vtable(mono_domain_get(), x11),
+                                mono_class_get_field_from_name(x11, "RootWindow"), &root);
     mono_field_get_value(hwnd, mono_class_get_field_from_name(hwndclass, "whole_window"), &whole);
     mono_field_get_value(hwnd, mono_class_get_field_from_name(hwndclass, "x"), &x);
     mono_field_get_value(hwnd, mono_class_get_field_from_name(hwndclass, "y"), &y);
     void *args[] = { &display, &whole, &root, &x, &y };
-    if (display && root && whole) mono_runtime_invoke(reparent, NULL, args, &exc);
+    if (root && whole) mono_runtime_invoke(reparent, NULL, args, &exc);
 }
 
 int SetParent(intptr_t child, intptr_t parent)

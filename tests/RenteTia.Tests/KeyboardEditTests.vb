@@ -10,6 +10,7 @@ Imports System.Text
 Public Class KeyboardEditTests
 
     Private Const WM_KEYDOWN As Integer = &H100
+    Private Const WM_KEYUP As Integer = &H101
     Private Const WM_CHAR As Integer = &H102
 
     ''' <summary>
@@ -352,18 +353,49 @@ Public Class KeyboardEditTests
         Using form As New Form()
             Dim grid As grdView = ShowGrid(form)
             Dim seen As New StringBuilder()
+            AddHandler grid.ComboDropDown, Sub(s, e) seen.Append("open ")
             AddHandler grid.ComboDropDownClosed, Sub(s, e) seen.Append("closed ")
             AddHandler grid.ComboSelectedIndexChanged, Sub(s, e) seen.Append("index ")
+            Press(grid, Keys.Down)
             For i As Integer = 1 To 4
                 Press(grid, Keys.Right)
             Next
+            ' The editor opens under the resting pointer, just above the list that typing drops
+            ' with the capture: the list sees that pointer relative to itself, outside its items.
+            Cursor.Position = grid.PointToScreen(New Point(CInt(Invoke(grid, "GetColumnLeft", 5)) + 20, CInt(Invoke(grid, "GetRowTop", 2)) + 8))
+            Pump()
+            Type(grid, "B")
+            Press(grid, Keys.Enter)
+            Assert.Equal("Banana", CStr(grid.Cell(2, 5).Value))
+            ' That Enter ends the edit before its key is released; the next pick is no typing.
+            Press(grid, Keys.Down)
+            Press(grid, Keys.Down)
+            BeginEditAt(grid)
+            Dim combo As DropDownComboBox = CType(CType(Field(grid, "_editorControls"), Collection)("1"), DropDownComboBox)
+            Click(combo.ArrowButton, 5, 5)
+            Click(combo.DropList, 5, 2 * combo.DropList.ItemHeight + 3)
+            Assert.False(combo.DroppedDown)
+            Press(grid, Keys.Enter)
+            Assert.Equal("Cherry", CStr(grid.Cell(4, 5).Value))
+            Assert.Equal("open closed index open closed index ", seen.ToString())
+
             ' Typing drops the list on Cherry, the last item: Down stays there, Up goes to Banana.
+            ' That Enter took the next column, as the grid's Enter does.
+            Assert.Equal("4,6", Current(grid))
+            Press(grid, Keys.Left)
+            For i As Integer = 1 To 3
+                Press(grid, Keys.Up)
+            Next
+            Cursor.Position = form.PointToScreen(New Point(-20, -20))
+            Pump()
+            seen.Clear()
             Type(grid, "C")
             Press(grid, Keys.Down)
             Press(grid, Keys.Up)
+            Send(grid, WM_KEYUP, CInt(Keys.Up))
             Press(grid, Keys.Enter)
             Assert.Equal("Banana", CStr(grid.Cell(1, 5).Value))
-            Assert.Equal("closed index ", seen.ToString())
+            Assert.Equal("open closed index ", seen.ToString())
             ' With no item highlighted, Enter closes the list and commits the typed text.
             Type(grid, "Z")
             Press(grid, Keys.Enter)
