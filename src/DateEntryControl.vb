@@ -56,6 +56,11 @@ Partial Friend Class DateEntryControl : Inherits UserControl
     ''' </summary>
     Private _repeatFired As Boolean
     ''' <summary>
+    ''' True when a press on the drop button has just closed the calendar. Its release then leaves
+    ''' the calendar closed.
+    ''' </summary>
+    Private _dropClosedOnPress As Boolean
+    ''' <summary>
     ''' 1 to 3 are the date boxes in display order, 4 is hours, 5 is minutes and 6 is seconds.
     ''' SpinUp, SpinDown and RestoreFieldFocus depend on this numbering.
     ''' </summary>
@@ -138,7 +143,10 @@ Partial Friend Class DateEntryControl : Inherits UserControl
         ' ValueChanged.
         _raiseEvents = False
 
-        If Not IsDate(Trim(newValue)) Then Exit Sub
+        If Not IsDate(Trim(newValue)) Then
+            _raiseEvents = True
+            Exit Sub
+        End If
 
         ' When the stored value is a date, the test compares dates, so text that differs only in
         ' zero padding counts as no change. Otherwise the strings are compared.
@@ -250,10 +258,10 @@ Partial Friend Class DateEntryControl : Inherits UserControl
 
         ' Separator widths come from "-" and ":" measured without padding. The separator text
         ' itself is drawn in the label Paint handlers.
-        Me.FirstSeparatorLabel.Size = TextRenderer.MeasureText(Me.CreateGraphics, "-", Font, New Size, TextFormatFlags.NoPadding)
-        Me.SecondSeparatorLabel.Size = TextRenderer.MeasureText(Me.CreateGraphics, "-", Font, New Size, TextFormatFlags.NoPadding)
-        Me.TimeSeparatorLabel.Size = TextRenderer.MeasureText(Me.CreateGraphics, ":", Font, New Size, TextFormatFlags.NoPadding)
-        Me.SecondsSeparatorLabel.Size = TextRenderer.MeasureText(Me.CreateGraphics, ":", Font, New Size, TextFormatFlags.NoPadding)
+        Me.FirstSeparatorLabel.Size = TextRenderer.MeasureText(g, "-", Font, New Size, TextFormatFlags.NoPadding)
+        Me.SecondSeparatorLabel.Size = TextRenderer.MeasureText(g, "-", Font, New Size, TextFormatFlags.NoPadding)
+        Me.TimeSeparatorLabel.Size = TextRenderer.MeasureText(g, ":", Font, New Size, TextFormatFlags.NoPadding)
+        Me.SecondsSeparatorLabel.Size = TextRenderer.MeasureText(g, ":", Font, New Size, TextFormatFlags.NoPadding)
 
         Select Case _style
             Case DateStyle.flexDate
@@ -352,7 +360,7 @@ Partial Friend Class DateEntryControl : Inherits UserControl
                 ThirdSegmentBox.Left = SecondSeparatorLabel.Left + SecondSeparatorLabel.Width
                 ThirdSegmentBox.Top = FirstSegmentBox.Top
                 ' One space width separates the date boxes from the time boxes.
-                HourBox.Left = ThirdSegmentBox.Left + ThirdSegmentBox.Width + TextRenderer.MeasureText(Me.CreateGraphics, " ", Font, New Size, TextFormatFlags.NoPadding).Width
+                HourBox.Left = ThirdSegmentBox.Left + ThirdSegmentBox.Width + TextRenderer.MeasureText(g, " ", Font, New Size, TextFormatFlags.NoPadding).Width
                 HourBox.Top = FirstSegmentBox.Top
                 TimeSeparatorLabel.Left = HourBox.Left + HourBox.Width
                 TimeSeparatorLabel.Top = FirstSegmentBox.Top
@@ -373,6 +381,8 @@ Partial Friend Class DateEntryControl : Inherits UserControl
                 TimeSeparatorLabel.Visible = True
                 SecondsSeparatorLabel.Visible = True
         End Select
+
+        g.Dispose()
 
         ' The drop button and the spin buttons share the 18 px strip at the right edge. The
         ' focused box decides which of them is visible.
@@ -490,7 +500,7 @@ Partial Friend Class DateEntryControl : Inherits UserControl
         End If
 
         If state = ButtonState.Checked Or state = ButtonState.Pushed Then
-            g.FillRectangle(New SolidBrush(Color.FromKnownColor(KnownColor.ButtonShadow)), buttonRect)
+            g.FillRectangle(SystemBrushes.ButtonShadow, buttonRect)
             If arrowSize <> 0 Then
                 ' Each row is two pixels wider and starts one pixel further left, which forms a
                 ' triangle with row widths 1, 3, 5, 7 for size 4. The down arrow starts at its
@@ -523,8 +533,8 @@ Partial Friend Class DateEntryControl : Inherits UserControl
             End If
 
         Else
-            g.FillRectangle(New SolidBrush(Color.FromKnownColor(KnownColor.ButtonFace)), buttonRect)
-            g.DrawRectangle(New Pen(Color.FromKnownColor(KnownColor.ButtonShadow)), New Rectangle(buttonRect.Left, buttonRect.Top, buttonRect.Width - 1, buttonRect.Height - 1))
+            g.FillRectangle(SystemBrushes.ButtonFace, buttonRect)
+            g.DrawRectangle(SystemPens.ButtonShadow, New Rectangle(buttonRect.Left, buttonRect.Top, buttonRect.Width - 1, buttonRect.Height - 1))
             If arrowSize <> 0 Then
                 If direction = ScrollButton.Down Then
                     normalDownX = buttonRect.Left + (buttonRect.Width / 2)
@@ -554,8 +564,8 @@ Partial Friend Class DateEntryControl : Inherits UserControl
     End Sub
 
     ''' <summary>
-    ''' A press while the calendar is open closes it and raises CloseUp. Opening happens on release,
-    ''' in DropButton_MouseUp.
+    ''' A press while the calendar is open closes it and raises CloseUp, and its release leaves it
+    ''' closed. Opening happens on release, in DropButton_MouseUp.
     ''' </summary>
     Private Sub DropButton_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles DropButton.MouseDown
 
@@ -563,6 +573,7 @@ Partial Friend Class DateEntryControl : Inherits UserControl
 
             _dropButtonState = ButtonState.Pushed
             DropButton.Refresh()
+            _dropClosedOnPress = CalendarPopup.Visible
 
             If CalendarPopup.Visible Then
                 ' Capture is released before hiding, so mouse input goes to the windows under the
@@ -612,6 +623,14 @@ Partial Friend Class DateEntryControl : Inherits UserControl
         Dim screenRect As Rectangle
 
         Try
+
+            If _dropClosedOnPress Then
+                _dropClosedOnPress = False
+                ReleaseCapture()
+                _dropButtonState = ButtonState.Normal
+                DropButton.Refresh()
+                Exit Sub
+            End If
 
             If e.Button = Windows.Forms.MouseButtons.Left Then
 
@@ -1296,9 +1315,9 @@ Partial Friend Class DateEntryControl : Inherits UserControl
             RaiseEvent ValueChanged(sender, e)
         End If
 
-        ' Focus moves on only when the caret reaches position 4, which is the year width in YMD
-        ' order.
-        If FirstSegmentBox.SelectionStart = 4 Then
+        ' Focus moves on only when the caret reaches the box's maximum length: 4 for the year in
+        ' YMD order, 2 otherwise.
+        If FirstSegmentBox.SelectionStart = FirstSegmentBox.MaxLength Then
             SecondSegmentBox.Focus()
         End If
 
@@ -1414,7 +1433,7 @@ Partial Friend Class DateEntryControl : Inherits UserControl
 
         ' Moves to the hour box only when it is shown, which for a visible third box means the
         ' date-and-time style.
-        If ThirdSegmentBox.SelectionStart = 2 And HourBox.Visible = True Then
+        If ThirdSegmentBox.SelectionStart = ThirdSegmentBox.MaxLength And HourBox.Visible = True Then
             HourBox.Focus()
         End If
 
@@ -1670,6 +1689,7 @@ Partial Friend Class DateEntryControl : Inherits UserControl
 
                 _dropButtonState = ButtonState.Pushed
                 DropButton.Refresh()
+                _dropClosedOnPress = True
                 SetCapture(DropButton.Handle.ToInt32)
 
             End If
@@ -1929,8 +1949,13 @@ Partial Friend Class DateEntryControl : Inherits UserControl
         Dim monthText As String
         Dim todayText As String
         Dim headerFormat As New StringFormat
+        Dim titleFont As New Font("Arial", 10, FontStyle.Bold)
+        Dim titleFormat As New StringFormat(StringFormatFlags.NoWrap)
+        Dim dayNameFont As New Font("Tahoma", 9)
+        Dim todayFont As New Font("Arial", 9, FontStyle.Bold)
+        Dim popupGraphics As Graphics
 
-        _buffer.Graphics.FillRectangle(New SolidBrush(Color.FromKnownColor(KnownColor.ButtonFace)), _headerRect)
+        _buffer.Graphics.FillRectangle(SystemBrushes.ButtonFace, _headerRect)
         _buffer.Graphics.DrawRectangle(Pens.LightBlue, _headerRect)
 
         _buffer.Graphics.FillRectangle(Brushes.White, _bodyRect)
@@ -1958,21 +1983,24 @@ Partial Friend Class DateEntryControl : Inherits UserControl
             Case 12 : monthText = GetProfileString("CalendarCtrl", "Dec", monthText, _languageFilePath)
         End Select
 
-        _buffer.Graphics.DrawString(monthText, New Font("Arial", 10, FontStyle.Bold), Brushes.Black, New RectangleF(55, 11, 95, 20), New StringFormat(StringFormatFlags.NoWrap))
-        _buffer.Graphics.DrawString(CStr(_calendarYear), New Font("Arial", 10, FontStyle.Bold), Brushes.Black, New RectangleF(165, 11, 35, 20), New StringFormat(StringFormatFlags.NoWrap))
+        _buffer.Graphics.DrawString(monthText, titleFont, Brushes.Black, New RectangleF(55, 11, 95, 20), titleFormat)
+        _buffer.Graphics.DrawString(CStr(_calendarYear), titleFont, Brushes.Black, New RectangleF(165, 11, 35, 20), titleFormat)
 
         ' Seven 36 px columns from x 0, Sunday first to match the grid in DrawDays. 7 × 36 = 252
         ' of the 256 px width.
         headerFormat.FormatFlags = StringFormatFlags.NoWrap
         headerFormat.Alignment = StringAlignment.Center
-        _buffer.Graphics.DrawString(GetProfileString("CalendarCtrl", "Sun", "Sun", _languageFilePath), New Font("Tahoma", 9), Brushes.Blue, New RectangleF(0, 39, 36, 16), headerFormat)
-        _buffer.Graphics.DrawString(GetProfileString("CalendarCtrl", "Mon", "Mon", _languageFilePath), New Font("Tahoma", 9), Brushes.Blue, New RectangleF(36, 39, 36, 16), headerFormat)
-        _buffer.Graphics.DrawString(GetProfileString("CalendarCtrl", "Tue", "Tue", _languageFilePath), New Font("Tahoma", 9), Brushes.Blue, New RectangleF(72, 39, 36, 16), headerFormat)
-        _buffer.Graphics.DrawString(GetProfileString("CalendarCtrl", "Wed", "Wed", _languageFilePath), New Font("Tahoma", 9), Brushes.Blue, New RectangleF(108, 39, 36, 16), headerFormat)
-        _buffer.Graphics.DrawString(GetProfileString("CalendarCtrl", "Thu", "Thu", _languageFilePath), New Font("Tahoma", 9), Brushes.Blue, New RectangleF(144, 39, 36, 16), headerFormat)
-        _buffer.Graphics.DrawString(GetProfileString("CalendarCtrl", "Fri", "Fri", _languageFilePath), New Font("Tahoma", 9), Brushes.Blue, New RectangleF(180, 39, 36, 16), headerFormat)
-        _buffer.Graphics.DrawString(GetProfileString("CalendarCtrl", "Sat", "Sat", _languageFilePath), New Font("Tahoma", 9), Brushes.Blue, New RectangleF(216, 39, 36, 16), headerFormat)
+        _buffer.Graphics.DrawString(GetProfileString("CalendarCtrl", "Sun", "Sun", _languageFilePath), dayNameFont, Brushes.Blue, New RectangleF(0, 39, 36, 16), headerFormat)
+        _buffer.Graphics.DrawString(GetProfileString("CalendarCtrl", "Mon", "Mon", _languageFilePath), dayNameFont, Brushes.Blue, New RectangleF(36, 39, 36, 16), headerFormat)
+        _buffer.Graphics.DrawString(GetProfileString("CalendarCtrl", "Tue", "Tue", _languageFilePath), dayNameFont, Brushes.Blue, New RectangleF(72, 39, 36, 16), headerFormat)
+        _buffer.Graphics.DrawString(GetProfileString("CalendarCtrl", "Wed", "Wed", _languageFilePath), dayNameFont, Brushes.Blue, New RectangleF(108, 39, 36, 16), headerFormat)
+        _buffer.Graphics.DrawString(GetProfileString("CalendarCtrl", "Thu", "Thu", _languageFilePath), dayNameFont, Brushes.Blue, New RectangleF(144, 39, 36, 16), headerFormat)
+        _buffer.Graphics.DrawString(GetProfileString("CalendarCtrl", "Fri", "Fri", _languageFilePath), dayNameFont, Brushes.Blue, New RectangleF(180, 39, 36, 16), headerFormat)
+        _buffer.Graphics.DrawString(GetProfileString("CalendarCtrl", "Sat", "Sat", _languageFilePath), dayNameFont, Brushes.Blue, New RectangleF(216, 39, 36, 16), headerFormat)
         headerFormat.Dispose()
+        dayNameFont.Dispose()
+        titleFont.Dispose()
+        titleFormat.Dispose()
 
         ' Divider between the weekday row and the day grid.
         _buffer.Graphics.DrawLine(Pens.LightBlue, 0, 57, 256, 57)
@@ -1994,10 +2022,13 @@ Partial Friend Class DateEntryControl : Inherits UserControl
         ' today's cell.
         _buffer.Graphics.DrawImage(HighlightBox.Image, _todayRect.X, _todayRect.Y)
 
-        _buffer.Graphics.DrawString(todayText, New Font("Arial", 9, FontStyle.Bold), Brushes.Black, _todayRect.X + 23, _todayRect.Y)
+        _buffer.Graphics.DrawString(todayText, todayFont, Brushes.Black, _todayRect.X + 23, _todayRect.Y)
+        todayFont.Dispose()
 
         ' Copied to the screen right away, because Paint runs only when Windows asks for it.
-        _buffer.Render(CalendarPopup.CreateGraphics)
+        popupGraphics = CalendarPopup.CreateGraphics
+        _buffer.Render(popupGraphics)
+        popupGraphics.Dispose()
 
     End Sub
 
@@ -2062,6 +2093,8 @@ Partial Friend Class DateEntryControl : Inherits UserControl
         Dim isToday As Boolean
         Dim isSelected As Boolean
         Dim textColor As Color
+        Dim dayFont As New Font("Arial", 9)
+        Dim boldDayFont As New Font("Arial", 9, FontStyle.Bold)
 
         firstDay = CDate(_calendarYear & "/" & Format$(Me._calendarMonth, "00") & "/01")
         weekdayNumber = Weekday(firstDay, FirstDayOfWeek.Sunday)
@@ -2099,7 +2132,7 @@ Partial Friend Class DateEntryControl : Inherits UserControl
             ElseIf _days(index).Date = Today Then
                 isToday = True
             ElseIf IsDate(_value) Then
-                If _days(index).Date = CDate(_value) Then
+                If _days(index).Date = CDate(_value).Date Then
                     textColor = Color.White
                     isBold = True
                     isSelected = True
@@ -2114,10 +2147,10 @@ Partial Friend Class DateEntryControl : Inherits UserControl
             End If
 
             If isBold Then
-                TextRenderer.DrawText(g, Format$(_days(index).Date, "dd"), New Font("Arial", 9, FontStyle.Bold), _days(index).Bounds, textColor, _
+                TextRenderer.DrawText(g, Format$(_days(index).Date, "dd"), boldDayFont, _days(index).Bounds, textColor, _
                 TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter)
             Else
-                TextRenderer.DrawText(g, Format$(_days(index).Date, "dd"), New Font("Arial", 9), _days(index).Bounds, textColor, _
+                TextRenderer.DrawText(g, Format$(_days(index).Date, "dd"), dayFont, _days(index).Bounds, textColor, _
                 TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter)
             End If
 
@@ -2128,6 +2161,9 @@ Partial Friend Class DateEntryControl : Inherits UserControl
             End If
 
         Next index
+
+        dayFont.Dispose()
+        boldDayFont.Dispose()
 
     End Sub
 
@@ -2428,13 +2464,13 @@ Partial Friend Class DateEntryControl : Inherits UserControl
         End Get
         Set(ByVal value As String)
 
-            ' A trimmed length of 8 is taken as a bare time such as hh:mm:ss. The date style
+            ' A trimmed length of 8 with a ":" is taken as a bare time such as hh:mm:ss. The date style
             ' replaces it with today's date and drops the time. The date-and-time style puts
             ' today's date in front of it. The date is written with "-", and SetValue reformats it
             ' with _dateSeparator.
-            If Len(Trim(value)) = 8 And _style = DateStyle.flexDate Then
+            If Len(Trim(value)) = 8 And InStr(value, ":") > 0 And _style = DateStyle.flexDate Then
                 value = Format$(Today, "yyyy\-MM\-dd")
-            ElseIf Len(Trim(value)) = 8 And _style = DateStyle.flexDateTime Then
+            ElseIf Len(Trim(value)) = 8 And InStr(value, ":") > 0 And _style = DateStyle.flexDateTime Then
                 value = Format$(Today, "yyyy\-MM\-dd") & " " & value
             End If
 
