@@ -374,7 +374,7 @@ Friend Class DropDownComboBox
         End If
         '//fill the background of the item
         If (e.State And System.Windows.Forms.DrawItemState.Selected) = System.Windows.Forms.DrawItemState.Selected Then
-            e.Graphics.FillRectangle(New System.Drawing.SolidBrush(System.Drawing.Color.FromKnownColor(System.Drawing.KnownColor.Highlight)), e.Bounds)
+            e.Graphics.FillRectangle(System.Drawing.SystemBrushes.Highlight, e.Bounds)
         Else
             e.Graphics.FillRectangle(System.Drawing.Brushes.White, e.Bounds)
         End If
@@ -401,11 +401,12 @@ Friend Class DropDownComboBox
         End If
 
         If (e.State And System.Windows.Forms.DrawItemState.Selected) = System.Windows.Forms.DrawItemState.Selected Then
-            e.Graphics.DrawString(s, e.Font, New System.Drawing.SolidBrush(System.Drawing.Color.FromKnownColor(System.Drawing.KnownColor.HighlightText)), r, sf)
+            e.Graphics.DrawString(s, e.Font, System.Drawing.SystemBrushes.HighlightText, r, sf)
             System.Windows.Forms.ControlPaint.DrawFocusRectangle(e.Graphics, e.Bounds, System.Drawing.Color.Black, System.Drawing.Color.FromKnownColor(System.Drawing.KnownColor.Highlight))
         Else
             e.Graphics.DrawString(s, e.Font, System.Drawing.Brushes.Black, r, sf)
         End If
+        sf.Dispose()
     End Sub
 
     Private Overloads Sub DrawScrollButton( _
@@ -439,7 +440,7 @@ Friend Class DropDownComboBox
         If state = System.Windows.Forms.ButtonState.Checked Or state = System.Windows.Forms.ButtonState.Pushed Then
             ' //Button is Currently clicked
             ' //Fill in the background
-            g.FillRectangle(New SolidBrush(System.Drawing.Color.FromKnownColor(System.Drawing.KnownColor.ButtonShadow)), buttonRect)
+            g.FillRectangle(System.Drawing.SystemBrushes.ButtonShadow, buttonRect)
             ' //Draw the arrow
             If arrowSize <> 0 Then
                 If direction = System.Windows.Forms.ScrollButton.Down Then
@@ -477,9 +478,9 @@ Friend Class DropDownComboBox
         Else
             ' //draw button normally
             ' //Fill in the background
-            g.FillRectangle(New SolidBrush(System.Drawing.Color.FromKnownColor(System.Drawing.KnownColor.ButtonFace)), buttonRect)
+            g.FillRectangle(System.Drawing.SystemBrushes.ButtonFace, buttonRect)
             ' //Draw a border around the button
-            g.DrawRectangle(New Pen(System.Drawing.Color.FromKnownColor(System.Drawing.KnownColor.ButtonShadow)), New Rectangle(buttonRect.Left, buttonRect.Top, buttonRect.Width - 1, buttonRect.Height - 1))
+            g.DrawRectangle(System.Drawing.SystemPens.ButtonShadow, New Rectangle(buttonRect.Left, buttonRect.Top, buttonRect.Width - 1, buttonRect.Height - 1))
 
             If arrowSize <> 0 Then
                 If direction = System.Windows.Forms.ScrollButton.Down Then
@@ -638,6 +639,7 @@ Friend Class DropDownComboBox
                 ' An ItemHeight of 0 means the height is measured from "A1" in the list font with
                 ' no padding.
                 d = System.Windows.Forms.TextRenderer.MeasureText(g, s, f, z, System.Windows.Forms.TextFormatFlags.NoPadding)
+                g.Dispose()
                 DropList.ItemHeight = d.Height
             Else
                 DropList.ItemHeight = listItemHeight
@@ -1157,7 +1159,7 @@ Friend Class DropDownComboBox
 
             ' //sort the contents of the combobox only if the content is added manually
             ' //if a datasource is assigned to the combobox then it will not sort
-            If DropList.DataSource Is Nothing Then Call SortItems()
+            If value AndAlso DropList.DataSource Is Nothing Then Call SortItems()
         End Set
     End Property
 
@@ -1282,7 +1284,7 @@ Friend Class DropDownComboBox
 
     ' //
     Protected Overrides Sub OnEnter(ByVal e As System.EventArgs)
-        MyBase.OnGotFocus(e)
+        MyBase.OnEnter(e)
         If EditBox.Visible Then EditBox.Focus()
     End Sub
 
