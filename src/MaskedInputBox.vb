@@ -117,7 +117,7 @@ Friend Class MaskedInputBox
 
     Protected Overrides Sub OnEnter(ByVal e As System.EventArgs)
         'giro il focus direttamente alla textbox:
-        MyBase.OnGotFocus(e)
+        MyBase.OnEnter(e)
         Me.EditBox.Focus()
     End Sub
 
