@@ -146,6 +146,7 @@ Friend Class MaskedTextInput
             e.Handled = True
             If Me.ReadOnly = True Then Exit Sub
             s = My.Computer.Clipboard.GetText
+            If s.Length = 0 Then Exit Sub
             For i = 1 To s.Length
                 c = Mid(s, i, 1)
                 If (_emsk = EditMask.Integers Or _emsk = EditMask.Numeric Or _emsk = EditMask.PositiveIntegers Or _emsk = EditMask.PositiveNumeric) Then
@@ -172,6 +173,10 @@ Friend Class MaskedTextInput
 
             If (_emsk = EditMask.Numeric) Or (_emsk = EditMask.PositiveNumeric) Then
                 If _dlen >= 0 Then
+                    p = InStr(s, _decsep)
+                    If p > 0 Then
+                        If _dlen = 0 Or (Len(s) - p + Len(Me.Text) - Me.SelectionStart - Me.SelectionLength) > _dlen Then Exit Sub
+                    End If
                     p = InStr(Me.Text, _decsep)
                     If p > 0 Then
                         l = Me.SelectionStart
@@ -244,6 +249,9 @@ Friend Class MaskedTextInput
                         ElseIf _dlen = 0 Then
                             e.Handled = True
                             Exit Sub
+                        ElseIf _dlen > 0 And Len(Me.Text) - Me.SelectionStart - Me.SelectionLength > _dlen Then
+                            e.Handled = True
+                            Exit Sub
                         End If
                     End If
                     If _dlen >= 0 Then
@@ -298,6 +306,9 @@ Friend Class MaskedTextInput
                             e.Handled = True
                             Exit Sub
                         ElseIf _dlen = 0 Then
+                            e.Handled = True
+                            Exit Sub
+                        ElseIf _dlen > 0 And Len(Me.Text) - Me.SelectionStart - Me.SelectionLength > _dlen Then
                             e.Handled = True
                             Exit Sub
                         End If
