@@ -116,40 +116,14 @@ Partial Friend Class PageSetupDialog
   PaperSizeCombo.Items.Add("Custom Size")
   If currentKind = PaperKind.Custom Then
    PaperSizeCombo.SelectedIndex = PaperSizeCombo.Items.Count - 1
-   If PortraitRadio.Checked = False Then
-    ' PaperSize units are hundredths of an inch; * 25.4 / 1000 gives centimetres, e.g. 850 ->
-    ' 21.59.
-    WidthBox.Text = _grid.PaperSize.Width * 25.4 / 1000
-    HeightBox.Text = _grid.PaperSize.Height * 25.4 / 1000
-   Else
-    WidthBox.Text = _grid.PaperSize.Height * 25.4 / 1000
-    HeightBox.Text = _grid.PaperSize.Width * 25.4 / 1000
-   End If
+   ' PaperSize units are hundredths of an inch; * 25.4 / 1000 gives centimetres, e.g. 850 ->
+   ' 21.59.
+   WidthBox.Text = _grid.PaperSize.Width * 25.4 / 1000
+   HeightBox.Text = _grid.PaperSize.Height * 25.4 / 1000
   Else
    ' Assigning the index raises SelectedIndexChanged, which fills and locks the width and height
    ' boxes.
    PaperSizeCombo.SelectedIndex = j
-  End If
-
-  ' The zeroed values below are copied into the boxes further down, so the disabled boxes show 0.
-  If _grid.FixedRows = _grid.RowCount Then
-   _grid.FixedColumns = 0
-   _grid.FixedRows = 0
-   _grid.FrozenColumns = 0
-
-   FirstRowBox.Enabled = False
-   LastRowBox.Enabled = False
-   TitleRowsBox.Enabled = False
-  End If
-
-  If _grid.FixedCols = _grid.ColCount Then
-   _grid.RowRangeStart = 0
-   _grid.RowRangeEnd = 0
-   _grid.FrozenRows = 0
-
-   FirstColumnBox.Enabled = False
-   LastColumnBox.Enabled = False
-   TitleColumnsBox.Enabled = False
   End If
 
   ' Throws if the grid value is outside 10 to 400.
@@ -162,6 +136,27 @@ Partial Friend Class PageSetupDialog
   LastRowBox.Text = _grid.FixedRows
   FirstColumnBox.Text = _grid.RowRangeStart
   LastColumnBox.Text = _grid.RowRangeEnd
+
+  ' The disabled boxes below show 0; the grid keeps its own values until OkButton_Click.
+  If _grid.FixedRows = _grid.RowCount Then
+   FirstRowBox.Text = "0"
+   LastRowBox.Text = "0"
+   TitleRowsBox.Value = 0
+
+   FirstRowBox.Enabled = False
+   LastRowBox.Enabled = False
+   TitleRowsBox.Enabled = False
+  End If
+
+  If _grid.FixedCols = _grid.ColCount Then
+   FirstColumnBox.Text = "0"
+   LastColumnBox.Text = "0"
+   TitleColumnsBox.Value = 0
+
+   FirstColumnBox.Enabled = False
+   LastColumnBox.Enabled = False
+   TitleColumnsBox.Enabled = False
+  End If
 
   ' Each control here is written back to the same grid property in OkButton_Click; keep both lists
   ' in step when adding or moving one.
@@ -434,12 +429,12 @@ Partial Friend Class PageSetupDialog
 
   ' At least 2 cm must remain between the two margins, e.g. width 21.59 with margins 10 and 10
   ' leaves 1.59 and is refused.
-  If Val(WidthBox.Text) - FooterMarginBox.Value - BottomMarginBox.Value < 2 Then
+  If Val(Replace(WidthBox.Text, ",", ".")) - FooterMarginBox.Value - BottomMarginBox.Value < 2 Then
    MsgBox("Settings you chose for the left and right margins are too large for the page width.", MsgBoxStyle.Critical, "RenteTia")
    Exit Sub
   End If
 
-  If Val(HeightBox.Text) - HeaderMarginBox.Value - LeftMarginBox.Value < 2 Then
+  If Val(Replace(HeightBox.Text, ",", ".")) - HeaderMarginBox.Value - LeftMarginBox.Value < 2 Then
    MsgBox("Settings you chose for the top and bottom margins are too large for the page height.", MsgBoxStyle.Critical, "RenteTia")
    Exit Sub
   End If
@@ -449,7 +444,7 @@ Partial Friend Class PageSetupDialog
    _grid.PaperSize.RawKind = PaperKind.Custom
    ' Centimetres back to hundredths of an inch, e.g. 21 -> 826.77, rounded to 827 by the Integer
    ' parameters.
-   _grid.PaperSize = New PaperSize("Custom Size", Val(WidthBox.Text) * 1000 / 25.4, Val(HeightBox.Text) * 1000 / 25.4)
+   _grid.PaperSize = New PaperSize("Custom Size", Val(Replace(WidthBox.Text, ",", ".")) * 1000 / 25.4, Val(Replace(HeightBox.Text, ",", ".")) * 1000 / 25.4)
   Else
    _grid.PaperSize = _printerSettings.PaperSizes.Item(PaperSizeCombo.SelectedIndex)
   End If
