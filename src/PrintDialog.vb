@@ -46,7 +46,7 @@ Friend Class PrintDialog
         Next i
         ' Setting the index raises SelectedIndexChanged, which writes the name back to
         ' m_Grid.PrinterName and fills the info labels.
-        PrinterComboBox.SelectedIndex = m_IndxSelectPrinter
+        If PrinterComboBox.Items.Count > 0 Then PrinterComboBox.SelectedIndex = m_IndxSelectPrinter
 
         ' The From box keeps its designer default of 1.
         ToPageTextBox.Text = m_Grid.PageCount
@@ -194,8 +194,8 @@ Friend Class PrintDialog
         Dim found As Boolean
         Dim objTemp As New Management.ManagementObject
         Dim oPlatform As Management.ManagementObjectSearcher
-        Dim oCol As Management.ManagementObjectCollection
-        Dim oObj As Management.ManagementObject
+        Dim oCol As Management.ManagementObjectCollection = Nothing
+        Dim oObj As Management.ManagementObject = Nothing
         Dim oProp As Management.PropertyDataCollection.PropertyDataEnumerator
         Dim objPrintCap As Object = ""
 
@@ -273,11 +273,14 @@ Friend Class PrintDialog
                     Exit For 'exit the for loop
                 End If
 
+                oObj.Dispose()
             Next oObj
         Catch ex As Exception
         Finally
             ' This runs even when the query or enumeration throws. The exception itself is
             ' dropped.
+            If oObj IsNot Nothing Then oObj.Dispose()
+            If oCol IsNot Nothing Then oCol.Dispose()
             oPlatform.Dispose()
             objTemp.Dispose()
         End Try
