@@ -139,8 +139,10 @@ Partial Public Class grdView
                 End If
             End If
         End If
-        _screenDpiX = CreateGraphics.DpiX
-        _screenDpiY = CreateGraphics.DpiY
+        Using screenGraphics As System.Drawing.Graphics = CreateGraphics()
+            _screenDpiX = screenGraphics.DpiX
+            _screenDpiY = screenGraphics.DpiY
+        End Using
         printerGraphics = printDoc.PrinterSettings.CreateMeasurementGraphics()
         _printerDpiX = printerGraphics.DpiX
         _printerDpiY = printerGraphics.DpiY
