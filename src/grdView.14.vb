@@ -754,19 +754,19 @@ Partial Public Class grdView
             Return
         End If
 
-        ResetEditState()
-
         If member Is Nothing Then
             member = String.Empty
         End If
 
         ' IsMerged records that an Initialized handler is attached, so that at most one is ever
         ' added.
-        Dim stubInit As ISupportInitializeNotification = TryCast(source, ISupportInitializeNotification)
+        Dim stubInit As ISupportInitializeNotification = TryCast(_dataSource, ISupportInitializeNotification)
         If stubInit IsNot Nothing AndAlso _editState.IsMerged = True Then
             RemoveHandler stubInit.Initialized, AddressOf Me.OnSourceInitialized
             _editState.IsMerged = False
         End If
+
+        ResetEditState()
 
         _dataSource = source
         _dataMember = member
