@@ -342,9 +342,9 @@ Partial Public Class grdView
             Case "ResizeColumn"
                 ' Pixels become centimetres as pixels / dpi * 2.54. For example, 96 at 96 dpi
                 ' gives "Width: 96Pixel (2.54cm)". Format "0.00" keeps two decimals.
-                HoverText = "Width: " & tipValue.ToString & "Pixel (" & Format(CType(tipValue, Single) / screenGraphics.DpiY * 2.54, "0.00") & "cm)"
+                HoverText = "Width: " & tipValue.ToString & "Pixel (" & Format(CType(tipValue, Single) / screenGraphics.DpiX * 2.54, "0.00") & "cm)"
             Case "ResizeRow"
-                HoverText = "Height: " & tipValue.ToString & "Pixel (" & Format(CType(tipValue, Single) / screenGraphics.DpiX * 2.54, "0.00") & "cm)"
+                HoverText = "Height: " & tipValue.ToString & "Pixel (" & Format(CType(tipValue, Single) / screenGraphics.DpiY * 2.54, "0.00") & "cm)"
         End Select
 
         ' The window class and style changes and the detach from the grid run only while the tip
@@ -359,7 +359,9 @@ Partial Public Class grdView
 
         ' Measured on one line with trailing spaces counted, matching the NoWrap draw below.
         ' Otherwise the tip could be too narrow for its text.
-        textSize = screenGraphics.MeasureString(HoverText, New Font("Tahoma", 8, FontStyle.Regular), New SizeF(Single.MaxValue, Single.MaxValue), New StringFormat(StringFormatFlags.MeasureTrailingSpaces Or StringFormatFlags.NoWrap))
+        Using measureFont As New Font("Tahoma", 8, FontStyle.Regular), measureFormat As New StringFormat(StringFormatFlags.MeasureTrailingSpaces Or StringFormatFlags.NoWrap)
+            textSize = screenGraphics.MeasureString(HoverText, measureFont, New SizeF(Single.MaxValue, Single.MaxValue), measureFormat)
+        End Using
 
         SuspendLayout()
 
@@ -392,7 +394,9 @@ Partial Public Class grdView
         ' image always matches the measured text.
         Dim ii_2 As New Bitmap(CommentIcon.Width, CommentIcon.Height)
         Dim dc_2 As Graphics = Graphics.FromImage(ii_2)
-        dc_2.FillRectangle(New SolidBrush(ColorTranslator.FromOle(14811135)), CommentIcon.ClientRectangle)
+        Using fillBrush As New SolidBrush(ColorTranslator.FromOle(14811135))
+            dc_2.FillRectangle(fillBrush, CommentIcon.ClientRectangle)
+        End Using
         Dim ll_4 As Rectangle
 
         If tipKind <> "Helper" Then  'ResizeColumn / ResizeRow
@@ -403,8 +407,12 @@ Partial Public Class grdView
 
         ll_4 = Rectangle.FromLTRB(2, 2, CommentIcon.Width - 2, CommentIcon.Height - 2)
 
-        dc_2.DrawString(HoverText, New Font("Tahoma", 8, FontStyle.Regular), Brushes.Black, ll_4, New StringFormat(StringFormatFlags.NoWrap))
+        Using drawFont As New Font("Tahoma", 8, FontStyle.Regular), drawFormat As New StringFormat(StringFormatFlags.NoWrap)
+            dc_2.DrawString(HoverText, drawFont, Brushes.Black, ll_4, drawFormat)
+        End Using
+        Dim oldImage As Image = CommentIcon.Image
         CommentIcon.Image = ii_2
+        If oldImage IsNot Nothing Then oldImage.Dispose()
         dc_2.Dispose()
     End Sub
 #End Region
