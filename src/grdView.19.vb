@@ -605,7 +605,9 @@ Partial Public Class grdView
                                 DrawHorizontalDashes(DragBuffer.Graphics, ClientBounds.Right - 1, 0, ResizeLimit.Y, True, False, False)
                                 ColumnResizeDelta = ClientBounds.Right - ColumnResizeEdge
                             End If
-                            DragBuffer.Render(CreateGraphics)
+                            Using gfx As Graphics = CreateGraphics()
+                                DragBuffer.Render(gfx)
+                            End Using
                             If IsNotifyingResize Then
                                 ResizeMousePosition.X = -1
                                 ' Shows the current delta while resizing, if resize
@@ -629,7 +631,9 @@ Partial Public Class grdView
                                 DrawHorizontalDashes(DragBuffer.Graphics, 0, ClientBounds.Bottom - 1, ResizeLimit.X, False, False, False)
                                 RowResizeDelta = ClientBounds.Bottom - RowResizeEdge
                             End If
-                            DragBuffer.Render(CreateGraphics)
+                            Using gfx As Graphics = CreateGraphics()
+                                DragBuffer.Render(gfx)
+                            End Using
                             If IsNotifyingResize Then
                                 ResizeMousePosition.Y = -1
                                 ShowHelperTooltip("ResizeRow", RowResizeDelta)
@@ -729,7 +733,9 @@ Partial Public Class grdView
                                         SplitTargetCell.Height = intColumn
                                     End If
                                 End If
-                                DragBuffer.Render(CreateGraphics)
+                                Using gfx As Graphics = CreateGraphics()
+                                    DragBuffer.Render(gfx)
+                                End Using
                             End If
                         ElseIf DragMode = DragKind.[Date] AndAlso blnThrottled = False Then
                             ' Row reorder mirrors the column reorder above, using Y, the
@@ -796,7 +802,9 @@ Partial Public Class grdView
                                         SplitTargetCell.Width = intRow
                                     End If
                                 End If
-                                DragBuffer.Render(CreateGraphics)
+                                Using gfx As Graphics = CreateGraphics()
+                                    DragBuffer.Render(gfx)
+                                End Using
                             End If
                         End If
                     Else
