@@ -308,7 +308,7 @@ Partial Public Class grdView
         If _isEditing AndAlso Not CommitEdit(_currentCell.Width, _currentCell.Height, True) Then
             Return
         End If
-        If _enterKeyBehavior = EnterKeyBehavior.EnterKeyDefault Then
+        If (keyData And Keys.KeyCode) <> Keys.Tab AndAlso _enterKeyBehavior = EnterKeyBehavior.EnterKeyDefault Then
             Return
         End If
         Dim index, target As Integer
