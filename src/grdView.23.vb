@@ -17,6 +17,7 @@ Partial Public Class grdView
     Private _hoverDelayCode As Integer
     Private _appliedScrollColumn As Integer
     Private _appliedScrollRow As Integer
+    Private _bufferTarget As Graphics
 
 #End Region
 
@@ -124,9 +125,15 @@ Partial Public Class grdView
                 DragBuffer = Nothing
             End If
 
+            If _bufferTarget IsNot Nothing Then
+                _bufferTarget.Dispose()
+                _bufferTarget = Nothing
+            End If
+
             ' A zero width or height skips this, so the previous buffer stays in use until a real
             ' size arrives.
-            DragBuffer = _bufferContext.Allocate(CreateGraphics(), New Rectangle(0, 0, Width, Height))
+            _bufferTarget = CreateGraphics()
+            DragBuffer = _bufferContext.Allocate(_bufferTarget, New Rectangle(0, 0, Width, Height))
 
             UpdateLayout()
 
@@ -247,7 +254,9 @@ Partial Public Class grdView
 
                     End If
 
-                    DragBuffer.Render(CreateGraphics())
+                    Using target As Graphics = CreateGraphics()
+                        DragBuffer.Render(target)
+                    End Using
 
                     ' The drag cursor is loaded from an embedded resource next to this type. It is
                     ' skipped while the wait cursor is shown so that one stays visible.
