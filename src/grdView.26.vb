@@ -58,6 +58,8 @@ Partial Public Class grdView
     If Order = SortOrder.None Then
       If _autoRedraw Then RedrawGrid(False)
     Else
+      Dim savedOrder As SortOrder = _columns(_columnOrder(Column)).SortOrder
+      Dim savedSubOrder As SortOrder = If(SubColumn <> _emptyIndex, _columns(_columnOrder(SubColumn)).SortOrder, SortOrder.None)
       If Order = SortOrder.Auto Then
         ' Auto toggles the order: Ascending becomes Descending, and anything else becomes
         ' Ascending.
@@ -84,10 +86,11 @@ Partial Public Class grdView
         Dim previousOrder As SortOrder = _columns(_columnOrder(Column)).SortOrder
         Dim beforeArgs As New BeforeSortEventArgs(Column, previousOrder)
         RaiseEvent BeforeSort(Me, beforeArgs)
-        ' A handler that leaves None or Auto cancels the sort. The column goes back to the order
-        ' read before the event.
+        ' A handler that leaves None or Auto cancels the sort. The columns go back to the orders
+        ' they had before this call.
         If beforeArgs.Order = SortOrder.None OrElse beforeArgs.Order = SortOrder.Auto Then
-          _columns(_columnOrder(Column)).SortOrder = previousOrder
+          _columns(_columnOrder(Column)).SortOrder = savedOrder
+          If SubColumn <> _emptyIndex Then _columns(_columnOrder(SubColumn)).SortOrder = savedSubOrder
           If _autoRedraw Then RedrawGrid(False)
           Exit Sub
         Else
