@@ -1,4 +1,5 @@
 Imports System.Drawing.Drawing2D
+Imports System.Globalization
 Imports System.Windows.Forms.VisualStyles
 Partial Public Class grdView
     Inherits Control
@@ -325,7 +326,9 @@ la4:
         ' and the cell clip is set back before the markers.
         g.SetClip(_cellClip)
 
-        g.FillRectangle(New SolidBrush(BackColor), _headerBounds)
+        Using backBrush As New SolidBrush(BackColor)
+            g.FillRectangle(backBrush, _headerBounds)
+        End Using
 
 
         If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
@@ -538,8 +541,8 @@ jump:
             ' With a format string, numbers are parsed and formatted through _formatProvider as
             ' Double, so only Double precision is kept. Dates go through Date the same way.
             ' Numbers are tested first, and any other value is shown unformatted.
-            If IsNumeric(cellcotent) Then
-                Dim dbl As Double = Double.Parse(CStr(cellcotent), _formatProvider)
+            Dim dbl As Double
+            If Double.TryParse(Convert.ToString(cellcotent, _formatProvider), NumberStyles.Float Or NumberStyles.AllowThousands, _formatProvider, dbl) Then
                 cellcotent = dbl.ToString(fmt, _formatProvider)
             ElseIf IsDate(cellcotent) Then
                 Dim dt As Date = Date.Parse(CStr(cellcotent), _formatProvider)
@@ -578,9 +581,13 @@ jump:
                     vsr.DrawBackground(g, New Rectangle(rc.Left, rc.Top, _checkBoxSize, _checkBoxSize))
                 Else
                     If cellcotent IsNot Nothing AndAlso (String.Equals(cellcotent.ToString, "True", StringComparison.OrdinalIgnoreCase) OrElse cellcotent.ToString = "1") Then
-                        g.DrawIcon(New Icon(Me.GetType, "Check.ico"), rc.Left, rc.Top)
+                        Using ic As New Icon(Me.GetType, "Check.ico")
+                            g.DrawIcon(ic, rc.Left, rc.Top)
+                        End Using
                     Else
-                        g.DrawIcon(New Icon(Me.GetType, "UnCheck.ico"), rc.Left, rc.Top)
+                        Using ic As New Icon(Me.GetType, "UnCheck.ico")
+                            g.DrawIcon(ic, rc.Left, rc.Top)
+                        End Using
                     End If
                 End If
 
@@ -598,7 +605,7 @@ jump:
                 ' Empty text, or a text clip with no area, skips all font and layout work.
                 If cellcotent IsNot Nothing AndAlso cellcotent.ToString.Length > 0 AndAlso
                 (_textClip.Width > 0 AndAlso _textClip.Height > 0) Then
-                    Dim f1 As Font = CType(IIf(_currencyManager Is Nothing, _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Clone, _columns(_columnOrder(col)).CellFont.Clone), Font)
+                    Dim f1 As Font = CType(If(_currencyManager Is Nothing, _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Clone, _columns(_columnOrder(col)).CellFont.Clone), Font)
                     Dim stringformat As New StringFormat
 
                     ' With word wrap, centre and bottom alignments measure the wrapped height at
@@ -651,7 +658,9 @@ jump:
                         ' Text is drawn under _textClip; the cell clip is restored after the text
                         ' block.
                         g.SetClip(_textClip)
-                        g.DrawString(cellcotent.ToString, f1, New SolidBrush(ForeColor), _textBounds, stringformat)
+                        Using textBrush As New SolidBrush(ForeColor)
+                            g.DrawString(cellcotent.ToString, f1, textBrush, _textBounds, stringformat)
+                        End Using
 
                     Else
                         ' With _ellipsis, text stays on one line and is cut with an ellipsis at
@@ -758,7 +767,9 @@ jump:
                         End If
 
                         g.SetClip(_textClip)
-                        g.DrawString(cellcotent.ToString, f1, New SolidBrush(ForeColor), _textBounds, stringformat)
+                        Using textBrush As New SolidBrush(ForeColor)
+                            g.DrawString(cellcotent.ToString, f1, textBrush, _textBounds, stringformat)
+                        End Using
                     End If
                     f1.Dispose()
                     stringformat.Dispose()
@@ -787,7 +798,9 @@ jump:
             End If
             ' Blank or whitespace-only error text draws no icon.
             If Len(Trim(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Prefix)) > 0 Then
-                g.DrawIcon(New Icon(Me.GetType, "Error.ico"), CInt(_headerBounds.Right - 16), CInt(_headerBounds.Top + (_headerBounds.Height - 14) / 2))
+                Using errIcon As New Icon(Me.GetType, "Error.ico")
+                    g.DrawIcon(errIcon, CInt(_headerBounds.Right - 16), CInt(_headerBounds.Top + (_headerBounds.Height - 14) / 2))
+                End Using
 
             End If
         End If
@@ -851,16 +864,22 @@ jump:
                 Case LineStyle.Thin
                     linewidth = 1
 
-                    g.DrawLine(New Pen(linecolor, 2), _headerBounds.Left, _headerBounds.Bottom, _headerBounds.Right, _headerBounds.Bottom)
+                    Using pn As New Pen(linecolor, 2)
+                        g.DrawLine(pn, _headerBounds.Left, _headerBounds.Bottom, _headerBounds.Right, _headerBounds.Bottom)
+                    End Using
                 Case LineStyle.Thick
                     linewidth = 2
-                    g.DrawLine(New Pen(linecolor, 4), _headerBounds.Left, _headerBounds.Bottom, _headerBounds.Right, _headerBounds.Bottom)
+                    Using pn As New Pen(linecolor, 4)
+                        g.DrawLine(pn, _headerBounds.Left, _headerBounds.Bottom, _headerBounds.Right, _headerBounds.Bottom)
+                    End Using
                 Case LineStyle.Dot
                     linewidth = 1
                     DrawDashedLine(g, _headerBounds.Left, _headerBounds.Bottom - 1, _headerBounds.Right, _headerBounds.Bottom - 1, linecolor)
                 Case LineStyle.None
                     If _gridLines = RenteTia.GridLines.Both OrElse _gridLines = RenteTia.GridLines.Horizontal Then
-                        g.DrawLine(New Pen(_gridLineColor, 2), _headerBounds.Left, _headerBounds.Bottom, _headerBounds.Right, _headerBounds.Bottom)
+                        Using pn As New Pen(_gridLineColor, 2)
+                            g.DrawLine(pn, _headerBounds.Left, _headerBounds.Bottom, _headerBounds.Right, _headerBounds.Bottom)
+                        End Using
                     End If
 
             End Select
@@ -1174,7 +1193,7 @@ jump:
         ' The focus rectangle reuses nextRow and nextCol from the border section, so it must stay
         ' after it. Its right and bottom edges are pulled in by _gridLineWidth when a grid line or
         ' border occupies that edge, which keeps the dotted frame inside the lines.
-        If drawfocusrect AndAlso _rows(_rowOrder(row)).Width > 1 AndAlso _rows(_rowOrder(row)).Width > 1 Then
+        If drawfocusrect AndAlso _rows(_rowOrder(row)).Width > 1 AndAlso _columns(_columnOrder(col)).Height > 1 Then
             rc.Right = CInt(_headerBounds.Right)
             If _gridLines = RenteTia.GridLines.Both OrElse _gridLines = RenteTia.GridLines.Vertical OrElse CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).LeftStyle <> LineStyle.None Then
                 rc.Right = CInt(_headerBounds.Right - _gridLineWidth)
