@@ -118,8 +118,12 @@ Partial Public Class grdView
             Dim rowsOnPage As Integer
             ' Page pixels are worked out at this control's screen DPI, not the printer's, and row
             ' heights and column widths are compared against them directly.
-            Dim dpiX As Single = Me.CreateGraphics.DpiX
-            Dim dpiY As Single = Me.CreateGraphics.DpiY
+            Dim dpiX As Single
+            Dim dpiY As Single
+            Using screenGraphics As Graphics = Me.CreateGraphics()
+                dpiX = screenGraphics.DpiX
+                dpiY = screenGraphics.DpiY
+            End Using
             Dim scaleFactor As Single
             Dim pagesDown As Integer
             Dim widthPercent As Integer
