@@ -66,35 +66,43 @@ Partial Public Class grdView
     Private Sub DrawFlatHeader(ByRef g As Graphics, ByRef tTag As HeaderState)
         Select Case tTag
             Case HeaderState.Automatic
-                g.FillRectangle(New SolidBrush(_fillColor), _headerBounds)
-                ' Lines sit at Bottom - 1 and Right - 1 because Bottom and Right lie one past the
-                ' last pixel row and column inside the rectangle.
-                g.DrawLine(New Pen(_borderColor), _headerBounds.Left, _headerBounds.Bottom - 1,
-                           _headerBounds.Right, _headerBounds.Bottom - 1)
-                g.DrawLine(New Pen(_borderColor), _headerBounds.Right - 1, _headerBounds.Top,
-                           _headerBounds.Right - 1, _headerBounds.Bottom)
+                Using br As New SolidBrush(_fillColor), pn As New Pen(_borderColor)
+                    g.FillRectangle(br, _headerBounds)
+                    ' Lines sit at Bottom - 1 and Right - 1 because Bottom and Right lie one past the
+                    ' last pixel row and column inside the rectangle.
+                    g.DrawLine(pn, _headerBounds.Left, _headerBounds.Bottom - 1,
+                               _headerBounds.Right, _headerBounds.Bottom - 1)
+                    g.DrawLine(pn, _headerBounds.Right - 1, _headerBounds.Top,
+                               _headerBounds.Right - 1, _headerBounds.Bottom)
+                End Using
             Case HeaderState.Manual
-                g.FillRectangle(New SolidBrush(Color.FromArgb(187, 196, 209)), _headerBounds)
+                Using br As New SolidBrush(Color.FromArgb(187, 196, 209)), pn As New Pen(_borderColor)
+                    g.FillRectangle(br, _headerBounds)
 
-                g.DrawLine(New Pen(_borderColor), _headerBounds.Right - 1, _headerBounds.Top,
-                           _headerBounds.Right - 1, _headerBounds.Bottom)
-                g.DrawLine(New Pen(_borderColor), _headerBounds.Left, _headerBounds.Bottom - 1,
-                           _headerBounds.Right, _headerBounds.Bottom - 1)
+                    g.DrawLine(pn, _headerBounds.Right - 1, _headerBounds.Top,
+                               _headerBounds.Right - 1, _headerBounds.Bottom)
+                    g.DrawLine(pn, _headerBounds.Left, _headerBounds.Bottom - 1,
+                               _headerBounds.Right, _headerBounds.Bottom - 1)
+                End Using
 
             Case HeaderState.FitHeight
-                g.FillRectangle(New SolidBrush(Color.FromArgb(255, 213, 141)), _headerBounds)
-                g.DrawLine(New Pen(_borderColor), _headerBounds.Left, _headerBounds.Bottom - 1,
-                           _headerBounds.Right, _headerBounds.Bottom - 1)
-                g.DrawLine(New Pen(_borderColor), _headerBounds.Right - 1, _headerBounds.Top,
-                           _headerBounds.Right - 1, _headerBounds.Bottom)
+                Using br As New SolidBrush(Color.FromArgb(255, 213, 141)), pn As New Pen(_borderColor)
+                    g.FillRectangle(br, _headerBounds)
+                    g.DrawLine(pn, _headerBounds.Left, _headerBounds.Bottom - 1,
+                               _headerBounds.Right, _headerBounds.Bottom - 1)
+                    g.DrawLine(pn, _headerBounds.Right - 1, _headerBounds.Top,
+                               _headerBounds.Right - 1, _headerBounds.Bottom)
+                End Using
 
             Case HeaderState.FitWidth
-                g.FillRectangle(New SolidBrush(Color.FromArgb(157, 193, 228)), _headerBounds)
-                ' FitWidth uses white edges in place of _borderColor.
-                g.DrawLine(New Pen(Color.White), _headerBounds.Left, _headerBounds.Bottom - 1,
-                           _headerBounds.Right, _headerBounds.Bottom - 1)
-                g.DrawLine(New Pen(Color.White), _headerBounds.Right - 1, _headerBounds.Top,
-                           _headerBounds.Right - 1, _headerBounds.Bottom)
+                Using br As New SolidBrush(Color.FromArgb(157, 193, 228)), pn As New Pen(Color.White)
+                    g.FillRectangle(br, _headerBounds)
+                    ' FitWidth uses white edges in place of _borderColor.
+                    g.DrawLine(pn, _headerBounds.Left, _headerBounds.Bottom - 1,
+                               _headerBounds.Right, _headerBounds.Bottom - 1)
+                    g.DrawLine(pn, _headerBounds.Right - 1, _headerBounds.Top,
+                               _headerBounds.Right - 1, _headerBounds.Bottom)
+                End Using
         End Select
     End Sub
 
