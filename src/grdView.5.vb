@@ -303,8 +303,8 @@ Partial Public Class grdView
         ElseIf redraw Then
 
             ' Update selection for whole-column selections.
-            If _selectionMode = RenteTia.SelectionMode.ByColumn OrElse _
-            (_selectionMode = RenteTia.SelectionMode.Free AndAlso _clickPending AndAlso _extendToLastRow AndAlso _multiSelect AndAlso _highlightMode <> HighLightMode.Never) Then
+            If _selectedRanges.Count > 0 AndAlso (_selectionMode = RenteTia.SelectionMode.ByColumn OrElse _
+            (_selectionMode = RenteTia.SelectionMode.Free AndAlso _clickPending AndAlso _extendToLastRow AndAlso _multiSelect AndAlso _highlightMode <> HighLightMode.Never)) Then
                 ' With selection updates skipped, the new row is still added to a whole-column
                 ' selection. The same applies to a free-mode selection with _clickPending,
                 ' _extendToLastRow and _multiSelect set.
