@@ -772,9 +772,11 @@ Partial Public Class grdView
         If Not beforeArgs.Cancel Then
             clickArgs = New HyperlinkClickEventArgs(row, col, link)
             RaiseEvent HyperlinkClick(Me, clickArgs)
-            ' Any text containing "@" is treated as an e-mail address. It is trimmed, prefixed
-            ' with "Mailto:" and never passed through TryGetWebAddress.
-            If InStr(link, "@") > 0 Then
+            ' Text containing "@" with no "/", ":", "?" or "#" before it is treated as an e-mail
+            ' address. It is trimmed, prefixed with "Mailto:" and never passed through
+            ' TryGetWebAddress.
+            Dim atPos As Integer = InStr(Trim(link), "@")
+            If atPos > 0 AndAlso Trim(link).IndexOfAny(New Char() {"/"c, ":"c, "?"c, "#"c}, 0, atPos - 1) < 0 Then
                 Process.Start("Mailto:" & Trim(link))
             Else
                 Dim address As Uri = Nothing
