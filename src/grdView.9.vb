@@ -325,7 +325,9 @@ Partial Public Class grdView
 
             Dim cellValue As Object
 
-            If _columns(_columnOrder(colIndex)).IsSelected Then
+            If HasNewRow AndAlso rowIndex = _rowCount - 1 Then
+                cellValue = _rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Caption
+            ElseIf _columns(_columnOrder(colIndex)).IsSelected Then
                 cellValue = GetCellValue(rowIndex, colIndex)
             Else
                 If IsVirtualMode = True Then
@@ -353,7 +355,9 @@ Partial Public Class grdView
             End If
 
 ApplyValue:  If valueChanged Then
-                If _columns(_columnOrder(colIndex)).IsSelected Then
+                If HasNewRow AndAlso rowIndex = _rowCount - 1 Then
+                    _rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Caption = _editTextValue
+                ElseIf _columns(_columnOrder(colIndex)).IsSelected Then
                     ' If SetCellValue refuses the value, the method returns False with the editor
                     ' still shown.
                     If Not SetCellValue(rowIndex, colIndex, _editTextValue) Then Return False
