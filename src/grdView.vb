@@ -198,7 +198,8 @@ Partial Public Class grdView
         If h = 0 Then h = 1
         ' CreateGraphics and the Handle reads below force the window handle to be created
         ' inside the constructor. ImmGetContext needs that handle.
-        Me.DragBuffer = _bufferContext.Allocate(Me.CreateGraphics, New Rectangle(0, 0, w, h))
+        _bufferTarget = Me.CreateGraphics
+        Me.DragBuffer = _bufferContext.Allocate(_bufferTarget, New Rectangle(0, 0, w, h))
         InitializeControls()
         ' Each font is a separate clone, not a shared reference to Control.DefaultFont. That
         ' lets Dispose release _cellFont without disposing the font every other control uses.
@@ -605,8 +606,22 @@ Partial Public Class grdView
             _currencyManager = Nothing
             DragBuffer.Dispose()
             DragBuffer = Nothing
+            _bufferTarget.Dispose()
+            _bufferTarget = Nothing
             _cellFont.Dispose()
             _cellFont = Nothing
+            _leftHeaderFont.Dispose()
+            _leftHeaderFont = Nothing
+            _centerHeaderFont.Dispose()
+            _centerHeaderFont = Nothing
+            _rightHeaderFont.Dispose()
+            _rightHeaderFont = Nothing
+            _leftFooterFont.Dispose()
+            _leftFooterFont = Nothing
+            _centerFooterFont.Dispose()
+            _centerFooterFont = Nothing
+            _rightFooterFont.Dispose()
+            _rightFooterFont = Nothing
         End If
         MyBase.Dispose(disposing)
     End Sub
@@ -729,12 +744,14 @@ Partial Public Class grdView
             Dim lineWidth As Integer
             Dim lineY As Integer = y
             lineWidth = arrowWidth
+            Dim arrowPen As New Pen(SystemColors.ControlDark, 1.0F)
             For i = 1 To arrowHeight
-                g.DrawLine(New Pen(SystemColors.ControlDark, 1.0F), lineX, lineY, lineX + lineWidth, lineY)
+                g.DrawLine(arrowPen, lineX, lineY, lineX + lineWidth, lineY)
                 lineX = lineX + 1
                 lineY = lineY + stepY
                 lineWidth = lineWidth - 2
             Next
+            arrowPen.Dispose()
         End If
     End Sub
 
