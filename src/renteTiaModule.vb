@@ -273,7 +273,7 @@ Private Function TryGetValue(ByRef line As String, ByRef key As String, ByRef va
     ' without the quotes, keeping the inner blanks.
     If value.Length > 0 AndAlso value.Substring(0, 1) = """" Then
         Dim trimmed As String = value.Trim()
-        If trimmed.Substring(trimmed.Length - 1) = """" Then
+        If trimmed.Length > 1 AndAlso trimmed.Substring(trimmed.Length - 1) = """" Then
             value = trimmed.Substring(1, trimmed.Length - 2)
         End If
     End If
