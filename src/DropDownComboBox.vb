@@ -17,6 +17,9 @@ Friend Class DropDownComboBox
     Private arrowState As System.Windows.Forms.ButtonState
     Private captureReleased As Boolean
     Private isDroppedDown As Boolean
+    ' True when a press on the arrow or outside the open list has just closed it; the release
+    ' then leaves the list closed.
+    Private closedOnPress As Boolean
 
     Public Event KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
     ' //occurs when A key is pressed while the control has focus
@@ -145,14 +148,15 @@ Friend Class DropDownComboBox
             ArrowButton.Invalidate()
 
             ' //close the dropdown if it is open
+            closedOnPress = isDroppedDown
             CloseDropDown(True)
         End If
 
     End Sub
 
     ''' <summary>
-    ''' The list opens on release. When CloseDropDown gave this button the capture, the release is
-    ''' still delivered here.
+    ''' The list opens on release, unless the press closed it. When CloseDropDown gave this button
+    ''' the capture, the release is still delivered here.
     ''' </summary>
     Private Sub ArrowButton_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles ArrowButton.MouseUp
 
@@ -163,7 +167,12 @@ Friend Class DropDownComboBox
             ArrowButton.Invalidate()
 
             ' //show the dropdown
-            ShowDropDown()
+            If closedOnPress Then
+                closedOnPress = False
+                modWin32API.ReleaseCapture()
+            Else
+                ShowDropDown()
+            End If
 
         End If
 
@@ -227,6 +236,7 @@ Friend Class DropDownComboBox
         ' coordinates outside the list, which is how an outside click closes it.
         If e.X < 0 Or e.X > DropList.Width Or e.Y < 0 Or e.Y > DropList.Height Then
             ' //if the mouse was pressed outside the listbox then close it
+            closedOnPress = True
             CloseDropDown()
         End If
     End Sub

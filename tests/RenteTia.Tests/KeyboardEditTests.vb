@@ -330,10 +330,16 @@ Public Class KeyboardEditTests
             Press(grid, Keys.Tab)
             Assert.Equal(picked, CStr(grid.Cell(2, 4).Value))
 
-            ' Typing drops the list down; Escape closes it with the editor.
+            ' Typing drops the list down; Escape closes it with the editor, on the list's next timer
+            ' tick, which comes long before a user's next click.
             Type(grid, "C")
             Press(grid, Keys.Escape)
             Dim combo As DropDownComboBox = CType(CType(Field(grid, "_editorControls"), Collection)("1"), DropDownComboBox)
+            For i As Integer = 1 To 50
+                If Not combo.DroppedDown Then Exit For
+                Threading.Thread.Sleep(10)
+                Pump()
+            Next
             BeginEditAt(grid)
             Click(combo.ArrowButton, 5, 5)
             Assert.True(combo.DroppedDown)
