@@ -163,8 +163,8 @@ Partial Public Class grdView
                 End Select
             End If
         Else
-            If IsNumeric(cellText) Then
-                Dim dbNum As Double = Double.Parse(CStr(cellText), _formatProvider)
+            Dim dbNum As Double
+            If Double.TryParse(Convert.ToString(cellText, _formatProvider), Globalization.NumberStyles.Float Or Globalization.NumberStyles.AllowThousands, _formatProvider, dbNum) Then
                 cellText = dbNum.ToString(formatString, _formatProvider)
             ElseIf IsDate(cellText) Then
                 Dim daDate As DateTime = DateTime.Parse(CStr(cellText), _formatProvider)
