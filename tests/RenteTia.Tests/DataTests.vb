@@ -516,6 +516,10 @@ Public Class DataTests
             DoubleClick(grid, 0, 1)
             Assert.Equal("c,b,a", ColumnText(grid, 1))
             Assert.Equal({"before 1 Ascending"}, log.ToArray())
+            ' The cancelled sort left the column descending, so the next one is ascending.
+            cancel = False
+            DoubleClick(grid, 0, 1)
+            Assert.Equal("a,b,c", ColumnText(grid, 1))
         End Using
     End Sub
 

@@ -322,6 +322,11 @@ Public Class KeyboardEditTests
             Assert.True(popup.Visible)
             Dim cell As Rectangle = dateBox.RectangleToScreen(dateBox.ClientRectangle)
             Assert.Equal(New Point(cell.Left - 2, cell.Bottom + 1), popup.Location)
+            ' A click on the drop button of the open calendar closes it; the next one opens it.
+            Click(dateBox.DropButton, 5, 5)
+            Assert.False(popup.Visible)
+            Click(dateBox.DropButton, 5, 5)
+            Assert.True(popup.Visible)
             ' Row 3 of the day cells always holds the 15th to the 21st of the month on show.
             Click(popup, 36 * 3 + 18, 60 + 17 * 2 + 8)
             Assert.False(popup.Visible)
@@ -343,6 +348,9 @@ Public Class KeyboardEditTests
             BeginEditAt(grid)
             Click(combo.ArrowButton, 5, 5)
             Assert.True(combo.DroppedDown)
+            Click(combo.ArrowButton, 5, 5)
+            Assert.False(combo.DroppedDown)
+            Click(combo.ArrowButton, 5, 5)
             Dim list As ListBox = combo.DropList
             Assert.True(list.Visible)
             Click(list, 5, list.ItemHeight + 3)
@@ -350,7 +358,7 @@ Public Class KeyboardEditTests
             Assert.Equal("Banana", grid.EditText)
             Press(grid, Keys.Enter)
             Assert.Equal("Banana", CStr(grid.Cell(2, 5).Value))
-            Assert.Equal("open25 closed open25 closed index ", seen.ToString())
+            Assert.Equal("open25 closed open25 closed open25 closed index ", seen.ToString())
         End Using
     End Sub
 
@@ -520,12 +528,14 @@ Public Class KeyboardEditTests
             Assert.Equal("tab", CStr(grid.Cell(2, 1).Value))
         End Using
         Using form As New Form()
-            Dim grid As grdView = ShowGrid(form, "<EnterKeyBehavior>EnterKeyDefault</EnterKeyBehavior>")
-            ' EnterKeyDefault commits and stays.
+            Dim grid As grdView = ShowGrid(form, "<EnterKeyBehavior>EnterKeyDefault</EnterKeyBehavior><TabKeyBehavior>NextCol</TabKeyBehavior>")
+            ' EnterKeyDefault commits and stays; Tab still moves.
             Type(grid, "stay")
             Press(grid, Keys.Enter)
             Assert.Equal("1,1", Current(grid))
             Assert.Equal("stay", CStr(grid.Cell(1, 1).Value))
+            Press(grid, Keys.Tab)
+            Assert.Equal("1,2", Current(grid))
         End Using
     End Sub
 
@@ -578,6 +588,11 @@ Public Class KeyboardEditTests
             CtrlKey(box, Keys.X)
             Assert.Equal("4", My.Computer.Clipboard.GetText())
             Assert.Equal("-.2", box.Text)
+            ' A separator typed with more digits behind it than DecimalLength allows is refused.
+            box.Text = "12345"
+            box.SelectionStart = 1
+            Type(grid, ".")
+            Assert.Equal("12345", box.Text)
         End Using
     End Sub
 
@@ -649,6 +664,14 @@ Public Class KeyboardEditTests
             Type(form, "7-3-2026")
             Assert.Equal("2026-03-07", dt.Value)
             Assert.True(dt.Validate)
+            ' Digits alone move on from the two-digit day; switched to date and time while empty, the
+            ' year takes four digits before the hours, and the value follows the typing.
+            dt.Clear("")
+            dt.Style = DateStyle.flexDateTime
+            FocusOn(dt.FirstSegmentBox)
+            Type(form, "07032026")
+            Assert.True(dt.HourBox.Focused)
+            Assert.StartsWith("2026-03-07", dt.Value)
         End Using
     End Sub
 
