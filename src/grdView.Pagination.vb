@@ -61,7 +61,7 @@ Partial Public Class grdView
     Private Structure CellPosition
         Public Width As Integer
         Public Height As Integer
-        ''' <summary>Width under the name grdView.16.vb reads it: the row index.</summary>
+        ''' <summary>Width under the name grdView.EditorSetup.vb reads it: the row index.</summary>
         Public Property Row() As Integer
             Get
                 Return Width
@@ -70,7 +70,7 @@ Partial Public Class grdView
                 Width = value
             End Set
         End Property
-        ''' <summary>Height under the name grdView.16.vb reads it: the column index.</summary>
+        ''' <summary>Height under the name grdView.EditorSetup.vb reads it: the column index.</summary>
         Public Property Column() As Integer
             Get
                 Return Height

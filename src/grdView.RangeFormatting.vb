@@ -469,9 +469,9 @@ Partial Public Class grdView
 
 #Region " Range Setters "
     ' Each setter applies one cell property to every cell from startRow, startCol to endRow,
-    ' endCol (display positions), through the per-cell accessors of grdView.31.vb or
-    ' SetCellProperty, and repaints the range once. grdView.32.vb calls them for each selected
-    ' range; the names are the ones range.vb calls.
+    ' endCol (display positions), through the per-cell accessors of grdView.CellAccessors.vb or
+    ' SetCellProperty, and repaints the range once. grdView.SelectionAndPageOptions.vb calls them
+    ' for each selected range; the names are the ones range.vb calls.
 
     ''' <summary>
     ''' Checks both corners (error 601 on a bad one) and switches _autoRedraw off while the cells
