@@ -239,7 +239,7 @@ Partial Public Class grdView
         End If
 
         ' 2) Elimina las filas.
-        RemoveColumns(StartRow, Count, False)
+        RemoveRows(StartRow, Count, False)
     End Sub
 
 

@@ -719,7 +719,7 @@ Partial Public Class grdView
             If _columns(_columnOrder(j)).IsSelected Then
                 BindColumn(_columns(_columnOrder(j)))
                 If _autoGenerateColumns AndAlso Not _columns(_columnOrder(j)).IsSelected Then
-                    RemoveRow(j, True, False)
+                    RemoveColumn(j, True, False)
                 End If
             End If
             j += 1

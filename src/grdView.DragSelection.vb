@@ -845,7 +845,7 @@ Partial Public Class grdView
             RaiseEvent ErrorInfo(Me, New ErrorInfoEventArgs(_errorCode, _errorMessage))
         Else
             If Not _currencyManager Is Nothing AndAlso _autoGenerateColumns AndAlso _columns(_columnOrder(Index)).IsSelected Then Exit Sub
-            RemoveRow(Index, False, True)
+            RemoveColumn(Index, False, True)
         End If
     End Sub
 #End Region

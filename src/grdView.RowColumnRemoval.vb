@@ -26,7 +26,7 @@ Partial Public Class grdView
 #End Region
 
 
-    Private Sub RemoveRow(ByVal index As Integer, Optional ByVal suppressSelection As Boolean = False, Optional ByVal redraw As Boolean = True)
+    Private Sub RemoveColumn(ByVal index As Integer, Optional ByVal suppressSelection As Boolean = False, Optional ByVal redraw As Boolean = True)
         Dim row As Integer
         Dim col As Integer
         Dim merge As Integer
@@ -369,7 +369,7 @@ Partial Public Class grdView
 
     End Sub
 
-    Private Sub RemoveColumns(ByVal start As Integer, ByVal count As Integer, ByVal keepSelection As Boolean)
+    Private Sub RemoveRows(ByVal start As Integer, ByVal count As Integer, ByVal keepSelection As Boolean)
         Dim row As Integer
         Dim col As Integer
         Dim idx As Integer
