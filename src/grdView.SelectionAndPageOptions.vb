@@ -28,7 +28,7 @@ Partial Public Class grdView
 
     Private _autoScale As Boolean
 
-    Friend ReadOnly Property LastSelectedRow() As Integer
+    Friend ReadOnly Property SelectionLastCol() As Integer
         Get
             ' _selectedRanges is a VB Collection, whose items are numbered from 1, so item Count
             ' is the last one added. The result is -1 when nothing is selected.

@@ -36,7 +36,7 @@ Public Class Selection
 
     Public ReadOnly Property LastCol() As Integer
         Get
-            Return grd.LastSelectedRow
+            Return grd.SelectionLastCol
         End Get
     End Property
 
