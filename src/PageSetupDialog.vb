@@ -90,7 +90,7 @@ Partial Friend Class PageSetupDialog
 
   ' On a fresh dialog the combo is still empty here, so SelectedIndex and Items.Count - 1 are both
   ' -1 and the radio handlers do not read PaperSizes.
-  If _grid.AllowRowResize = False Then
+  If _grid.Landscape = False Then
    PortraitRadio.Checked = True
   Else
    LandscapeRadio.Checked = True
@@ -128,17 +128,17 @@ Partial Friend Class PageSetupDialog
 
   ' Throws if the grid value is outside 10 to 400.
   ZoomBox.Value = _grid.ZoomPercent
-  FitPaperCheck.Checked = _grid.ShowGridLines
-  TitleRowsBox.Value = _grid.FrozenColumns
-  TitleColumnsBox.Value = _grid.FrozenRows
+  FitPaperCheck.Checked = _grid.FitPaper
+  TitleRowsBox.Value = _grid.PrintTitleRows
+  TitleColumnsBox.Value = _grid.PrintTitleColumns
   ' Integers are shown as plain text; Val reads them back in OkButton_Click.
-  FirstRowBox.Text = _grid.FixedColumns
-  LastRowBox.Text = _grid.FixedRows
-  FirstColumnBox.Text = _grid.RowRangeStart
-  LastColumnBox.Text = _grid.RowRangeEnd
+  FirstRowBox.Text = _grid.PrintRowsFrom
+  LastRowBox.Text = _grid.PrintRowsTo
+  FirstColumnBox.Text = _grid.PrintColumnsFrom
+  LastColumnBox.Text = _grid.PrintColumnsTo
 
   ' The disabled boxes below show 0; the grid keeps its own values until OkButton_Click.
-  If _grid.FixedRows = _grid.RowCount Then
+  If _grid.PrintRowsTo = _grid.RowCount Then
    FirstRowBox.Text = "0"
    LastRowBox.Text = "0"
    TitleRowsBox.Value = 0
@@ -160,10 +160,10 @@ Partial Friend Class PageSetupDialog
 
   ' Each control here is written back to the same grid property in OkButton_Click; keep both lists
   ' in step when adding or moving one.
-  PrintFixedRowCheck.Checked = _grid.PrintCenterHorizontally
-  PrintFixedColumnCheck.Checked = _grid.PrintCenterVertically
-  BlackAndWhiteCheck.Checked = _grid.AllowColumnResize
-  PrintGridlinesCheck.Checked = _grid.PrintCellBorders
+  PrintFixedRowCheck.Checked = _grid.PrintFixedRow
+  PrintFixedColumnCheck.Checked = _grid.PrintFixedColumn
+  BlackAndWhiteCheck.Checked = _grid.BlackAndWhite
+  PrintGridlinesCheck.Checked = _grid.PrintGridlines
 
   FooterMarginBox.Value = _grid.LeftMargin
   HeaderMarginBox.Value = _grid.TopMargin
@@ -172,8 +172,8 @@ Partial Friend Class PageSetupDialog
   RightMarginBox.Value = _grid.HeaderMargin
   TopMarginBox.Value = _grid.FooterMargin
 
-  CenterHorizontallyCheck.Checked = _grid.PrintGridLines
-  CenterVerticallyCheck.Checked = _grid.PrintHeaders
+  CenterHorizontallyCheck.Checked = _grid.CenterHorizontally
+  CenterVerticallyCheck.Checked = _grid.CenterVertically
 
   With LeftHeaderBox
    .Text = _grid.LeftHeaderText
@@ -411,7 +411,7 @@ Partial Friend Class PageSetupDialog
  ''' all checks pass.
  ''' </summary>
  Private Sub OkButton_Click(ByVal Sender As Object, ByVal e As System.EventArgs) Handles OkButton.Click
-  If _grid.FixedRows <> _grid.RowCount Then
+  If _grid.PrintRowsTo <> _grid.RowCount Then
    If Val(FirstRowBox.Text) > Val(LastRowBox.Text) Then
     MsgBox("The 'From' value cannot be greater than the 'To' value.", MsgBoxStyle.Critical, "RenteTia")
     LastRowBox.Focus()
@@ -439,7 +439,7 @@ Partial Friend Class PageSetupDialog
    Exit Sub
   End If
 
-  _grid.AllowRowResize = IIf(PortraitRadio.Checked = True, False, True)
+  _grid.Landscape = IIf(PortraitRadio.Checked = True, False, True)
   If PaperSizeCombo.SelectedIndex = PaperSizeCombo.Items.Count - 1 Then
    _grid.PaperSize.RawKind = PaperKind.Custom
    ' Centimetres back to hundredths of an inch, e.g. 21 -> 826.77, rounded to 827 by the Integer
@@ -450,44 +450,44 @@ Partial Friend Class PageSetupDialog
   End If
 
   _grid.ZoomPercent = ZoomBox.Value
-  _grid.ShowGridLines = FitPaperCheck.Checked
-  _grid.FrozenColumns = TitleRowsBox.Value
-  _grid.FrozenRows = TitleColumnsBox.Value
+  _grid.FitPaper = FitPaperCheck.Checked
+  _grid.PrintTitleRows = TitleRowsBox.Value
+  _grid.PrintTitleColumns = TitleColumnsBox.Value
 
   ' Out-of-range values fall back to 0. The upper bound leaves out the last row when HasNewRow is
   ' True.
   If Val(FirstRowBox.Text) >= 0 And Val(FirstRowBox.Text) < IIf(_grid.HasNewRow = True, _grid.RowCount - 1, _grid.RowCount) Then
-   _grid.FixedColumns = Val(FirstRowBox.Text)
+   _grid.PrintRowsFrom = Val(FirstRowBox.Text)
   Else
-   _grid.FixedColumns = 0
+   _grid.PrintRowsFrom = 0
   End If
 
   If Val(LastRowBox.Text) >= 0 And Val(LastRowBox.Text) < IIf(_grid.HasNewRow = True, _grid.RowCount - 1, _grid.RowCount) Then
-   _grid.FixedRows = Val(LastRowBox.Text)
+   _grid.PrintRowsTo = Val(LastRowBox.Text)
   Else
-   _grid.FixedRows = 0
+   _grid.PrintRowsTo = 0
   End If
 
   ' No row is left out here, so the bound is ColCount itself.
   If Val(FirstColumnBox.Text) >= 0 And Val(FirstColumnBox.Text) < _grid.ColCount Then
-   _grid.RowRangeStart = Val(FirstColumnBox.Text)
+   _grid.PrintColumnsFrom = Val(FirstColumnBox.Text)
   Else
-   _grid.RowRangeStart = 0
+   _grid.PrintColumnsFrom = 0
   End If
 
   If Val(LastColumnBox.Text) >= 0 And Val(LastColumnBox.Text) < _grid.ColCount Then
-   _grid.RowRangeEnd = Val(LastColumnBox.Text)
+   _grid.PrintColumnsTo = Val(LastColumnBox.Text)
   Else
-   _grid.RowRangeEnd = 0
+   _grid.PrintColumnsTo = 0
   End If
 
-  _grid.PrintCenterHorizontally = PrintFixedRowCheck.Checked
-  _grid.PrintCenterVertically = PrintFixedColumnCheck.Checked
-  _grid.AllowColumnResize = BlackAndWhiteCheck.Checked
-  _grid.PrintCellBorders = PrintGridlinesCheck.Checked
+  _grid.PrintFixedRow = PrintFixedRowCheck.Checked
+  _grid.PrintFixedColumn = PrintFixedColumnCheck.Checked
+  _grid.BlackAndWhite = BlackAndWhiteCheck.Checked
+  _grid.PrintGridlines = PrintGridlinesCheck.Checked
 
-  _grid.PrintGridLines = CenterHorizontallyCheck.Checked
-  _grid.PrintHeaders = CenterVerticallyCheck.Checked
+  _grid.CenterHorizontally = CenterHorizontallyCheck.Checked
+  _grid.CenterVertically = CenterVerticallyCheck.Checked
 
   _grid.LeftMargin = FooterMarginBox.Value
   _grid.TopMargin = HeaderMarginBox.Value

@@ -818,7 +818,7 @@ Partial Public Class grdView
         DrawPageText(g, _rightFooterText, _rightFooterFont, _rightFooterImage, StringAlignment.Far, True, printable, CSng((_pageHeightPixels - _footerMargin * 10 / 25.4 * dpiY) * z), z)
 
         ' Rows: the fixed rows when PrintFixedRows (_printCenterHorizontally) is set, the title
-        ' rows (FrozenColumns, _extraColumns), then the page's rows. Columns likewise, with the
+        ' rows (PrintTitleRows, _extraColumns), then the page's rows. Columns likewise, with the
         ' title columns in _extraRows. Both pairs are named the other way round.
         If _printCenterHorizontally Then
             For i = 0 To _firstRow - 1 : rows.Add(i) : Next

@@ -625,7 +625,7 @@ Partial Public Class grdView
 
 
     'Row format,Rowwise Print
-    Friend Property FixedColumns() As Integer
+    Friend Property PrintRowsFrom() As Integer
         Get
             Return _fixedColumns
         End Get
@@ -638,12 +638,12 @@ Partial Public Class grdView
         End Set
     End Property
 
-    Friend Property FixedRows() As Integer
+    Friend Property PrintRowsTo() As Integer
         Get
             Return _fixedRows
         End Get
         Set(ByVal Value As Integer)
-            ' Ignores out-of-range values like FixedColumns.
+            ' Ignores out-of-range values like PrintRowsFrom.
             If Value < 0 Then Exit Property
             If Value >= IIf(HasNewRow, _rowCount - 1, _rowCount) Then Exit Property
             _fixedRows = Value
@@ -652,7 +652,7 @@ Partial Public Class grdView
 
 
     'Column format, Columnwise Print
-    Friend Property RowRangeStart() As Integer
+    Friend Property PrintColumnsFrom() As Integer
         Get
             Return _rowRangeStart
         End Get
@@ -664,7 +664,7 @@ Partial Public Class grdView
         End Set
     End Property
 
-    Friend Property RowRangeEnd() As Integer
+    Friend Property PrintColumnsTo() As Integer
         Get
             Return _rowRangeEnd
         End Get

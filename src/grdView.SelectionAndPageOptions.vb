@@ -326,7 +326,7 @@ Partial Public Class grdView
         End Get
     End Property
 
-    Friend Property AllowColumnResize() As Boolean
+    Friend Property BlackAndWhite() As Boolean
         Get
             Return _allowColumnResize
         End Get
@@ -335,7 +335,7 @@ Partial Public Class grdView
         End Set
     End Property
 
-    Friend Property AllowRowResize() As Boolean
+    Friend Property Landscape() As Boolean
         Get
             Return _landscape
         End Get
@@ -360,7 +360,7 @@ Partial Public Class grdView
         End Set
     End Property
 
-    Friend Property ShowGridLines() As Boolean
+    Friend Property FitPaper() As Boolean
         Get
             Return _autoScale
         End Get
@@ -369,7 +369,7 @@ Partial Public Class grdView
         End Set
     End Property
 
-    Friend Property PrintHeader() As String
+    Friend Property DocumentName() As String
         Get
             Return _documentName
         End Get
@@ -378,7 +378,7 @@ Partial Public Class grdView
         End Set
     End Property
 
-    Friend Property PrintFooterHeight() As Integer
+    Friend Property FirstPageNumber() As Integer
         Get
             Return _printFooterHeight
         End Get
@@ -411,7 +411,7 @@ Partial Public Class grdView
         End Set
     End Property
 
-    Friend Property PrintGridLines() As Boolean
+    Friend Property CenterHorizontally() As Boolean
         Get
             Return _printGridLines
         End Get
@@ -420,7 +420,7 @@ Partial Public Class grdView
         End Set
     End Property
 
-    Friend Property PrintHeaders() As Boolean
+    Friend Property CenterVertically() As Boolean
         Get
             Return _printHeaders
         End Get
@@ -438,7 +438,7 @@ Partial Public Class grdView
         End Set
     End Property
 
-    Friend Property PrintCenterHorizontally() As Boolean
+    Friend Property PrintFixedRow() As Boolean
         Get
             Return _printCenterHorizontally
         End Get
@@ -447,7 +447,7 @@ Partial Public Class grdView
         End Set
     End Property
 
-    Friend Property PrintCenterVertically() As Boolean
+    Friend Property PrintFixedColumn() As Boolean
         Get
             Return _printCenterVertically
         End Get
@@ -456,7 +456,7 @@ Partial Public Class grdView
         End Set
     End Property
 
-    Friend Property PrintCellBorders() As Boolean
+    Friend Property PrintGridlines() As Boolean
         Get
             Return _printBlackAndWhite
         End Get
@@ -465,7 +465,7 @@ Partial Public Class grdView
         End Set
     End Property
 
-    Friend Property FrozenColumns() As Integer
+    Friend Property PrintTitleRows() As Integer
         Get
             Return _extraColumns
         End Get
@@ -494,7 +494,7 @@ Partial Public Class grdView
         End Set
     End Property
 
-    Friend Property FrozenRows() As Integer
+    Friend Property PrintTitleColumns() As Integer
         Get
             Return _extraRows
         End Get

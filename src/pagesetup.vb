@@ -18,19 +18,19 @@ Public Class PageSetup
 
     Public Property BlackAndWhite() As Boolean
         Get
-            Return grd.AllowColumnResize
+            Return grd.BlackAndWhite
         End Get
         Set(ByVal value As Boolean)
-            grd.AllowColumnResize = value
+            grd.BlackAndWhite = value
         End Set
     End Property
 
     Public Property Landscape() As Boolean
         Get
-            Return grd.AllowRowResize
+            Return grd.Landscape
         End Get
         Set(ByVal value As Boolean)
-            grd.AllowRowResize = value
+            grd.Landscape = value
         End Set
     End Property
 
@@ -48,19 +48,19 @@ Public Class PageSetup
 
     Public Property DocumentName() As String
         Get
-            Return grd.PrintHeader
+            Return grd.DocumentName
         End Get
         Set(ByVal value As String)
-            grd.PrintHeader = value
+            grd.DocumentName = value
         End Set
     End Property
 
     Public Property FirstPageNumber() As Integer
         Get
-            Return grd.PrintFooterHeight
+            Return grd.FirstPageNumber
         End Get
         Set(ByVal value As Integer)
-            grd.PrintFooterHeight = value
+            grd.FirstPageNumber = value
         End Set
     End Property
 
@@ -78,19 +78,19 @@ Public Class PageSetup
 
     Public Property CenterHorizontally() As Boolean
         Get
-            Return grd.PrintGridLines
+            Return grd.CenterHorizontally
         End Get
         Set(ByVal value As Boolean)
-            grd.PrintGridLines = value
+            grd.CenterHorizontally = value
         End Set
     End Property
 
     Public Property CenterVertically() As Boolean
         Get
-            Return grd.PrintHeaders
+            Return grd.CenterVertically
         End Get
         Set(ByVal value As Boolean)
-            grd.PrintHeaders = value
+            grd.CenterVertically = value
         End Set
     End Property
 
@@ -109,46 +109,46 @@ Public Class PageSetup
 
     Public Property PrintFixedRow() As Boolean
         Get
-            Return grd.PrintCenterHorizontally
+            Return grd.PrintFixedRow
         End Get
         Set(ByVal value As Boolean)
-            grd.PrintCenterHorizontally = value
+            grd.PrintFixedRow = value
         End Set
     End Property
 
     Public Property PrintFixedColumn() As Boolean
         Get
-            Return grd.PrintCenterVertically
+            Return grd.PrintFixedColumn
         End Get
         Set(ByVal value As Boolean)
-            grd.PrintCenterVertically = value
+            grd.PrintFixedColumn = value
         End Set
     End Property
 
     Public Property PrintGridlines() As Boolean
         Get
-            Return grd.PrintCellBorders
+            Return grd.PrintGridlines
         End Get
         Set(ByVal value As Boolean)
-            grd.PrintCellBorders = value
+            grd.PrintGridlines = value
         End Set
     End Property
 
     Public Property PrintTitleRows() As Integer
         Get
-            Return grd.FrozenColumns
+            Return grd.PrintTitleRows
         End Get
         Set(ByVal value As Integer)
-            grd.FrozenColumns = value
+            grd.PrintTitleRows = value
         End Set
     End Property
 
     Public Property PrintTitleColumns() As Integer
         Get
-            Return grd.FrozenRows
+            Return grd.PrintTitleColumns
         End Get
         Set(ByVal value As Integer)
-            grd.FrozenRows = value
+            grd.PrintTitleColumns = value
         End Set
     End Property
 
@@ -222,37 +222,37 @@ Public Class PageSetup
 
     Public Property PrintRowsFrom() As Integer
         Get
-            Return grd.FixedColumns
+            Return grd.PrintRowsFrom
         End Get
         Set(ByVal value As Integer)
-            grd.FixedColumns = value
+            grd.PrintRowsFrom = value
         End Set
     End Property
 
     Public Property PrintRowsTo() As Integer
         Get
-            Return grd.FixedRows
+            Return grd.PrintRowsTo
         End Get
         Set(ByVal value As Integer)
-            grd.FixedRows = value
+            grd.PrintRowsTo = value
         End Set
     End Property
 
     Public Property PrintColumnsFrom() As Integer
         Get
-            Return grd.RowRangeStart
+            Return grd.PrintColumnsFrom
         End Get
         Set(ByVal value As Integer)
-            grd.RowRangeStart = value
+            grd.PrintColumnsFrom = value
         End Set
     End Property
 
     Public Property PrintColumnsTo() As Integer
         Get
-            Return grd.RowRangeEnd
+            Return grd.PrintColumnsTo
         End Get
         Set(ByVal value As Integer)
-            grd.RowRangeEnd = value
+            grd.PrintColumnsTo = value
         End Set
     End Property
 
@@ -427,10 +427,10 @@ Public Class PageSetup
 
     Public Property FitPaper() As Boolean
         Get
-            Return grd.ShowGridLines
+            Return grd.FitPaper
         End Get
         Set(ByVal value As Boolean)
-            grd.ShowGridLines = value
+            grd.FitPaper = value
         End Set
     End Property
 
