@@ -357,23 +357,23 @@ Partial Public Class grdView
             tmp0 = tmp.SelectSingleNode("Zoom")
             If tmp0 Is Nothing Then _printScale = 100 Else _printScale = CInt(tmp0.InnerText)
             tmp0 = tmp.SelectSingleNode("FitPaper")
-            If tmp0 Is Nothing Then _autoScale = False Else _autoScale = True
+            If tmp0 Is Nothing Then _fitPaper = False Else _fitPaper = True
             tmp0 = tmp.SelectSingleNode("DocumentName")
             If tmp0 Is Nothing Then _documentName = "RenteTia Document" Else _documentName = tmp0.InnerText
             tmp0 = tmp.SelectSingleNode("FirstPageNumber")
-            If tmp0 Is Nothing Then _printFooterHeight = 1 Else _printFooterHeight = CInt(tmp0.InnerText)
+            If tmp0 Is Nothing Then _firstPageNumber = 1 Else _firstPageNumber = CInt(tmp0.InnerText)
             tmp0 = tmp.SelectSingleNode("BlackAndWhite")
-            If tmp0 Is Nothing Then _allowColumnResize = False Else _allowColumnResize = True
+            If tmp0 Is Nothing Then _blackAndWhite = False Else _blackAndWhite = True
             tmp0 = tmp.SelectSingleNode("CenterHorizontally")
-            If tmp0 Is Nothing Then _printGridLines = False Else _printGridLines = True
+            If tmp0 Is Nothing Then _centerHorizontally = False Else _centerHorizontally = True
             tmp0 = tmp.SelectSingleNode("CenterVertically")
-            If tmp0 Is Nothing Then _printHeaders = False Else _printHeaders = True
+            If tmp0 Is Nothing Then _centerVertically = False Else _centerVertically = True
             tmp0 = tmp.SelectSingleNode("PrintFixedRow")
-            If tmp0 Is Nothing Then _printCenterHorizontally = False Else _printCenterHorizontally = True
+            If tmp0 Is Nothing Then _printFixedRow = False Else _printFixedRow = True
             tmp0 = tmp.SelectSingleNode("PrintFixedColumn")
-            If tmp0 Is Nothing Then _printCenterVertically = False Else _printCenterVertically = True
+            If tmp0 Is Nothing Then _printFixedColumn = False Else _printFixedColumn = True
             tmp0 = tmp.SelectSingleNode("PrintGridlines")
-            If tmp0 Is Nothing Then _printBlackAndWhite = False Else _printBlackAndWhite = True
+            If tmp0 Is Nothing Then _printGridLines = False Else _printGridLines = True
             tmp0 = tmp.SelectSingleNode("LeftMargin")
             If tmp0 Is Nothing Then _leftMargin = 2 Else _leftMargin = CSng(tmp0.InnerText)
             tmp0 = tmp.SelectSingleNode("TopMargin")
@@ -387,17 +387,17 @@ Partial Public Class grdView
             tmp0 = tmp.SelectSingleNode("FooterMargin")
             If tmp0 Is Nothing Then _footerMargin = 2 Else _footerMargin = CSng(tmp0.InnerText)
             tmp0 = tmp.SelectSingleNode("PrintTitleRows")
-            If tmp0 Is Nothing Then _extraColumns = 0 Else _extraColumns = CInt(tmp0.InnerText)
+            If tmp0 Is Nothing Then _printTitleRows = 0 Else _printTitleRows = CInt(tmp0.InnerText)
             tmp0 = tmp.SelectSingleNode("PrintTitleColumns")
-            If tmp0 Is Nothing Then _extraRows = 0 Else _extraRows = CInt(tmp0.InnerText)
+            If tmp0 Is Nothing Then _printTitleColumns = 0 Else _printTitleColumns = CInt(tmp0.InnerText)
             tmp0 = tmp.SelectSingleNode("PrintRowsFrom")
-            If tmp0 Is Nothing Then _fixedColumns = 0 Else _fixedColumns = CInt(tmp0.InnerText)
+            If tmp0 Is Nothing Then _printRowsFrom = 0 Else _printRowsFrom = CInt(tmp0.InnerText)
             tmp0 = tmp.SelectSingleNode("PrintRowsTo")
-            If tmp0 Is Nothing Then _fixedRows = 0 Else _fixedRows = CInt(tmp0.InnerText)
+            If tmp0 Is Nothing Then _printRowsTo = 0 Else _printRowsTo = CInt(tmp0.InnerText)
             tmp0 = tmp.SelectSingleNode("PrintColumnsFrom")
-            If tmp0 Is Nothing Then _rowRangeStart = 0 Else _rowRangeStart = CInt(tmp0.InnerText)
+            If tmp0 Is Nothing Then _printColumnsFrom = 0 Else _printColumnsFrom = CInt(tmp0.InnerText)
             tmp0 = tmp.SelectSingleNode("PrintColumnsTo")
-            If tmp0 Is Nothing Then _rowRangeEnd = 0 Else _rowRangeEnd = CInt(tmp0.InnerText)
+            If tmp0 Is Nothing Then _printColumnsTo = 0 Else _printColumnsTo = CInt(tmp0.InnerText)
             tmp0 = tmp.SelectSingleNode("LeftHeader")
             If tmp0 Is Nothing Then _leftHeaderText = "" Else _leftHeaderText = tmp0.InnerText
             tmp0 = tmp.SelectSingleNode("CenterHeader")

@@ -710,7 +710,7 @@ Partial Public Class grdView
             xmlChildNode.InnerText = _printScale
             xmlNode.AppendChild(xmlChildNode)
         End If
-        If _autoScale Then
+        If _fitPaper Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "FitPaper", "")
             xmlChildNode.InnerText = "True"
             xmlNode.AppendChild(xmlChildNode)
@@ -721,37 +721,37 @@ Partial Public Class grdView
             xmlNode.AppendChild(xmlChildNode)
         End If
         ' The first page number defaults to 1 and is written only when it differs.
-        If _printFooterHeight <> 1 Then
+        If _firstPageNumber <> 1 Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "FirstPageNumber", "")
-            xmlChildNode.InnerText = _printFooterHeight
+            xmlChildNode.InnerText = _firstPageNumber
             xmlNode.AppendChild(xmlChildNode)
         End If
-        If _allowColumnResize Then
+        If _blackAndWhite Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "BlackAndWhite", "")
             xmlChildNode.InnerText = "True"
             xmlNode.AppendChild(xmlChildNode)
         End If
-        If _printGridLines Then
+        If _centerHorizontally Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "CenterHorizontally", "")
             xmlChildNode.InnerText = "True"
             xmlNode.AppendChild(xmlChildNode)
         End If
-        If _printHeaders Then
+        If _centerVertically Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "CenterVertically", "")
             xmlChildNode.InnerText = "True"
             xmlNode.AppendChild(xmlChildNode)
         End If
-        If _printCenterHorizontally Then
+        If _printFixedRow Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "PrintFixedRow", "")
             xmlChildNode.InnerText = "True"
             xmlNode.AppendChild(xmlChildNode)
         End If
-        If _printCenterVertically Then
+        If _printFixedColumn Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "PrintFixedColumn", "")
             xmlChildNode.InnerText = "True"
             xmlNode.AppendChild(xmlChildNode)
         End If
-        If _printBlackAndWhite Then
+        If _printGridLines Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "PrintGridlines", "")
             xmlChildNode.InnerText = "True"
             xmlNode.AppendChild(xmlChildNode)
@@ -788,34 +788,34 @@ Partial Public Class grdView
         End If
         ' A zero in any of the print title and range settings means "not set", so the element is
         ' omitted.
-        If _extraColumns <> 0 Then
+        If _printTitleRows <> 0 Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "PrintTitleRows", "")
-            xmlChildNode.InnerText = _extraColumns
+            xmlChildNode.InnerText = _printTitleRows
             xmlNode.AppendChild(xmlChildNode)
         End If
-        If _extraRows <> 0 Then
+        If _printTitleColumns <> 0 Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "PrintTitleColumns", "")
-            xmlChildNode.InnerText = _extraRows
+            xmlChildNode.InnerText = _printTitleColumns
             xmlNode.AppendChild(xmlChildNode)
         End If
-        If _fixedColumns <> 0 Then
+        If _printRowsFrom <> 0 Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "PrintRowsFrom", "")
-            xmlChildNode.InnerText = _fixedColumns
+            xmlChildNode.InnerText = _printRowsFrom
             xmlNode.AppendChild(xmlChildNode)
         End If
-        If _fixedRows <> 0 Then
+        If _printRowsTo <> 0 Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "PrintRowsTo", "")
-            xmlChildNode.InnerText = _fixedRows
+            xmlChildNode.InnerText = _printRowsTo
             xmlNode.AppendChild(xmlChildNode)
         End If
-        If _rowRangeStart <> 0 Then
+        If _printColumnsFrom <> 0 Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "PrintColumnsFrom", "")
-            xmlChildNode.InnerText = _rowRangeStart
+            xmlChildNode.InnerText = _printColumnsFrom
             xmlNode.AppendChild(xmlChildNode)
         End If
-        If _rowRangeEnd <> 0 Then
+        If _printColumnsTo <> 0 Then
             xmlChildNode = xmlDoc.CreateNode(XmlNodeType.Element, "PrintColumnsTo", "")
-            xmlChildNode.InnerText = _rowRangeEnd
+            xmlChildNode.InnerText = _printColumnsTo
             xmlNode.AppendChild(xmlChildNode)
         End If
         ' Save Text

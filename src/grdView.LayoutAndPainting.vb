@@ -817,24 +817,24 @@ Partial Public Class grdView
         DrawPageText(g, _centerFooterText, _centerFooterFont, _centerFooterImage, StringAlignment.Center, True, printable, CSng((_pageHeightPixels - _footerMargin * 10 / 25.4 * dpiY) * z), z)
         DrawPageText(g, _rightFooterText, _rightFooterFont, _rightFooterImage, StringAlignment.Far, True, printable, CSng((_pageHeightPixels - _footerMargin * 10 / 25.4 * dpiY) * z), z)
 
-        ' Rows: the fixed rows when PrintFixedRows (_printCenterHorizontally) is set, the title
-        ' rows (PrintTitleRows, _extraColumns), then the page's rows. Columns likewise, with the
-        ' title columns in _extraRows. Both pairs are named the other way round.
-        If _printCenterHorizontally Then
+        ' Rows: the fixed rows when PrintFixedRows (_printFixedRow) is set, the title
+        ' rows (PrintTitleRows, _printTitleRows), then the page's rows. Columns likewise, with the
+        ' title columns in _printTitleColumns.
+        If _printFixedRow Then
             For i = 0 To _firstRow - 1 : rows.Add(i) : Next
         End If
-        For i = _firstRow To Math.Min(_firstRow + _extraColumns, _rowCount) - 1 : rows.Add(i) : Next
+        For i = _firstRow To Math.Min(_firstRow + _printTitleRows, _rowCount) - 1 : rows.Add(i) : Next
         With _pageBounds(pageIndex)
-            If .Bottom >= .Top AndAlso Not (.Top = 0 AndAlso .Bottom = 0 AndAlso _firstRow + _extraColumns > 0) Then
+            If .Bottom >= .Top AndAlso Not (.Top = 0 AndAlso .Bottom = 0 AndAlso _firstRow + _printTitleRows > 0) Then
                 For i = .Top To Math.Min(.Bottom, _rowCount - 1) : rows.Add(i) : Next
             End If
         End With
-        If _printCenterVertically Then
+        If _printFixedColumn Then
             For i = 0 To _firstColumn - 1 : cols.Add(i) : Next
         End If
-        For i = _firstColumn To Math.Min(_firstColumn + _extraRows, _columnCount) - 1 : cols.Add(i) : Next
+        For i = _firstColumn To Math.Min(_firstColumn + _printTitleColumns, _columnCount) - 1 : cols.Add(i) : Next
         With _pageBounds(pageIndex)
-            If .Right >= .Left AndAlso Not (.Left = 0 AndAlso .Right = 0 AndAlso _firstColumn + _extraRows > 0) Then
+            If .Right >= .Left AndAlso Not (.Left = 0 AndAlso .Right = 0 AndAlso _firstColumn + _printTitleColumns > 0) Then
                 For i = .Left To Math.Min(.Right, _columnCount - 1) : cols.Add(i) : Next
             End If
         End With
@@ -848,12 +848,12 @@ Partial Public Class grdView
             If Not _columns(_columnOrder(col)).IsHidden Then gridWidth += _columns(_columnOrder(col)).Height * zoomFactor
         Next
 
-        ' Centred Horizontally (_printGridLines) and Centred Vertically (_printHeaders) place the
+        ' Centred Horizontally (_centerHorizontally) and Centred Vertically (_centerVertically) place the
         ' grid in the middle of the printable area.
         x = printable.Left
         y = printable.Top
-        If _printGridLines AndAlso gridWidth < printable.Width Then x += (printable.Width - gridWidth) / 2
-        If _printHeaders AndAlso gridHeight < printable.Height Then y += (printable.Height - gridHeight) / 2
+        If _centerHorizontally AndAlso gridWidth < printable.Width Then x += (printable.Width - gridWidth) / 2
+        If _centerVertically AndAlso gridHeight < printable.Height Then y += (printable.Height - gridHeight) / 2
 
         For r = 0 To rows.Count - 1
             row = rows(r)

@@ -20,14 +20,14 @@ Partial Public Class grdView
     ''' <summary>
     ''' Column indices of the columns to print; 0 means from the first column or to the last column.
     ''' </summary>
-    Private _rowRangeEnd As Integer
-    Private _rowRangeStart As Integer
+    Private _printColumnsTo As Integer
+    Private _printColumnsFrom As Integer
     ''' <summary>
-    ''' _fixedColumns and _fixedRows are the first and last row to print; 0 means from _firstRow or
+    ''' _printRowsFrom and _printRowsTo are the first and last row to print; 0 means from _firstRow or
     ''' to the last data row.
     ''' </summary>
-    Private _fixedRows As Integer
-    Private _fixedColumns As Integer
+    Private _printRowsTo As Integer
+    Private _printRowsFrom As Integer
     Private _centerHeaderFont As Font
     Private _centerHeaderText As String
     Private _centerHeaderImage As Image
@@ -92,7 +92,7 @@ Partial Public Class grdView
     ''' column range. It returns 0 after raising ErrorInfo (codes 613 to 617) when the layout cannot
     ''' be made, and 0 without an event when there is nothing to print. Reading it changes state: it
     ''' can replace _printerName, sets the page pixel sizes and _totalPages, overwrites _printScale
-    ''' under auto scale, caps _extraRows and _extraColumns, and clears the range fields when no
+    ''' under auto scale, caps _printTitleColumns and _printTitleRows, and clears the range fields when no
     ''' data rows or columns are visible.
     ''' </summary>
     Friend ReadOnly Property PageCount() As Integer
@@ -135,10 +135,10 @@ Partial Public Class grdView
             If _rowCount = 0 OrElse _columnCount = 0 Then Return 0
 
             ' In case of Rowwise Orientation and when there is no visible Columnar Data, return
-            If _firstRow = IIf(HasNewRow, _rowCount - 1, _rowCount) AndAlso _printCenterHorizontally = False Then Return (0)
+            If _firstRow = IIf(HasNewRow, _rowCount - 1, _rowCount) AndAlso _printFixedRow = False Then Return (0)
 
             ' In case of Columnar Orientation and when there is no visible Rowwise Data, return
-            If _firstColumn = _columnCount AndAlso _printCenterVertically = False Then Return (0)
+            If _firstColumn = _columnCount AndAlso _printFixedColumn = False Then Return (0)
 
             ' Only the printer count check is guarded; an exception here is shown in a message box
             ' and the count is 0.
@@ -283,25 +283,25 @@ Partial Public Class grdView
             ' Validate the visible Rowwise Data
             If _firstRow = IIf(HasNewRow, _rowCount - 1, _rowCount) Then
                 ' With no data rows after _firstRow, the row range and repeated rows are cleared.
-                _fixedColumns = 0
-                _fixedRows = 0
-                _extraColumns = 0
+                _printRowsFrom = 0
+                _printRowsTo = 0
+                _printTitleRows = 0
             Else
-                ' _fixedColumns is the first row to print. A value of 0, or one outside _firstRow
+                ' _printRowsFrom is the first row to print. A value of 0, or one outside _firstRow
                 ' up to the last data row, means starting at _firstRow. The last data row leaves
                 ' out the new row when HasNewRow is set.
-                If (_fixedColumns = 0) OrElse (_fixedColumns < _firstRow) OrElse (_fixedColumns >= IIf(HasNewRow, _rowCount - 1, _rowCount)) Then
+                If (_printRowsFrom = 0) OrElse (_printRowsFrom < _firstRow) OrElse (_printRowsFrom >= IIf(HasNewRow, _rowCount - 1, _rowCount)) Then
                     rowStart = _firstRow
                 Else
-                    rowStart = _fixedColumns
+                    rowStart = _printRowsFrom
                 End If
 
-                ' _fixedRows is the last row to print, with the same fallback to the last data
+                ' _printRowsTo is the last row to print, with the same fallback to the last data
                 ' row.
-                If (_fixedRows = 0) OrElse (_fixedRows < _firstRow) OrElse (_fixedRows >= IIf(HasNewRow, _rowCount - 1, _rowCount)) Then
+                If (_printRowsTo = 0) OrElse (_printRowsTo < _firstRow) OrElse (_printRowsTo >= IIf(HasNewRow, _rowCount - 1, _rowCount)) Then
                     rowEnd = IIf(HasNewRow, _rowCount - 2, _rowCount - 1)
                 Else
-                    rowEnd = _fixedRows
+                    rowEnd = _printRowsTo
                 End If
 
                 If rowStart > rowEnd Then
@@ -312,34 +312,34 @@ Partial Public Class grdView
                     Return (0)
                 End If
 
-                ' Repeated rows (PrintTitleRows, held in _extraColumns) cannot outnumber the rows from
+                ' Repeated rows (PrintTitleRows, held in _printTitleRows) cannot outnumber the rows from
                 ' _firstRow to rowEnd. Example:
-                ' _firstRow 1, rowEnd 5 and _extraColumns 8 leave _extraColumns at 5.
-                If _extraColumns > (rowEnd - _firstRow + 1) Then _extraColumns = (rowEnd - _firstRow + 1)
+                ' _firstRow 1, rowEnd 5 and _printTitleRows 8 leave _printTitleRows at 5.
+                If _printTitleRows > (rowEnd - _firstRow + 1) Then _printTitleRows = (rowEnd - _firstRow + 1)
             End If
 
             ' Repeated rows already print at the top of every page, so the paged range starts
             ' after them. This also sets rowStart when the row range was cleared above.
-            If (rowStart < _firstRow + _extraColumns) Then rowStart = _firstRow + _extraColumns
+            If (rowStart < _firstRow + _printTitleRows) Then rowStart = _firstRow + _printTitleRows
 
             ' Validate the visible Columnar Data
             If _firstColumn = _columnCount Then
-                _rowRangeStart = 0
-                _rowRangeEnd = 0
-                _extraRows = 0
+                _printColumnsFrom = 0
+                _printColumnsTo = 0
+                _printTitleColumns = 0
             Else
-                ' Columns mirror the rows: _rowRangeStart and _rowRangeEnd are column indices, and
+                ' Columns mirror the rows: _printColumnsFrom and _printColumnsTo are column indices, and
                 ' 0 or an out-of-range value means the first or the last column.
-                If (_rowRangeStart = 0) OrElse (_rowRangeStart < _firstColumn) OrElse (_rowRangeStart >= _columnCount) Then
+                If (_printColumnsFrom = 0) OrElse (_printColumnsFrom < _firstColumn) OrElse (_printColumnsFrom >= _columnCount) Then
                     colStart = _firstColumn
                 Else
-                    colStart = _rowRangeStart
+                    colStart = _printColumnsFrom
                 End If
 
-                If (_rowRangeEnd = 0) OrElse (_rowRangeEnd < _firstColumn) OrElse (_rowRangeEnd >= _columnCount) Then
+                If (_printColumnsTo = 0) OrElse (_printColumnsTo < _firstColumn) OrElse (_printColumnsTo >= _columnCount) Then
                     colEnd = (_columnCount - 1)
                 Else
-                    colEnd = _rowRangeEnd
+                    colEnd = _printColumnsTo
                 End If
 
                 If colStart > colEnd Then
@@ -350,11 +350,11 @@ Partial Public Class grdView
                     Return (0)
                 End If
 
-                ' Capped the same way as _extraColumns.
-                If _extraRows > (colEnd - _firstColumn + 1) Then _extraRows = (colEnd - _firstColumn + 1)
+                ' Capped the same way as _printTitleRows.
+                If _printTitleColumns > (colEnd - _firstColumn + 1) Then _printTitleColumns = (colEnd - _firstColumn + 1)
             End If
 
-            If (colStart < _firstColumn + _extraRows) Then colStart = _firstColumn + _extraRows
+            If (colStart < _firstColumn + _printTitleColumns) Then colStart = _firstColumn + _printTitleColumns
 
             ' Calculate the total width
             printableWidth = _pageWidthPixels - (_leftMargin + _rightMargin) * 10 / 25.4 * dpiX
@@ -362,19 +362,19 @@ Partial Public Class grdView
             ' Calculate the total Height
             printableHeight = _pageHeightPixels - (_topMargin + _bottomMargin) * 10 / 25.4 * dpiY
             ' Create the Array of the Page Width
-            If (_autoScale = True) Then
+            If (_fitPaper = True) Then
                 ' Auto scale totals the unscaled width of everything that prints across, that is
                 ' the leading columns, the repeated columns and the chosen range. A column's width
                 ' is read from its Height field, and hidden columns add nothing.
                 totalWidth = 0
-                ' Columns before _firstColumn count only when _printCenterVertically is set.
-                If _printCenterVertically AndAlso (_firstColumn > 0) Then
+                ' Columns before _firstColumn count only when _printFixedColumn is set.
+                If _printFixedColumn AndAlso (_firstColumn > 0) Then
                     For colIndex = 0 To (_firstColumn - 1)
                         If _columns(_columnOrder(colIndex)).IsHidden = False Then totalWidth += _columns(_columnOrder(colIndex)).Height
                     Next
                 End If
-                If _extraRows > 0 Then
-                    For colIndex = _firstColumn To _firstColumn + _extraRows - 1
+                If _printTitleColumns > 0 Then
+                    For colIndex = _firstColumn To _firstColumn + _printTitleColumns - 1
                         If _columns(_columnOrder(colIndex)).IsHidden = False Then totalWidth += _columns(_columnOrder(colIndex)).Height
                     Next
                 End If
@@ -384,13 +384,13 @@ Partial Public Class grdView
 
                 ' Same total down the page; a row's height is read from its Width field.
                 totalHeight = 0
-                If _printCenterHorizontally AndAlso (_firstRow > 0) Then
+                If _printFixedRow AndAlso (_firstRow > 0) Then
                     For rowIndex = 0 To (_firstRow - 1)
                         If _rows(_rowOrder(rowIndex)).IsHidden = False Then totalHeight += _rows(_rowOrder(rowIndex)).Width
                     Next
                 End If
-                If _extraColumns > 0 Then
-                    For rowIndex = _firstRow To _firstRow + _extraColumns - 1
+                If _printTitleRows > 0 Then
+                    For rowIndex = _firstRow To _firstRow + _printTitleRows - 1
                         If _rows(_rowOrder(rowIndex)).IsHidden = False Then totalHeight += _rows(_rowOrder(rowIndex)).Width
                     Next
                 End If
@@ -428,7 +428,7 @@ Partial Public Class grdView
 
             ' fixedWidth is what prints on every page across: first the leading columns, then the
             ' repeated columns. Each loop stops as soon as the page is full.
-            If Me._printCenterVertically AndAlso (_firstColumn > 0) Then
+            If Me._printFixedColumn AndAlso (_firstColumn > 0) Then
                 For colIndex = 0 To (_firstColumn - 1)
                     If _columns(_columnOrder(colIndex)).IsHidden = False Then fixedWidth += _columns(_columnOrder(colIndex)).Height * scaleFactor
                     If fixedWidth >= printableWidth Then Exit For
@@ -440,8 +440,8 @@ Partial Public Class grdView
             If fixedWidth >= printableWidth Then
                 pagesAcross = 1
             Else
-                If (_extraRows > 0) Then
-                    For colIndex = _firstColumn To _firstColumn + _extraRows - 1
+                If (_printTitleColumns > 0) Then
+                    For colIndex = _firstColumn To _firstColumn + _printTitleColumns - 1
                         If _columns(_columnOrder(colIndex)).IsHidden = False Then fixedWidth += _columns(_columnOrder(colIndex)).Height * scaleFactor
                         If fixedWidth >= printableWidth Then Exit For
                     Next
@@ -487,8 +487,8 @@ Partial Public Class grdView
             fixedHeight = 0
 
             ' Rows are paged the same way as columns. The rows before _firstRow, when
-            ' _printCenterHorizontally is set, and the repeated rows form fixedHeight.
-            If _printCenterHorizontally AndAlso (_firstRow > 0) Then
+            ' _printFixedRow is set, and the repeated rows form fixedHeight.
+            If _printFixedRow AndAlso (_firstRow > 0) Then
                 For rowIndex = 0 To (_firstRow - 1)
                     If _rows(_rowOrder(rowIndex)).IsHidden = False Then fixedHeight += _rows(_rowOrder(rowIndex)).Width * scaleFactor
                     If fixedHeight >= printableHeight Then Exit For
@@ -498,8 +498,8 @@ Partial Public Class grdView
             If fixedHeight >= printableHeight Then
                 pagesDown = 1
             Else
-                If (_extraColumns > 0) Then
-                    For rowIndex = _firstRow To _firstRow + _extraColumns - 1
+                If (_printTitleRows > 0) Then
+                    For rowIndex = _firstRow To _firstRow + _printTitleRows - 1
                         If _rows(_rowOrder(rowIndex)).IsHidden = False Then fixedHeight += _rows(_rowOrder(rowIndex)).Width * scaleFactor
                         If fixedHeight >= printableHeight Then Exit For
                     Next
@@ -543,7 +543,7 @@ Partial Public Class grdView
             ' pageIndex ends at pagesAcross - 1. Left and Right are inclusive column indices and
             ' are copied to every page down. They stay 0 when the fixed columns alone fill the
             ' page or when no columns follow the repeated ones.
-            If fixedWidth < printableWidth AndAlso (_firstColumn + _extraRows) <> _columnCount Then
+            If fixedWidth < printableWidth AndAlso (_firstColumn + _printTitleColumns) <> _columnCount Then
                 'Column format
                 usedWidth = fixedWidth
                 colsOnPage = 0
@@ -583,7 +583,7 @@ Partial Public Class grdView
             ' Same pass for rows: pageIndex now counts pages down, and Top and Bottom are
             ' inclusive row indices copied to every page across. It is skipped when the fixed rows
             ' fill the page or when no rows follow the repeated ones.
-            If fixedHeight < printableHeight AndAlso (_firstRow + _extraColumns) <> IIf(HasNewRow, _rowCount - 1, _rowCount) Then
+            If fixedHeight < printableHeight AndAlso (_firstRow + _printTitleRows) <> IIf(HasNewRow, _rowCount - 1, _rowCount) Then
                 'Row Format
                 usedHeight = fixedHeight
                 rowsOnPage = 0
@@ -627,26 +627,26 @@ Partial Public Class grdView
     'Row format,Rowwise Print
     Friend Property PrintRowsFrom() As Integer
         Get
-            Return _fixedColumns
+            Return _printRowsFrom
         End Get
         Set(ByVal Value As Integer)
             ' Out-of-range values are ignored and the old value is kept. The upper limit leaves
             ' out the new row when HasNewRow is set.
             If Value < 0 Then Exit Property
             If Value >= IIf(HasNewRow, _rowCount - 1, _rowCount) Then Exit Property
-            _fixedColumns = Value
+            _printRowsFrom = Value
         End Set
     End Property
 
     Friend Property PrintRowsTo() As Integer
         Get
-            Return _fixedRows
+            Return _printRowsTo
         End Get
         Set(ByVal Value As Integer)
             ' Ignores out-of-range values like PrintRowsFrom.
             If Value < 0 Then Exit Property
             If Value >= IIf(HasNewRow, _rowCount - 1, _rowCount) Then Exit Property
-            _fixedRows = Value
+            _printRowsTo = Value
         End Set
     End Property
 
@@ -654,24 +654,24 @@ Partial Public Class grdView
     'Column format, Columnwise Print
     Friend Property PrintColumnsFrom() As Integer
         Get
-            Return _rowRangeStart
+            Return _printColumnsFrom
         End Get
         Set(ByVal Value As Integer)
             ' Column index; values outside 0 to _columnCount - 1 are ignored.
             If Value < 0 Then Exit Property
             If Value >= _columnCount Then Exit Property
-            _rowRangeStart = Value
+            _printColumnsFrom = Value
         End Set
     End Property
 
     Friend Property PrintColumnsTo() As Integer
         Get
-            Return _rowRangeEnd
+            Return _printColumnsTo
         End Get
         Set(ByVal Value As Integer)
             If Value < 0 Then Exit Property
             If Value >= _columnCount Then Exit Property
-            _rowRangeEnd = Value
+            _printColumnsTo = Value
         End Set
     End Property
 

@@ -21,7 +21,7 @@ Partial Public Class grdView
         Dim wordWrapOn As Boolean
         Dim paintArgs As CellPaintingEventArgs
         Dim cellForeColor, gridPenColor As Color
-        If _allowColumnResize OrElse _gridLineColor.Equals(_defaultGridLineColor) Then
+        If _blackAndWhite OrElse _gridLineColor.Equals(_defaultGridLineColor) Then
             gridPenColor = Color.Black
         Else
             gridPenColor = _gridLineColor
@@ -36,7 +36,7 @@ Partial Public Class grdView
         Dim textFormat As StringFormat
 
         If row < _firstRow OrElse col < _firstColumn Then
-            If _allowColumnResize Then
+            If _blackAndWhite Then
                 cellBackColor = Color.White
                 cellForeColor = Color.Black
             Else
@@ -70,7 +70,7 @@ Partial Public Class grdView
                 End If
             End If
         Else
-            If _allowColumnResize Then
+            If _blackAndWhite Then
                 cellBackColor = Color.White
                 cellForeColor = Color.Black
             ElseIf _alternateRows Then
@@ -80,7 +80,7 @@ Partial Public Class grdView
                     cellBackColor = _cellBackColorAlt
                 End If
                 If _currencyManager Is Nothing Then
-                    If row < _firstRow + _extraColumns OrElse col < _firstColumn + _extraRows Then
+                    If row < _firstRow + _printTitleRows OrElse col < _firstColumn + _printTitleColumns Then
                         cellForeColor = _frozenForeColor
                     Else
                         cellForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).ForeColor
@@ -89,7 +89,7 @@ Partial Public Class grdView
                     cellForeColor = _columns(_columnOrder(col)).ForeColor
                 End If
             ElseIf _currencyManager Is Nothing Then
-                If row < _firstRow + _extraColumns OrElse col < _firstColumn + _extraRows Then
+                If row < _firstRow + _printTitleRows OrElse col < _firstColumn + _printTitleColumns Then
                     If _frozenBackColor = _defaultFrozenBackColor Then
                         cellBackColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).BackColor
                     Else
@@ -183,7 +183,7 @@ Partial Public Class grdView
                 posX = _headerBounds.Left + (_headerBounds.Width - _gridLineWidth - _checkBoxSize * zoomFactor) / 2 + 1
                 posY = _headerBounds.Top + (_headerBounds.Height - _gridLineWidth - _checkBoxSize * zoomFactor) / 2 + 1
 
-                If _allowColumnResize Then
+                If _blackAndWhite Then
                     If Not cellText Is Nothing AndAlso (String.Equals(cellText.ToString, "True", StringComparison.OrdinalIgnoreCase) OrElse cellText.ToString = "1") Then
                         g.DrawImage(ConvertToGrayscale(New Bitmap(Me.GetType, "Check.ico")), New RectangleF(posX, posY, _checkBoxSize * zoomFactor, _checkBoxSize * zoomFactor))
                     Else
@@ -364,7 +364,7 @@ Partial Public Class grdView
         If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset = -1 Then
             If area = 3 OrElse area = 2 Then
                 For nextRow = row + 1 To _pageBounds(pageIndex).Bottom
-                    If nextRow = _firstRow + _extraColumns Then
+                    If nextRow = _firstRow + _printTitleRows Then
                         nextRow = _pageBounds(pageIndex).Top
                         If nextRow > _pageBounds(pageIndex).Bottom Then Exit For
                     End If
@@ -379,7 +379,7 @@ Partial Public Class grdView
             End If
             If area = 3 OrElse area = 1 Then
                 For nextCol = col + 1 To _pageBounds(pageIndex).Right
-                    If nextCol = _firstColumn + _extraRows Then
+                    If nextCol = _firstColumn + _printTitleColumns Then
                         nextCol = _pageBounds(pageIndex).Left
                         If nextCol > _pageBounds(pageIndex).Right Then Exit For
                     End If
@@ -398,10 +398,10 @@ Partial Public Class grdView
             bottomLineSize = 0
             If CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).RightStyle <> LineStyle.None Then
                 bottomStyle = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).RightStyle
-                If Not _allowColumnResize Then bottomLineColor = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).RightColor
+                If Not _blackAndWhite Then bottomLineColor = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).RightColor
             ElseIf nextRow <> -1 AndAlso CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(col)).Spacing).BottomStyle <> LineStyle.None Then
                 bottomStyle = CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(col)).Spacing).BottomStyle
-                If Not _allowColumnResize Then bottomLineColor = CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(col)).Spacing).BottomColor
+                If Not _blackAndWhite Then bottomLineColor = CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(col)).Spacing).BottomColor
             End If
 
             Select Case bottomStyle
@@ -415,7 +415,7 @@ Partial Public Class grdView
                     bottomLineSize = 1
                     DrawDashedLine(g, _headerBounds.Left, _headerBounds.Bottom - 1, _headerBounds.Right, _headerBounds.Bottom - 1, bottomLineColor)
                 Case LineStyle.None
-                    If _printBlackAndWhite Then
+                    If _printGridLines Then
                         If _gridLines = RenteTia.GridLines.Both OrElse _gridLines = RenteTia.GridLines.Horizontal Then g.DrawLine(New Pen(gridPenColor, 2), _headerBounds.Left, _headerBounds.Bottom, _headerBounds.Right, _headerBounds.Bottom)
                     End If
             End Select
@@ -424,10 +424,10 @@ Partial Public Class grdView
             rightLineColor = Color.Black
             If CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).LeftStyle <> LineStyle.None Then
                 rightStyle = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).LeftStyle
-                If Not _allowColumnResize Then rightLineColor = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).LeftColor
+                If Not _blackAndWhite Then rightLineColor = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).LeftColor
             ElseIf nextCol <> -1 AndAlso CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(nextCol)).Spacing).TopStyle <> LineStyle.None Then
                 rightStyle = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(nextCol)).Spacing).TopStyle
-                If Not _allowColumnResize Then rightLineColor = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(nextCol)).Spacing).TopColor
+                If Not _blackAndWhite Then rightLineColor = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(nextCol)).Spacing).TopColor
             End If
 
             Select Case rightStyle
@@ -438,7 +438,7 @@ Partial Public Class grdView
                 Case LineStyle.Dot
                     DrawDashedLine(g, _headerBounds.Right - 1, _headerBounds.Top, _headerBounds.Right - 1, _headerBounds.Bottom, rightLineColor)
                 Case LineStyle.None
-                    If _printBlackAndWhite Then
+                    If _printGridLines Then
                         If _gridLines = RenteTia.GridLines.Both OrElse _gridLines = RenteTia.GridLines.Vertical Then g.DrawLine(New Pen(gridPenColor, 2), _headerBounds.Right, _headerBounds.Top, _headerBounds.Right, _headerBounds.Bottom - bottomLineSize)
                     End If
             End Select
@@ -467,21 +467,21 @@ Partial Public Class grdView
                     Else
                         posX = 1
                     End If
-                    If Not _allowColumnResize Then edgeColor = CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(nextCol)).Spacing).TopColor
+                    If Not _blackAndWhite Then edgeColor = CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(nextCol)).Spacing).TopColor
                 ElseIf CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(col)).Spacing).LeftStyle <> LineStyle.None Then
                     If CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(col)).Spacing).LeftStyle = LineStyle.Thick Then
                         posX = thickWidth / 2
                     Else
                         posX = 1
                     End If
-                    If Not _allowColumnResize Then edgeColor = CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(col)).Spacing).LeftColor
+                    If Not _blackAndWhite Then edgeColor = CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(col)).Spacing).LeftColor
                 End If
                 If posX > 0 AndAlso posY > 0 Then g.FillRectangle(New SolidBrush(edgeColor), New RectangleF(_headerBounds.Right - posX, _headerBounds.Bottom - posY, posX, posY))
             End If
         Else
             If area = 3 OrElse area = 2 Then
                 For nextRow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow + 1 To _pageBounds(pageIndex).Bottom
-                    If nextRow = _firstRow + _extraColumns Then
+                    If nextRow = _firstRow + _printTitleRows Then
                         nextRow = _pageBounds(pageIndex).Top
                         If nextRow > _pageBounds(pageIndex).Bottom Then Exit For
                     End If
@@ -496,7 +496,7 @@ Partial Public Class grdView
             End If
             If area = 3 OrElse area = 1 Then
                 For nextCol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn + 1 To _pageBounds(pageIndex).Right
-                    If nextCol = _firstColumn + _extraRows Then
+                    If nextCol = _firstColumn + _printTitleColumns Then
                         nextCol = _pageBounds(pageIndex).Left
                         If nextCol > _pageBounds(pageIndex).Right Then Exit For
                     End If
@@ -547,10 +547,10 @@ Partial Public Class grdView
 
                         If CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Spacing).RightStyle <> LineStyle.None Then
                             bottomStyle = CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Spacing).RightStyle
-                            If Not _allowColumnResize Then bottomLineColor = CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Spacing).RightColor
+                            If Not _blackAndWhite Then bottomLineColor = CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Spacing).RightColor
                         ElseIf CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(colIndex)).Spacing).BottomStyle <> LineStyle.None Then
                             bottomStyle = CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(colIndex)).Spacing).BottomStyle
-                            If Not _allowColumnResize Then bottomLineColor = CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(colIndex)).Spacing).BottomColor
+                            If Not _blackAndWhite Then bottomLineColor = CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(colIndex)).Spacing).BottomColor
                         End If
 
                         Select Case bottomStyle
@@ -564,7 +564,7 @@ Partial Public Class grdView
                                 bottomLineSize = 1
                                 DrawDashedLine(g, posX - colGap, _headerBounds.Bottom - 1, posX + _columns(_columnOrder(colIndex)).Height * zoomFactor, _headerBounds.Bottom - 1, bottomLineColor)
                             Case LineStyle.None
-                                If _printBlackAndWhite Then
+                                If _printGridLines Then
                                     If _gridLines = RenteTia.GridLines.Both OrElse _gridLines = RenteTia.GridLines.Horizontal Then g.DrawLine(New Pen(gridPenColor, 2), posX, _headerBounds.Bottom, posX + _columns(_columnOrder(colIndex)).Height * zoomFactor, _headerBounds.Bottom)
                                 End If
                         End Select
@@ -579,7 +579,7 @@ Partial Public Class grdView
                 For colIndex = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn
                     If Not _columns(_columnOrder(colIndex)).IsHidden And Not (_columns(_columnOrder(colIndex)).Height = 0) Then
                         If CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Spacing).RightStyle <> LineStyle.None Then
-                            If _allowColumnResize Then
+                            If _blackAndWhite Then
                                 bottomLineColor = Color.Black
                             Else
                                 bottomLineColor = CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Spacing).RightColor
@@ -596,7 +596,7 @@ Partial Public Class grdView
                                     DrawDashedLine(g, posX, _headerBounds.Bottom - 1, posX + _columns(_columnOrder(colIndex)).Height * zoomFactor, _headerBounds.Bottom - 1, bottomLineColor)
                             End Select
                         Else
-                            If _printBlackAndWhite Then
+                            If _printGridLines Then
                                 If _gridLines = RenteTia.GridLines.Both OrElse _gridLines = RenteTia.GridLines.Horizontal Then g.DrawLine(New Pen(gridPenColor, 2), posX, _headerBounds.Bottom, posX + _columns(_columnOrder(colIndex)).Height * zoomFactor, _headerBounds.Bottom)
                             End If
                         End If
@@ -641,10 +641,10 @@ Partial Public Class grdView
 
                         If CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Spacing).LeftStyle <> LineStyle.None Then
                             rightStyle = CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Spacing).LeftStyle
-                            If Not _allowColumnResize Then rightLineColor = CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Spacing).LeftColor
+                            If Not _blackAndWhite Then rightLineColor = CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Spacing).LeftColor
                         ElseIf CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(nextCol)).Spacing).TopStyle <> LineStyle.None Then
                             rightStyle = CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(nextCol)).Spacing).TopStyle
-                            If Not _allowColumnResize Then rightLineColor = CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(nextCol)).Spacing).TopColor
+                            If Not _blackAndWhite Then rightLineColor = CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(nextCol)).Spacing).TopColor
                         End If
 
                         Select Case rightStyle
@@ -655,7 +655,7 @@ Partial Public Class grdView
                             Case LineStyle.Dot
                                 DrawDashedLine(g, _headerBounds.Right - 1, posY - rowGap, _headerBounds.Right - 1, posY + _rows(_rowOrder(rowIndex)).Width * zoomFactor, rightLineColor)
                             Case LineStyle.None
-                                If _printBlackAndWhite Then
+                                If _printGridLines Then
                                     If _gridLines = RenteTia.GridLines.Both OrElse _gridLines = RenteTia.GridLines.Vertical Then
                                         If rowIndex = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow Then
                                             g.DrawLine(New Pen(gridPenColor, 2), _headerBounds.Right, posY, _headerBounds.Right, posY + _rows(_rowOrder(rowIndex)).Width * zoomFactor - bottomLineSize)
@@ -676,7 +676,7 @@ Partial Public Class grdView
                 For rowIndex = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow
                     If Not _rows(_rowOrder(rowIndex)).IsHidden And Not (_rows(_rowOrder(rowIndex)).Width = 0) Then
                         If CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Spacing).LeftStyle <> LineStyle.None Then
-                            If _allowColumnResize Then
+                            If _blackAndWhite Then
                                 rightLineColor = Color.Black
                             Else
                                 rightLineColor = CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Spacing).LeftColor
@@ -690,7 +690,7 @@ Partial Public Class grdView
                                     DrawDashedLine(g, _headerBounds.Right - 1, posY, _headerBounds.Right - 1, posY + _rows(_rowOrder(rowIndex)).Width * zoomFactor, rightLineColor)
                             End Select
                         Else
-                            If _printBlackAndWhite Then
+                            If _printGridLines Then
                                 If _gridLines = RenteTia.GridLines.Both OrElse _gridLines = RenteTia.GridLines.Vertical Then g.DrawLine(New Pen(gridPenColor, 2), _headerBounds.Right, posY, _headerBounds.Right, posY + _rows(_rowOrder(rowIndex)).Width * zoomFactor)
                             End If
                         End If
@@ -701,7 +701,7 @@ Partial Public Class grdView
         End If
 
         If CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).InnerHorizontalStyle <> LineStyle.None Then
-            If _allowColumnResize Then
+            If _blackAndWhite Then
                 diagUpColor = Color.Black
             Else
                 diagUpColor = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).HorizontalColor
@@ -716,7 +716,7 @@ Partial Public Class grdView
             End Select
         End If
         If CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).InnerVerticalStyle <> LineStyle.None Then
-            If _allowColumnResize Then
+            If _blackAndWhite Then
                 diagDownColor = Color.Black
             Else
                 diagDownColor = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).VerticalColor
@@ -734,7 +734,7 @@ Partial Public Class grdView
         If (sides And BorderSides.PrintPreview) = BorderSides.PrintPreview Then
             If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset = -1 Then
                 If CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).TopStyle <> LineStyle.None Then
-                    If _allowColumnResize Then
+                    If _blackAndWhite Then
                         edgeColor = Color.Black
                     Else
                         edgeColor = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).TopColor
@@ -748,7 +748,7 @@ Partial Public Class grdView
                             DrawDashedLine(g, _headerBounds.Left, _headerBounds.Top, _headerBounds.Left, _headerBounds.Bottom, edgeColor)
                     End Select
                 Else
-                    If _printBlackAndWhite Then
+                    If _printGridLines Then
                         If _gridLines = RenteTia.GridLines.Both OrElse _gridLines = RenteTia.GridLines.Vertical Then g.DrawLine(New Pen(gridPenColor, 2), _headerBounds.Left, _headerBounds.Top, _headerBounds.Left, _headerBounds.Bottom)
                     End If
                 End If
@@ -758,7 +758,7 @@ Partial Public Class grdView
                 For rowIndex = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow
                     If Not _rows(_rowOrder(rowIndex)).IsHidden And Not (_rows(_rowOrder(rowIndex)).Width = 0) Then
                         If CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Spacing).TopStyle <> LineStyle.None Then
-                            If _allowColumnResize Then
+                            If _blackAndWhite Then
                                 edgeColor = Color.Black
                             Else
                                 edgeColor = CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Spacing).TopColor
@@ -772,7 +772,7 @@ Partial Public Class grdView
                                     DrawDashedLine(g, _headerBounds.Left, posY, _headerBounds.Left, posY + _rows(_rowOrder(rowIndex)).Width * zoomFactor, edgeColor)
                             End Select
                         Else
-                            If _printBlackAndWhite Then
+                            If _printGridLines Then
                                 If _gridLines = RenteTia.GridLines.Both OrElse _gridLines = RenteTia.GridLines.Vertical Then g.DrawLine(New Pen(gridPenColor, 2), _headerBounds.Left, posY, _headerBounds.Left, posY + _rows(_rowOrder(rowIndex)).Width * zoomFactor)
                             End If
                         End If
@@ -785,7 +785,7 @@ Partial Public Class grdView
         If (sides And BorderSides.Print) = BorderSides.Print Then
             If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset = -1 Then
                 If CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).BottomStyle <> LineStyle.None Then
-                    If _allowColumnResize Then
+                    If _blackAndWhite Then
                         topLineColor = Color.Black
                     Else
                         topLineColor = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).BottomColor
@@ -799,7 +799,7 @@ Partial Public Class grdView
                             DrawDashedLine(g, _headerBounds.Left, _headerBounds.Top, _headerBounds.Right, _headerBounds.Top, topLineColor)
                     End Select
                 Else
-                    If _printBlackAndWhite Then
+                    If _printGridLines Then
                         If _gridLines = RenteTia.GridLines.Both OrElse _gridLines = RenteTia.GridLines.Horizontal Then g.DrawLine(New Pen(gridPenColor, 2), _headerBounds.Left, _headerBounds.Top, _headerBounds.Right, _headerBounds.Top)
                     End If
                 End If
@@ -809,7 +809,7 @@ Partial Public Class grdView
                 For colIndex = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn
                     If Not _columns(_columnOrder(colIndex)).IsHidden And Not (_columns(_columnOrder(colIndex)).Height = 0) Then
                         If CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Spacing).BottomStyle <> LineStyle.None Then
-                            If _allowColumnResize Then
+                            If _blackAndWhite Then
                                 topLineColor = Color.Black
                             Else
                                 topLineColor = CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Spacing).BottomColor
@@ -823,7 +823,7 @@ Partial Public Class grdView
                                     DrawDashedLine(g, posX, _headerBounds.Top, posX + _columns(_columnOrder(colIndex)).Height * zoomFactor, _headerBounds.Top, topLineColor)
                             End Select
                         Else
-                            If _printBlackAndWhite Then
+                            If _printGridLines Then
                                 If _gridLines = RenteTia.GridLines.Both OrElse _gridLines = RenteTia.GridLines.Horizontal Then g.DrawLine(New Pen(gridPenColor, 2), posX, _headerBounds.Top, posX + _columns(_columnOrder(colIndex)).Height * zoomFactor, _headerBounds.Top)
                             End If
                         End If

@@ -6,27 +6,27 @@ Imports RTF = System.Windows.Forms.RichTextBox
 Partial Public Class grdView
     Inherits System.Windows.Forms.Control
 
-    Private _allowColumnResize As Boolean
+    Private _blackAndWhite As Boolean
 
     Private _printScale As Integer
 
-    Private _printFooterHeight As Integer
+    Private _firstPageNumber As Integer
+
+    Private _centerHorizontally As Boolean
+
+    Private _centerVertically As Boolean
+
+    Private _printFixedRow As Boolean
+
+    Private _printFixedColumn As Boolean
 
     Private _printGridLines As Boolean
 
-    Private _printHeaders As Boolean
+    Private _printTitleRows As Integer
 
-    Private _printCenterHorizontally As Boolean
+    Private _printTitleColumns As Integer
 
-    Private _printCenterVertically As Boolean
-
-    Private _printBlackAndWhite As Boolean
-
-    Private _extraColumns As Integer
-
-    Private _extraRows As Integer
-
-    Private _autoScale As Boolean
+    Private _fitPaper As Boolean
 
     Friend ReadOnly Property SelectionLastCol() As Integer
         Get
@@ -328,10 +328,10 @@ Partial Public Class grdView
 
     Friend Property BlackAndWhite() As Boolean
         Get
-            Return _allowColumnResize
+            Return _blackAndWhite
         End Get
         Set(ByVal value As Boolean)
-            _allowColumnResize = value
+            _blackAndWhite = value
         End Set
     End Property
 
@@ -362,10 +362,10 @@ Partial Public Class grdView
 
     Friend Property FitPaper() As Boolean
         Get
-            Return _autoScale
+            Return _fitPaper
         End Get
         Set(ByVal value As Boolean)
-            _autoScale = value
+            _fitPaper = value
         End Set
     End Property
 
@@ -380,14 +380,14 @@ Partial Public Class grdView
 
     Friend Property FirstPageNumber() As Integer
         Get
-            Return _printFooterHeight
+            Return _firstPageNumber
         End Get
         Set(ByVal value As Integer)
-            ' A negative height is stored as 0, so _printFooterHeight is never negative.
+            ' A negative number is stored as 0, so _firstPageNumber is never negative.
             If value < 0 Then
                 value = 0
             End If
-            _printFooterHeight = value
+            _firstPageNumber = value
         End Set
     End Property
 
@@ -413,19 +413,19 @@ Partial Public Class grdView
 
     Friend Property CenterHorizontally() As Boolean
         Get
-            Return _printGridLines
+            Return _centerHorizontally
         End Get
         Set(ByVal value As Boolean)
-            _printGridLines = value
+            _centerHorizontally = value
         End Set
     End Property
 
     Friend Property CenterVertically() As Boolean
         Get
-            Return _printHeaders
+            Return _centerVertically
         End Get
         Set(ByVal value As Boolean)
-            _printHeaders = value
+            _centerVertically = value
         End Set
     End Property
 
@@ -440,34 +440,34 @@ Partial Public Class grdView
 
     Friend Property PrintFixedRow() As Boolean
         Get
-            Return _printCenterHorizontally
+            Return _printFixedRow
         End Get
         Set(ByVal value As Boolean)
-            _printCenterHorizontally = value
+            _printFixedRow = value
         End Set
     End Property
 
     Friend Property PrintFixedColumn() As Boolean
         Get
-            Return _printCenterVertically
+            Return _printFixedColumn
         End Get
         Set(ByVal value As Boolean)
-            _printCenterVertically = value
+            _printFixedColumn = value
         End Set
     End Property
 
     Friend Property PrintGridlines() As Boolean
         Get
-            Return _printBlackAndWhite
+            Return _printGridLines
         End Get
         Set(ByVal value As Boolean)
-            _printBlackAndWhite = value
+            _printGridLines = value
         End Set
     End Property
 
     Friend Property PrintTitleRows() As Integer
         Get
-            Return _extraColumns
+            Return _printTitleRows
         End Get
         Set(ByVal value As Integer)
             If value >= 0 Then
@@ -489,14 +489,14 @@ Partial Public Class grdView
                         End If
                     Next
                 End If
-                _extraColumns = value
+                _printTitleRows = value
             End If
         End Set
     End Property
 
     Friend Property PrintTitleColumns() As Integer
         Get
-            Return _extraRows
+            Return _printTitleColumns
         End Get
         Set(ByVal value As Integer)
             If value >= 0 Then
@@ -515,7 +515,7 @@ Partial Public Class grdView
                         End If
                     Next
                 End If
-                _extraRows = value
+                _printTitleColumns = value
             End If
         End Set
     End Property

@@ -317,8 +317,8 @@ Partial Public Class grdView
         _paperSize.RawKind = 9
         _landscape = False
         _printScale = 100
-        _autoScale = False
-        _printFooterHeight = 1
+        _fitPaper = False
+        _firstPageNumber = 1
         _documentName = "RenteTia Document"
         _leftMargin = 2.0F
         _topMargin = 3.0F
