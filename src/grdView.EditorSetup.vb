@@ -11,14 +11,14 @@ Partial Public Class grdView
 
 #Region "Private"
 
-	Private Function StartEdit(ByVal editMode As DrawMode2, ByVal keyChar As Char, ByVal typedText As String) As Boolean
+	Private Function StartEdit(ByVal editMode As EditStartMode, ByVal keyChar As Char, ByVal typedText As String) As Boolean
 		' Backspace (code 8) or a held Ctrl key never opens an editor, so those keys stay with the
 		' grid's own handling.
 		If Asc(keyChar) = 8 Or (Control.ModifierKeys And Keys.Control) = Keys.Control Then Return False
 		' While the mouse button is down, editing starts only if a combo drop-down is already
 		' open.
 		If _comboDropped2 = False Then If IsMouseDown = True Then Return False
-		If DragMode = DragKind.Number Or DragMode = DragKind.[Boolean] Then Return False
+		If DragMode = DragKind.ColumnResize Or DragMode = DragKind.RowResize Then Return False
 		If _rowCount = 0 Then Return False
 		If _columnCount = 0 Then Return False
 		' Rows below _firstRow are header rows, so a count equal to _firstRow means there is no
@@ -44,9 +44,9 @@ Partial Public Class grdView
 		If _autoRedraw = True Then RedrawGrid(True)
 		_charHandled = False : _clickPending = False
 		Dim cellValue As Object
-		' Text3 keeps the cell's existing value. The other modes start from Nothing, so typing
+		' ExistingValue keeps the cell's existing value. The other modes start from Nothing, so typing
 		' replaces the content, unless the column is selected or the cell is on the new row.
-		If editMode = DrawMode2.Text3 Then
+		If editMode = EditStartMode.ExistingValue Then
 			If HasNewRow = True Then
 				' On the new row the caption is read directly, even in virtual mode, so
 				' CellValueNeeded is not raised for it.
@@ -128,18 +128,18 @@ Partial Public Class grdView
 				textBox.KeyFromGrid = False
 				ConfigureEditor(_currentCell.Row, _currentCell.Column, CellType.TextBox)
 				textBox.Visible = True
-				If editMode = DrawMode2.Text3 Then
+				If editMode = EditStartMode.ExistingValue Then
 					If cellValue Is Nothing Then
 						textBox.Text = String.Empty
 					Else
 						textBox.Text = cellValue.ToString()
 					End If
 					textBox.SelectionStart = _editSelectionStart : textBox.SelectionLength = _editSelectionLength
-					' Text3 sets the edit flags after the text is filled. The key-driven branches
+					' ExistingValue sets the edit flags after the text is filled. The key-driven branches
 					' set them before raising KeyDownEdit, so handlers see the grid already
 					' editing.
 					_isEditing = True : _comboDropped = True
-				ElseIf editMode = DrawMode2.Html Then
+				ElseIf editMode = EditStartMode.TypedKey Then
 					textBox.Text = ""
 					_isEditing = True : _comboDropped = True
 					Dim keyArgs As New KeyEditEventArgs(_currentCell.Row, _currentCell.Column, _lastKeyData)
@@ -188,7 +188,7 @@ Partial Public Class grdView
 				' Only the DropDown style accepts typed text. Other styles still raise the key
 				' events, but the combo shows cellValue instead of the typed characters.
 				If combo.DropDownStyle = DropDownStyle.DropDown Then
-					If editMode = DrawMode2.Text3 Then
+					If editMode = EditStartMode.ExistingValue Then
 						If cellValue Is Nothing Then
 							combo.Text = String.Empty
 						Else
@@ -196,7 +196,7 @@ Partial Public Class grdView
 						End If
 						combo.SelectionStart = _editSelectionStart : combo.SelectionLength = _editSelectionLength
 						_isEditing = True : _comboDropped = True
-					ElseIf editMode = DrawMode2.Html Then
+					ElseIf editMode = EditStartMode.TypedKey Then
 						combo.Text = ""
 						_isEditing = True : _comboDropped = True
 						Dim keyArgs As New KeyEditEventArgs(_currentCell.Row, _currentCell.Column, _lastKeyData)
@@ -223,7 +223,7 @@ Partial Public Class grdView
 						Next i
 					End If
 				Else
-					If editMode = DrawMode2.Text3 Then
+					If editMode = EditStartMode.ExistingValue Then
 						If cellValue Is Nothing Then
 							combo.Text = String.Empty
 						Else
@@ -231,7 +231,7 @@ Partial Public Class grdView
 						End If
 						combo.SelectionStart = _editSelectionStart : combo.SelectionLength = _editSelectionLength
 						_isEditing = True : _comboDropped = True
-					ElseIf editMode = DrawMode2.Html Then
+					ElseIf editMode = EditStartMode.TypedKey Then
 						Dim keyArgs As New KeyEditEventArgs(_currentCell.Row, _currentCell.Column, _lastKeyData)
 						RaiseEvent KeyDownEdit(Me, keyArgs)
 						Dim pressArgs As New KeyPressEditEventArgs(_currentCell.Row, _currentCell.Column, keyChar)
@@ -274,7 +274,7 @@ Partial Public Class grdView
 				' ButtonLocked is set by ConfigureEditor from the grid flag or the column's
 				' IsLocked, so that call must come before this check.
 				If buttonBox.ButtonLocked = False Then
-					If editMode = DrawMode2.Text3 Then
+					If editMode = EditStartMode.ExistingValue Then
 						If cellValue Is Nothing Then
 							buttonBox.Text = String.Empty
 						Else
@@ -282,7 +282,7 @@ Partial Public Class grdView
 						End If
 						buttonBox.SelectionStart = _editSelectionStart : buttonBox.SelectionLength = _editSelectionLength
 						_isEditing = True : _comboDropped = True
-					ElseIf editMode = DrawMode2.Html Then
+					ElseIf editMode = EditStartMode.TypedKey Then
 						buttonBox.Text = ""
 						_isEditing = True : _comboDropped = True
 						Dim keyArgs As New KeyEditEventArgs(_currentCell.Row, _currentCell.Column, _lastKeyData)
@@ -313,7 +313,7 @@ Partial Public Class grdView
 				Else
 					' A locked button box raises the key events but fills in cellValue, so typed
 					' characters never reach it.
-					If editMode = DrawMode2.Text3 Then
+					If editMode = EditStartMode.ExistingValue Then
 						If cellValue Is Nothing Then
 							buttonBox.Text = String.Empty
 						Else
@@ -321,7 +321,7 @@ Partial Public Class grdView
 						End If
 						buttonBox.SelectionStart = _editSelectionStart : buttonBox.SelectionLength = _editSelectionLength
 						_isEditing = True : _comboDropped = True
-					ElseIf editMode = DrawMode2.Html Then
+					ElseIf editMode = EditStartMode.TypedKey Then
 						Dim keyArgs As New KeyEditEventArgs(_currentCell.Row, _currentCell.Column, _lastKeyData)
 						RaiseEvent KeyDownEdit(Me, keyArgs)
 						Dim pressArgs As New KeyPressEditEventArgs(_currentCell.Row, _currentCell.Column, keyChar)
@@ -361,7 +361,7 @@ Partial Public Class grdView
 				dateEditor.DateSeparator = _dateSeparatorText
 				ConfigureEditor(_currentCell.Row, _currentCell.Column, CellType.Calendar)
 				dateEditor.Visible = True
-				If editMode = DrawMode2.Text3 Then
+				If editMode = EditStartMode.ExistingValue Then
 					' A value that IsDate rejects clears the editor instead of being assigned.
 					If cellValue Is Nothing OrElse IsDate(cellValue) = False Then
 						dateEditor.Clear("")
@@ -369,7 +369,7 @@ Partial Public Class grdView
 						dateEditor.Value = cellValue.ToString()
 					End If
 					_isEditing = True : _comboDropped = True
-				ElseIf editMode = DrawMode2.Html Then
+				ElseIf editMode = EditStartMode.TypedKey Then
 					dateEditor.Clear("")
 					_isEditing = True : _comboDropped = True
 					Dim keyArgs As New KeyEditEventArgs(_currentCell.Row, _currentCell.Column, _lastKeyData)

@@ -193,7 +193,7 @@ Partial Public Class grdView
         End If
         ' With free selection and no focus rectangle, landing on a cell opens its editor at once.
         If _selectionMode = SelectionMode.Free AndAlso _focusRectMode = FocusRectMode.None Then
-            StartEdit(DrawMode2.Text3, ChrW(0), Nothing)
+            StartEdit(EditStartMode.ExistingValue, ChrW(0), Nothing)
         End If
         Return True
     End Function
@@ -278,7 +278,7 @@ Partial Public Class grdView
             RaiseEvent AfterSelectionChange(Me, New AfterSelectionChangeEventArgs(selection.StartRow, selection.StartColumn, selection.EndRow, selection.EndColumn))
         End If
         If _selectionMode = SelectionMode.Free AndAlso _focusRectMode = FocusRectMode.None Then
-            StartEdit(DrawMode2.Text3, ChrW(0), Nothing)
+            StartEdit(EditStartMode.ExistingValue, ChrW(0), Nothing)
         End If
         Return True
     End Function
@@ -696,7 +696,7 @@ Partial Public Class grdView
             End If
             EnsureVisible(newRow, newCol)
             If _selectionMode = SelectionMode.Free AndAlso _focusRectMode = FocusRectMode.None Then
-                StartEdit(DrawMode2.Text3, ChrW(0), Nothing)
+                StartEdit(EditStartMode.ExistingValue, ChrW(0), Nothing)
             End If
         End If
     End Sub

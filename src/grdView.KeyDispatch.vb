@@ -100,7 +100,7 @@ Partial Public Class grdView
     ''' </summary>
     Protected Overrides Sub OnKeyPress(ByVal e As KeyPressEventArgs)
         MyBase.OnKeyPress(e)
-        StartEdit(DrawMode2.Html, e.KeyChar, Nothing)
+        StartEdit(EditStartMode.TypedKey, e.KeyChar, Nothing)
     End Sub
 
 #End Region

@@ -464,7 +464,7 @@ Partial Public Class grdView
 		End If
 		' In Free mode with no focus rectangle, the new cell goes straight into edit mode.
 		If Not extend AndAlso _selectionMode = RenteTia.SelectionMode.Free AndAlso _focusRectMode = FocusRectMode.None Then
-			StartEdit(DrawMode2.Text3, ChrW(0), Nothing)
+			StartEdit(EditStartMode.ExistingValue, ChrW(0), Nothing)
 		End If
 		EnsureVisible(newRow, newCol)
 		Return True
@@ -559,7 +559,7 @@ Partial Public Class grdView
 			RaiseEvent AfterSelectionChange(Me, New AfterSelectionChangeEventArgs(selection.StartRow, selection.StartColumn, selection.EndRow, selection.EndColumn))
 		End If
 		If _selectionMode = RenteTia.SelectionMode.Free AndAlso _focusRectMode = FocusRectMode.None Then
-			StartEdit(DrawMode2.Text3, ChrW(0), Nothing)
+			StartEdit(EditStartMode.ExistingValue, ChrW(0), Nothing)
 		End If
 		Return True
 	End Function
@@ -651,7 +651,7 @@ Partial Public Class grdView
 			RaiseEvent AfterSelectionChange(Me, New AfterSelectionChangeEventArgs(selection.StartRow, selection.StartColumn, selection.EndRow, selection.EndColumn))
 		End If
 		If _selectionMode = RenteTia.SelectionMode.Free AndAlso _focusRectMode = FocusRectMode.None Then
-			StartEdit(DrawMode2.Text3, ChrW(0), Nothing)
+			StartEdit(EditStartMode.ExistingValue, ChrW(0), Nothing)
 		End If
 		Return True
 	End Function

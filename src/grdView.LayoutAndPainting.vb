@@ -543,8 +543,8 @@ Partial Public Class grdView
 
         If _hoverCell.Width = row AndAlso _hoverCell.Height = col Then state = HeaderState.Manual
         If _highlightHeaders AndAlso IsHeaderSelected(row, col) Then state = HeaderState.FitHeight
-        If IsMouseDown AndAlso ((DragMode = DragKind.Text2 AndAlso horizontal AndAlso col = CurrentCell.Height) OrElse
-                                (DragMode = DragKind.[Date] AndAlso col < _firstColumn AndAlso row = CurrentCell.Width)) Then
+        If IsMouseDown AndAlso ((DragMode = DragKind.ColumnHeaderDrag AndAlso horizontal AndAlso col = CurrentCell.Height) OrElse
+                                (DragMode = DragKind.RowHeaderDrag AndAlso col < _firstColumn AndAlso row = CurrentCell.Width)) Then
             state = HeaderState.FitWidth
         End If
 

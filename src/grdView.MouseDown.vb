@@ -111,7 +111,7 @@ Partial Public Class grdView
                     ColumnResizeStart = _emptyIndex
                     If Not UseWaitCursor Then Cursor = Cursors.No
                 Else
-                    DragMode = DragKind.Number
+                    DragMode = DragKind.ColumnResize
                     ' The resize starts from the column's current Height value, which is also
                     ' what the helper tooltip shows.
                     ColumnResizeDelta = _columns(_columnOrder(ColumnResizeStart)).Height
@@ -141,7 +141,7 @@ Partial Public Class grdView
                     RowResizeStart = _emptyIndex
                     If Not UseWaitCursor Then Cursor = Cursors.No
                 Else
-                    DragMode = DragKind.[Boolean]
+                    DragMode = DragKind.RowResize
                     ' The row resize starts from the row's current Width value.
                     RowResizeDelta = _rows(_rowOrder(RowResizeStart)).Width
                     DrawVerticalDashes(DragBuffer.Graphics, 0, RowResizeEdge - 1, ResizeLimit.X, False, True, False)
@@ -293,7 +293,7 @@ Partial Public Class grdView
 
             ElseIf mouseRow < _firstRow AndAlso mouseCol >= _firstColumn AndAlso _rowCount <> _firstRow AndAlso _columnCount <> _firstColumn Then
                 ' User clicked on a column header
-                DragMode = DragKind.Text2
+                DragMode = DragKind.ColumnHeaderDrag
                 _charHandled = False
                 _clickPending = True
                 If _hoverCell.Width <> _emptyIndex AndAlso _hoverCell.Height <> _emptyIndex Then
@@ -715,7 +715,7 @@ Partial Public Class grdView
 
             ElseIf mouseRow < _firstRow AndAlso mouseCol >= _firstColumn AndAlso (_rowCount = _firstRow OrElse _columnCount = _firstColumn) Then
                 ' Column header of an empty grid
-                DragMode = DragKind.Text2
+                DragMode = DragKind.ColumnHeaderDrag
                 If _reorderMode = ReorderMode.Columns OrElse _reorderMode = ReorderMode.Both Then
                     IsMouseDown = False
                     If TimerRunningFlags(_dragStartCode) Then StopTimer(_dragStartCode)
@@ -735,7 +735,7 @@ Partial Public Class grdView
 
             ElseIf mouseCol < _firstColumn AndAlso mouseRow >= _firstRow AndAlso _rowCount <> _firstRow AndAlso _columnCount <> _firstColumn Then
                 ' User clicked on a row header
-                DragMode = DragKind.[Date]
+                DragMode = DragKind.RowHeaderDrag
                 ' The row header sets _charHandled True and _clickPending False, the reverse
                 ' of the column header.
                 _charHandled = True
@@ -1267,7 +1267,7 @@ Partial Public Class grdView
 
             ElseIf mouseCol < _firstColumn AndAlso mouseRow >= _firstRow AndAlso (_rowCount = _firstRow OrElse _columnCount = _firstColumn) Then
                 ' Row header of an empty grid
-                DragMode = DragKind.[Date]
+                DragMode = DragKind.RowHeaderDrag
                 If _reorderMode = ReorderMode.Rows OrElse _reorderMode = ReorderMode.Both Then
                     IsMouseDown = False
                     If TimerRunningFlags(_dragStartCode) Then StopTimer(_dragStartCode)
@@ -1288,7 +1288,7 @@ Partial Public Class grdView
 
             ElseIf mouseRow >= _firstRow AndAlso mouseCol >= _firstColumn AndAlso _rowCount <> _firstRow AndAlso _columnCount <> _firstColumn Then
                 ' User clicked on a regular cell
-                DragMode = DragKind.Picture
+                DragMode = DragKind.CellDrag
                 _clickPending = False
                 _charHandled = False
                 IsScrollingUp = False

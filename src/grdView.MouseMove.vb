@@ -586,7 +586,7 @@ Partial Public Class grdView
             End If
         Else
             If e.Button = Windows.Forms.MouseButtons.Left AndAlso DragMode <> DragKind.Empty Then
-                If DragMode = DragKind.Number Then
+                If DragMode = DragKind.ColumnResize Then
                     ' Column resize feedback. The dashed line is clamped to the client area.
                     ' Left of the starting edge the delta is held at 1. For example, an edge
                     ' at 200 and e.X at 260 give a delta of 60.
@@ -616,7 +616,7 @@ Partial Public Class grdView
                             End If
                         End If
                     End If
-                ElseIf DragMode = DragKind.[Boolean] Then
+                ElseIf DragMode = DragKind.RowResize Then
                     ' Row resize feedback, the same as for columns but on Y and
                     ' ClientBounds.Bottom.
                     If RowResizeStart <> _emptyIndex Then
@@ -655,7 +655,7 @@ Partial Public Class grdView
 
                         If blnThrottled = False Then LastTickCount = GetTickCount()
 
-                        If DragMode = DragKind.Text2 AndAlso blnThrottled = False Then
+                        If DragMode = DragKind.ColumnHeaderDrag AndAlso blnThrottled = False Then
                             ' A column dragged out of the frozen range onto scrollable columns
                             ' scrolls back to the minimum once, and IsScrollingLeft is then
                             ' cleared.
@@ -737,7 +737,7 @@ Partial Public Class grdView
                                     DragBuffer.Render(gfx)
                                 End Using
                             End If
-                        ElseIf DragMode = DragKind.[Date] AndAlso blnThrottled = False Then
+                        ElseIf DragMode = DragKind.RowHeaderDrag AndAlso blnThrottled = False Then
                             ' Row reorder mirrors the column reorder above, using Y, the
                             ' vertical scroll bar and _fixedRowCount.
                             If IsScrollingUp AndAlso CurrentCell.Width < _firstRow + _fixedRowCount AndAlso intRow >= _firstRow + _fixedRowCount AndAlso VerticalScrollEnabled AndAlso _verticalScrollBar.Value > _verticalScrollBar.Mininum Then

@@ -73,7 +73,7 @@ Partial Public Class grdView
         cage = New RenteTia.CellRange
 
         If DragMode <> DragKind.Empty Then
-            If DragMode = DragKind.Number AndAlso ColumnResizeStart <> _emptyIndex Then
+            If DragMode = DragKind.ColumnResize AndAlso ColumnResizeStart <> _emptyIndex Then
                 ' The resize guide is drawn into DragBuffer and rendered to the screen before any
                 ' width changes.
                 DrawVerticalDashes(DragBuffer.Graphics, e.X, 0, ResizeLimit.Y, True, False, True)
@@ -109,7 +109,7 @@ Partial Public Class grdView
                     End If
                 End If
                 RaiseEvent AfterUserResize(Me, New CellEventArgs(-1, ColumnResizeStart))
-            ElseIf DragMode = DragKind.[Boolean] AndAlso RowResizeStart <> _emptyIndex Then
+            ElseIf DragMode = DragKind.RowResize AndAlso RowResizeStart <> _emptyIndex Then
                 DrawVerticalDashes(DragBuffer.Graphics, 0, e.Y, ResizeLimit.X, False, False, True)
                 DrawHorizontalDashes(DragBuffer.Graphics, 0, e.Y, ResizeLimit.X, False, False, True)
                 Using gfx As Graphics = CreateGraphics()
@@ -157,7 +157,7 @@ Partial Public Class grdView
                 RaiseEvent AfterUserResize(Me, New CellEventArgs(RowResizeStart, -1))
                 '-----------------------SPLITAB
             ElseIf IsMouseDown Then
-                If DragMode = DragKind.Text2 Then
+                If DragMode = DragKind.ColumnHeaderDrag Then
                     DrawColumnDropMarker(DragBuffer.Graphics, 0, 0, 0, 0, False, True)
                     Using gfx As Graphics = CreateGraphics()
                         DragBuffer.Render(gfx)
@@ -229,7 +229,7 @@ Partial Public Class grdView
                         RedrawGrid(True)
                     End If
                     RaiseEvent AfterMoveColumn(Me, New AfterMoveColumnEventArgs(CurrentCell.Height, SplitTargetCell.Height))
-                ElseIf DragMode = DragKind.[Date] Then
+                ElseIf DragMode = DragKind.RowHeaderDrag Then
                     DrawRowDropMarker(DragBuffer.Graphics, 0, 0, 0, 0, False, True)
                     Using gfx As Graphics = CreateGraphics()
                         DragBuffer.Render(gfx)
@@ -299,8 +299,8 @@ Partial Public Class grdView
                 End If
 
                 '-------------------------------SPLITABSONU
-            ElseIf DragMode = DragKind.Picture Then
-                ' A Picture drag ends by applying the cell action at the release point, which may
+            ElseIf DragMode = DragKind.CellDrag Then
+                ' A CellDrag ends by applying the cell action at the release point, which may
                 ' differ from the press point.
                 ProcessCellAction(OrrDosya, Orsutun, EditAction.[On])
             End If
@@ -412,8 +412,8 @@ Partial Public Class grdView
 
 
             If IsMouseDown Then Exit Sub
-            If DragMode = DragKind.Number Then Exit Sub
-            If DragMode = DragKind.[Boolean] Then Exit Sub
+            If DragMode = DragKind.ColumnResize Then Exit Sub
+            If DragMode = DragKind.RowResize Then Exit Sub
             If VerticalScrollEnabled = False Then Exit Sub
             StopTimer(HoverTimerId)
             StopTimer(ToolTipTimerId)

@@ -922,11 +922,11 @@ Partial Public Class grdView
 
     Private Enum DragKind As Integer
         Empty = 0
-        Text2 = 1
-        Number = 2
-        [Date] = 3
-        [Boolean] = 4
-        Picture = 5
+        ColumnHeaderDrag = 1
+        ColumnResize = 2
+        RowHeaderDrag = 3
+        RowResize = 4
+        CellDrag = 5
     End Enum
 
     Private Enum CellMergeMode As Integer
@@ -936,10 +936,10 @@ Partial Public Class grdView
         Both = 3
     End Enum
 
-    Private Enum DrawMode2 As Integer
-        Text3 = 0
-        Html = 1
-        Csv = 2
+    Private Enum EditStartMode As Integer
+        ExistingValue = 0
+        TypedKey = 1
+        ImeText = 2
     End Enum
 
     Private Enum BorderEdge As Integer

@@ -589,7 +589,7 @@ finded:
     End Sub
 #Region "Edit Control"
     Public Overridable Function BeginEdit() As Boolean
-        StartEdit(DrawMode2.Text3, ChrW(0), Nothing)
+        StartEdit(EditStartMode.ExistingValue, ChrW(0), Nothing)
 
         ' False when StartEdit did not leave an editor open.
         Return _isEditing

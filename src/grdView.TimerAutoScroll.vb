@@ -235,7 +235,7 @@ Partial Public Class grdView
             ' the timer is one-shot and is stopped below.
             If _dragMousePosition.X = mousePoint.X AndAlso _dragMousePosition.Y = mousePoint.Y Then
 
-                If DragMode = DragKind.Text2 OrElse DragMode = DragKind.[Date] Then
+                If DragMode = DragKind.ColumnHeaderDrag OrElse DragMode = DragKind.RowHeaderDrag Then
 
                     _dragMousePosition = PointToClient(mousePoint)
                     CurrentCell.Width = GetRowAt(_dragMousePosition.Y)
@@ -246,10 +246,10 @@ Partial Public Class grdView
 
                     IsMouseDown = True
 
-                    If DragMode = DragKind.Text2 Then
+                    If DragMode = DragKind.ColumnHeaderDrag Then
                         DrawColumnDropMarker(DragBuffer.Graphics, -50, 0, -50, 0, True, False)
 
-                    ElseIf DragMode = DragKind.[Date] Then
+                    ElseIf DragMode = DragKind.RowHeaderDrag Then
                         DrawRowDropMarker(DragBuffer.Graphics, 0, -50, 0, -50, True, False)
 
                     End If
@@ -401,9 +401,9 @@ Partial Public Class grdView
 
             ' Auto Scroll
             Select Case DragMode
-                Case DragKind.Text2 : UpdateHorizontalSelection()
-                Case DragKind.[Date] : UpdateVerticalSelection()
-                Case DragKind.Picture : UpdateSelection()
+                Case DragKind.ColumnHeaderDrag : UpdateHorizontalSelection()
+                Case DragKind.RowHeaderDrag : UpdateVerticalSelection()
+                Case DragKind.CellDrag : UpdateSelection()
             End Select
 
         End If

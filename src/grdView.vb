@@ -57,7 +57,7 @@ Partial Public Class grdView
                     If iLen > 0 Then
                         sBuffer = Space(iLen)
                         Call modWin32API.ImmGetCompositionStringW(_imeContext, 2048, sBuffer, iLen)
-                        Call StartEdit(DrawMode2.Csv, ChrW(0), Trim(sBuffer))
+                        Call StartEdit(EditStartMode.ImeText, ChrW(0), Trim(sBuffer))
                     End If
                 End If
 
