@@ -45,7 +45,7 @@ Partial Public Class grdView
         Dim bMerged As Boolean = False
         Dim drawfocusrect As Boolean = False
 
-        Dim cellcotent As Object
+        Dim cellContent As Object
 
         Dim ce As CellPaintingEventArgs
         Dim BackColor As Color
@@ -56,13 +56,13 @@ Partial Public Class grdView
 
         Dim fmt As String
 
-        Dim ew As Boolean
+        Dim wordWrap As Boolean
 
-        Dim ctp As CellType
+        Dim cellKind As CellType
 
         Dim imageIndex As Integer
 
-        Dim e11 As CellValueEventArgs
+        Dim valueArgs As CellValueEventArgs
 
 
         ' bMerged is set when this cell and the current cell share one merged range, meaning the
@@ -472,40 +472,40 @@ jump:
             ta = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).TextAlign
             pa = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).PictureAlign
             fmt = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).Format
-            ew = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).WordWrap
+            wordWrap = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).WordWrap
             imageIndex = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Indent
-            ctp = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).Kind
+            cellKind = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).Kind
         Else
             ta = _columns(_columnOrder(col)).TextAlign
             pa = _columns(_columnOrder(col)).PictureAlign
             fmt = _columns(_columnOrder(col)).Format
-            ew = _columns(_columnOrder(col)).WordWrap
+            wordWrap = _columns(_columnOrder(col)).WordWrap
             imageIndex = _columns(_columnOrder(col)).Indent
-            ctp = _columns(_columnOrder(col)).Kind
+            cellKind = _columns(_columnOrder(col)).Kind
         End If
 
 
         ' The new-row placeholder shows the Caption stored in the row itself, ahead of any bound
         ' or virtual value.
         If HasNewRow AndAlso row = _rowCount - 1 Then
-            cellcotent = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Caption
+            cellContent = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Caption
         ElseIf _columns(_columnOrder(col)).IsSelected Then
-            cellcotent = GetCellValue(row, col)
+            cellContent = GetCellValue(row, col)
         ElseIf IsVirtualMode Then
 
-            e11 = New CellValueEventArgs(row, col)
-            RaiseEvent CellValueNeeded(Me, e11)
+            valueArgs = New CellValueEventArgs(row, col)
+            RaiseEvent CellValueNeeded(Me, valueArgs)
 
-            cellcotent = e11.Value
+            cellContent = valueArgs.Value
 
         Else
-            cellcotent = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Caption
+            cellContent = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Caption
         End If
 
         ' Without a format string, only Calendar cells holding a date are reformatted; all other
         ' content is shown as it is.
         If String.IsNullOrEmpty(fmt) Then
-            If ctp = CellType.Calendar AndAlso IsDate(cellcotent) Then
+            If cellKind = CellType.Calendar AndAlso IsDate(cellContent) Then
                 ' flexDate shows the date alone and flexTime the 24-hour time alone; any other
                 ' style shows date and time. Order follows _defaultDateFormat, with day-month-year
                 ' for any value other than YMD and MDY.
@@ -517,22 +517,22 @@ jump:
                                 ' literally rather than reading it as a format character; a
                                 ' separator "." with YMD gives the pattern yyyy\.MM\.dd. Only the
                                 ' first character of the separator is covered by the backslash.
-                                cellcotent = Format(CDate(cellcotent), "yyyy\" & _dateSeparatorText & "MM\" & _dateSeparatorText & "dd")
+                                cellContent = Format(CDate(cellContent), "yyyy\" & _dateSeparatorText & "MM\" & _dateSeparatorText & "dd")
                             Case RenteTia.DateFormat.MDY
-                                cellcotent = Format(CDate(cellcotent), "MM\" & _dateSeparatorText & "dd\" & _dateSeparatorText & "yyyy")
+                                cellContent = Format(CDate(cellContent), "MM\" & _dateSeparatorText & "dd\" & _dateSeparatorText & "yyyy")
                             Case Else
-                                cellcotent = Format(CDate(cellcotent), "dd\" & _dateSeparatorText & "MM\" & _dateSeparatorText & "yyyy")
+                                cellContent = Format(CDate(cellContent), "dd\" & _dateSeparatorText & "MM\" & _dateSeparatorText & "yyyy")
                         End Select
                     Case DateStyle.flexTime
-                        cellcotent = Format(CDate(cellcotent), "HH:mm:ss")
+                        cellContent = Format(CDate(cellContent), "HH:mm:ss")
                     Case Else
                         Select Case _defaultDateFormat
                             Case RenteTia.DateFormat.YMD
-                                cellcotent = Format(CDate(cellcotent), "yyyy\" & _dateSeparatorText & "MM\" & _dateSeparatorText & "dd HH:mm:ss")
+                                cellContent = Format(CDate(cellContent), "yyyy\" & _dateSeparatorText & "MM\" & _dateSeparatorText & "dd HH:mm:ss")
                             Case RenteTia.DateFormat.MDY
-                                cellcotent = Format(CDate(cellcotent), "MM\" & _dateSeparatorText & "dd\" & _dateSeparatorText & "yyyy HH:mm:ss")
+                                cellContent = Format(CDate(cellContent), "MM\" & _dateSeparatorText & "dd\" & _dateSeparatorText & "yyyy HH:mm:ss")
                             Case Else
-                                cellcotent = Format(CDate(cellcotent), "dd\" & _dateSeparatorText & "MM\" & _dateSeparatorText & "yyyy HH:mm:ss")
+                                cellContent = Format(CDate(cellContent), "dd\" & _dateSeparatorText & "MM\" & _dateSeparatorText & "yyyy HH:mm:ss")
                         End Select
                 End Select
 
@@ -542,24 +542,24 @@ jump:
             ' Double, so only Double precision is kept. Dates go through Date the same way.
             ' Numbers are tested first, and any other value is shown unformatted.
             Dim dbl As Double
-            If Double.TryParse(Convert.ToString(cellcotent, _formatProvider), NumberStyles.Float Or NumberStyles.AllowThousands, _formatProvider, dbl) Then
-                cellcotent = dbl.ToString(fmt, _formatProvider)
-            ElseIf IsDate(cellcotent) Then
-                Dim dt As Date = Date.Parse(CStr(cellcotent), _formatProvider)
-                cellcotent = dt.ToString(fmt, _formatProvider)
+            If Double.TryParse(Convert.ToString(cellContent, _formatProvider), NumberStyles.Float Or NumberStyles.AllowThousands, _formatProvider, dbl) Then
+                cellContent = dbl.ToString(fmt, _formatProvider)
+            ElseIf IsDate(cellContent) Then
+                Dim dt As Date = Date.Parse(CStr(cellContent), _formatProvider)
+                cellContent = dt.ToString(fmt, _formatProvider)
             End If
         End If
 
         ' CellPainting is raised only with _ownerDrawEnabled. A handler that sets Handled replaces
         ' only the check box, image and text. Error and comment markers, borders, diagonals and
         ' the focus rectangle are still drawn after it.
-        ce = New CellPaintingEventArgs(row, col, g, _headerBounds, cellcotent)
+        ce = New CellPaintingEventArgs(row, col, g, _headerBounds, cellContent)
         If _ownerDrawEnabled Then
             RaiseEvent CellPainting(Me, ce)
         End If
 
         If Not ce.Handled Then
-            If ctp = CellType.CheckBox Then
+            If cellKind = CellType.CheckBox Then
                 ' Centres the check box in the area left of and above the grid line. With width
                 ' 60, _gridLineWidth 1 and _checkBoxSize 13, (60 - 1 - 13) / 2 = 23, plus 1 gives
                 ' 24 px from the cell's left.
@@ -571,7 +571,7 @@ jump:
 
                     ' Checked means the text is "True" in any letter case or exactly "1". Nothing
                     ' and every other value draw unchecked.
-                    If cellcotent IsNot Nothing AndAlso (String.Equals(cellcotent.ToString, "True", StringComparison.OrdinalIgnoreCase) OrElse cellcotent.ToString = "1") Then
+                    If cellContent IsNot Nothing AndAlso (String.Equals(cellContent.ToString, "True", StringComparison.OrdinalIgnoreCase) OrElse cellContent.ToString = "1") Then
                         vse = VisualStyleElement.Button.CheckBox.CheckedNormal
                     Else
                         vse = VisualStyleElement.Button.CheckBox.UncheckedNormal
@@ -580,7 +580,7 @@ jump:
                     vsr = New VisualStyleRenderer(vse)
                     vsr.DrawBackground(g, New Rectangle(rc.Left, rc.Top, _checkBoxSize, _checkBoxSize))
                 Else
-                    If cellcotent IsNot Nothing AndAlso (String.Equals(cellcotent.ToString, "True", StringComparison.OrdinalIgnoreCase) OrElse cellcotent.ToString = "1") Then
+                    If cellContent IsNot Nothing AndAlso (String.Equals(cellContent.ToString, "True", StringComparison.OrdinalIgnoreCase) OrElse cellContent.ToString = "1") Then
                         Using ic As New Icon(Me.GetType, "Check.ico")
                             g.DrawIcon(ic, rc.Left, rc.Top)
                         End Using
@@ -603,7 +603,7 @@ jump:
                 End If
 
                 ' Empty text, or a text clip with no area, skips all font and layout work.
-                If cellcotent IsNot Nothing AndAlso cellcotent.ToString.Length > 0 AndAlso
+                If cellContent IsNot Nothing AndAlso cellContent.ToString.Length > 0 AndAlso
                 (_textClip.Width > 0 AndAlso _textClip.Height > 0) Then
                     Dim f1 As Font = CType(If(_currencyManager Is Nothing, _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Clone, _columns(_columnOrder(col)).CellFont.Clone), Font)
                     Dim stringformat As New StringFormat
@@ -613,23 +613,23 @@ jump:
                     ' high and text 28 high, centred Y moves down 6. Text taller than the bounds
                     ' gives a negative shift, so it overflows both ways or upward and _textClip
                     ' trims it. Top alignments keep the full bounds.
-                    If ew Then
+                    If wordWrap Then
                         Select Case ta
                             Case TextAlignment.LeftCenter
                                 stringformat.LineAlignment = StringAlignment.Center
-                                Dim sz = g.MeasureString(cellcotent.ToString, f1, New SizeF(_textBounds.Width, Single.MaxValue), stringformat)
+                                Dim sz = g.MeasureString(cellContent.ToString, f1, New SizeF(_textBounds.Width, Single.MaxValue), stringformat)
                                 _textBounds.Y = _textBounds.Top + (_textBounds.Height - sz.Height) / 2
                                 _textBounds.Height = sz.Height
                             Case TextAlignment.CenterCenter
                                 stringformat.Alignment = StringAlignment.Center
                                 stringformat.LineAlignment = StringAlignment.Center
-                                Dim sz = g.MeasureString(cellcotent.ToString, f1, New SizeF(_textBounds.Width, Single.MaxValue), stringformat)
+                                Dim sz = g.MeasureString(cellContent.ToString, f1, New SizeF(_textBounds.Width, Single.MaxValue), stringformat)
                                 _textBounds.Y = _textBounds.Top + (_textBounds.Height - sz.Height) / 2
                                 _textBounds.Height = sz.Height
                             Case TextAlignment.RightCenter
                                 stringformat.Alignment = StringAlignment.Far
                                 stringformat.LineAlignment = StringAlignment.Center
-                                Dim sz = g.MeasureString(cellcotent.ToString, f1, New SizeF(_textBounds.Width, Single.MaxValue), stringformat)
+                                Dim sz = g.MeasureString(cellContent.ToString, f1, New SizeF(_textBounds.Width, Single.MaxValue), stringformat)
                                 _textBounds.Y = _textBounds.Top + (_textBounds.Height - sz.Height) / 2
                                 _textBounds.Height = sz.Height
                             Case TextAlignment.LeftTop
@@ -639,19 +639,19 @@ jump:
                                 stringformat.Alignment = StringAlignment.Far
                             Case TextAlignment.LeftBottom
                                 stringformat.LineAlignment = StringAlignment.Far
-                                Dim sz = g.MeasureString(cellcotent.ToString, f1, New SizeF(_textBounds.Width, Single.MaxValue), stringformat)
+                                Dim sz = g.MeasureString(cellContent.ToString, f1, New SizeF(_textBounds.Width, Single.MaxValue), stringformat)
                                 _textBounds.Y = _textBounds.Bottom - sz.Height
                                 _textBounds.Height = sz.Height
                             Case TextAlignment.CenterBottom
                                 stringformat.Alignment = StringAlignment.Center
                                 stringformat.LineAlignment = StringAlignment.Far
-                                Dim sz = g.MeasureString(cellcotent.ToString, f1, New SizeF(_textBounds.Width, Single.MaxValue), stringformat)
+                                Dim sz = g.MeasureString(cellContent.ToString, f1, New SizeF(_textBounds.Width, Single.MaxValue), stringformat)
                                 _textBounds.Y = _textBounds.Bottom - sz.Height
                                 _textBounds.Height = sz.Height
                             Case TextAlignment.RightBottom
                                 stringformat.Alignment = StringAlignment.Far
                                 stringformat.LineAlignment = StringAlignment.Far
-                                Dim sz = g.MeasureString(cellcotent.ToString, f1, New SizeF(_textBounds.Width, Single.MaxValue), stringformat)
+                                Dim sz = g.MeasureString(cellContent.ToString, f1, New SizeF(_textBounds.Width, Single.MaxValue), stringformat)
                                 _textBounds.Y = _textBounds.Bottom - sz.Height
                                 _textBounds.Height = sz.Height
                         End Select
@@ -659,7 +659,7 @@ jump:
                         ' block.
                         g.SetClip(_textClip)
                         Using textBrush As New SolidBrush(ForeColor)
-                            g.DrawString(cellcotent.ToString, f1, textBrush, _textBounds, stringformat)
+                            g.DrawString(cellContent.ToString, f1, textBrush, _textBounds, stringformat)
                         End Using
 
                     Else
@@ -718,7 +718,7 @@ jump:
                                     stringformat.Alignment = StringAlignment.Center
                                     stringformat.Trimming = StringTrimming.None
                                     stringformat.FormatFlags = StringFormatFlags.NoWrap
-                                    Dim SZ = g.MeasureString(cellcotent.ToString, f1, New SizeF(Single.MaxValue, Single.MaxValue), stringformat)
+                                    Dim SZ = g.MeasureString(cellContent.ToString, f1, New SizeF(Single.MaxValue, Single.MaxValue), stringformat)
                                     _textBounds.X = _textBounds.Left + (_textBounds.Width - SZ.Width) / 2
                                     _textBounds.Width = SZ.Width
                                 Case TextAlignment.CenterCenter
@@ -726,7 +726,7 @@ jump:
                                     stringformat.LineAlignment = StringAlignment.Center
                                     stringformat.Trimming = StringTrimming.None
                                     stringformat.FormatFlags = StringFormatFlags.NoWrap
-                                    Dim SZ = g.MeasureString(cellcotent.ToString, f1, New SizeF(Single.MaxValue, Single.MaxValue), stringformat)
+                                    Dim SZ = g.MeasureString(cellContent.ToString, f1, New SizeF(Single.MaxValue, Single.MaxValue), stringformat)
                                     _textBounds.X = _textBounds.Left + (_textBounds.Width - SZ.Width) / 2
                                     _textBounds.Width = SZ.Width
                                 Case TextAlignment.CenterBottom
@@ -734,7 +734,7 @@ jump:
                                     stringformat.LineAlignment = StringAlignment.Far
                                     stringformat.Trimming = StringTrimming.None
                                     stringformat.FormatFlags = StringFormatFlags.NoWrap
-                                    Dim SZ = g.MeasureString(cellcotent.ToString, f1, New SizeF(Single.MaxValue, Single.MaxValue), stringformat)
+                                    Dim SZ = g.MeasureString(cellContent.ToString, f1, New SizeF(Single.MaxValue, Single.MaxValue), stringformat)
                                     _textBounds.X = _textBounds.Left + (_textBounds.Width - SZ.Width) / 2
                                     _textBounds.Width = SZ.Width
 
@@ -742,7 +742,7 @@ jump:
                                     stringformat.Alignment = StringAlignment.Far
                                     stringformat.Trimming = StringTrimming.None
                                     stringformat.FormatFlags = StringFormatFlags.NoWrap
-                                    Dim SZ = g.MeasureString(cellcotent.ToString, f1, New SizeF(Single.MaxValue, Single.MaxValue), stringformat)
+                                    Dim SZ = g.MeasureString(cellContent.ToString, f1, New SizeF(Single.MaxValue, Single.MaxValue), stringformat)
                                     _textBounds.X = _textBounds.Right - SZ.Width
                                     _textBounds.Width = SZ.Width
                                 Case TextAlignment.RightCenter
@@ -750,7 +750,7 @@ jump:
                                     stringformat.LineAlignment = StringAlignment.Center
                                     stringformat.Trimming = StringTrimming.None
                                     stringformat.FormatFlags = StringFormatFlags.NoWrap
-                                    Dim SZ = g.MeasureString(cellcotent.ToString, f1, New SizeF(Single.MaxValue, Single.MaxValue), stringformat)
+                                    Dim SZ = g.MeasureString(cellContent.ToString, f1, New SizeF(Single.MaxValue, Single.MaxValue), stringformat)
                                     _textBounds.X = _textBounds.Right - SZ.Width
                                     _textBounds.Width = SZ.Width
                                 Case TextAlignment.RightBottom
@@ -759,7 +759,7 @@ jump:
                                     stringformat.Trimming = StringTrimming.None
                                     stringformat.FormatFlags = StringFormatFlags.NoWrap
 
-                                    Dim SZ = g.MeasureString(cellcotent.ToString, f1, New SizeF(Single.MaxValue, Single.MaxValue), stringformat)
+                                    Dim SZ = g.MeasureString(cellContent.ToString, f1, New SizeF(Single.MaxValue, Single.MaxValue), stringformat)
                                     _textBounds.X = _textBounds.Right - SZ.Width
                                     _textBounds.Width = SZ.Width
 
@@ -768,7 +768,7 @@ jump:
 
                         g.SetClip(_textClip)
                         Using textBrush As New SolidBrush(ForeColor)
-                            g.DrawString(cellcotent.ToString, f1, textBrush, _textBounds, stringformat)
+                            g.DrawString(cellContent.ToString, f1, textBrush, _textBounds, stringformat)
                         End Using
                     End If
                     f1.Dispose()
@@ -791,9 +791,9 @@ jump:
             ' as stored.
             If _currencyManager IsNot Nothing OrElse IsVirtualMode Then
                 If row >= _firstRow AndAlso col >= _firstColumn Then
-                    Dim errorce = New CellErrorTextNeededEventArgs(row, col, _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Prefix)
-                    RaiseEvent CellErrorTextNeeded(Me, errorce)
-                    _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Prefix = errorce.ErrorText
+                    Dim errorArgs = New CellErrorTextNeededEventArgs(row, col, _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Prefix)
+                    RaiseEvent CellErrorTextNeeded(Me, errorArgs)
+                    _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Prefix = errorArgs.ErrorText
                 End If
             End If
             ' Blank or whitespace-only error text draws no icon.
@@ -814,19 +814,19 @@ jump:
             ' keep it in the cell's Format field.
             If _currencyManager IsNot Nothing OrElse IsVirtualMode Then
                 If row >= _firstRow AndAlso col >= _firstColumn Then
-                    Dim evc = New CellCommentTextNeededEventArgs(row, col, _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Format)
-                    RaiseEvent CellCommentTextNeeded(Me, evc)
-                    _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Format = evc.CommentText
+                    Dim commentArgs = New CellCommentTextNeededEventArgs(row, col, _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Format)
+                    RaiseEvent CellCommentTextNeeded(Me, commentArgs)
+                    _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Format = commentArgs.CommentText
                 End If
             End If
             If Len(Trim(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Format)) > 0 Then
-                Dim hu(2) As Point
-                hu(0) = New Point(CInt(_headerBounds.Right - CommentIndicatorSize3), CInt(_headerBounds.Top))
-                hu(1) = New Point(CInt(_headerBounds.Right), CInt(_headerBounds.Top))
-                hu(2) = New Point(CInt(_headerBounds.Right), CInt(_headerBounds.Top + CommentIndicatorSize3))
+                Dim indicatorPoints(2) As Point
+                indicatorPoints(0) = New Point(CInt(_headerBounds.Right - CommentIndicatorSize3), CInt(_headerBounds.Top))
+                indicatorPoints(1) = New Point(CInt(_headerBounds.Right), CInt(_headerBounds.Top))
+                indicatorPoints(2) = New Point(CInt(_headerBounds.Right), CInt(_headerBounds.Top + CommentIndicatorSize3))
                 Dim p As GraphicsPath
                 p = New GraphicsPath
-                p.AddPolygon(hu)
+                p.AddPolygon(indicatorPoints)
                 g.FillPath(New SolidBrush(_commentIndicatorColorValue), p)
                 p.Dispose()
             End If

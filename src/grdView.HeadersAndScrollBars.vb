@@ -255,22 +255,22 @@ Partial Public Class grdView
             Exit Sub
         End If
 
-        Dim herderItemNormal As VisualStyleRenderer
+        Dim headerRenderer As VisualStyleRenderer
         ' Automatic maps to Normal and Manual to Hot. FitWidth, and any other value, maps to
         ' Pressed; FitHeight has already returned above.
         Select Case tTag
             Case HeaderState.Automatic
-                herderItemNormal = New VisualStyleRenderer(VisualStyleElement.Header.Item.Normal)
+                headerRenderer = New VisualStyleRenderer(VisualStyleElement.Header.Item.Normal)
             Case HeaderState.Manual
-                herderItemNormal = New VisualStyleRenderer(VisualStyleElement.Header.Item.Hot)
+                headerRenderer = New VisualStyleRenderer(VisualStyleElement.Header.Item.Hot)
             Case Else
-                herderItemNormal = New VisualStyleRenderer(VisualStyleElement.Header.Item.Pressed)
+                headerRenderer = New VisualStyleRenderer(VisualStyleElement.Header.Item.Pressed)
         End Select
 
         If isHorizontal Then
             ' One pixel is added to the height, so the rendered item reaches one row past the
             ' bounds.
-            herderItemNormal.DrawBackground(g,
+            headerRenderer.DrawBackground(g,
                                             New Rectangle(CInt(_headerBounds.X), CInt(_headerBounds.Y),
                                                           CInt(_headerBounds.Width),
                                                           CInt(_headerBounds.Height + 1)))
@@ -282,7 +282,7 @@ Partial Public Class grdView
             ' 20 bitmap, which becomes 20 by 60 after rotation.
             Using bmpVertical = New Bitmap(rec.Width, rec.Height)
                 Using grp = Graphics.FromImage(bmpVertical)
-                    herderItemNormal.DrawBackground(grp, rec)
+                    headerRenderer.DrawBackground(grp, rec)
                     bmpVertical.RotateFlip(RotateFlipType.Rotate90FlipX)
                     ' Drawn inside both Using blocks because the bitmap is disposed when they end.
                     ' The width gets one extra pixel, matching the extra height in the horizontal
