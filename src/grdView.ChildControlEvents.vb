@@ -392,28 +392,28 @@ Partial Public Class grdView
 
         ' A new bitmap at the tip's current size is painted and assigned on every call, so the
         ' image always matches the measured text.
-        Dim ii_2 As New Bitmap(CommentIcon.Width, CommentIcon.Height)
-        Dim dc_2 As Graphics = Graphics.FromImage(ii_2)
+        Dim tipImage As New Bitmap(CommentIcon.Width, CommentIcon.Height)
+        Dim tipGraphics As Graphics = Graphics.FromImage(tipImage)
         Using fillBrush As New SolidBrush(ColorTranslator.FromOle(14811135))
-            dc_2.FillRectangle(fillBrush, CommentIcon.ClientRectangle)
+            tipGraphics.FillRectangle(fillBrush, CommentIcon.ClientRectangle)
         End Using
-        Dim ll_4 As Rectangle
+        Dim textRect As Rectangle
 
         If tipKind <> "Helper" Then  'ResizeColumn / ResizeRow
-            ControlPaint.DrawBorder3D(dc_2, CommentIcon.ClientRectangle, Border3DStyle.Raised Or Border3DStyle.SunkenInner, Border3DSide.Left Or Border3DSide.Top Or Border3DSide.Right Or Border3DSide.Bottom)
+            ControlPaint.DrawBorder3D(tipGraphics, CommentIcon.ClientRectangle, Border3DStyle.Raised Or Border3DStyle.SunkenInner, Border3DSide.Left Or Border3DSide.Top Or Border3DSide.Right Or Border3DSide.Bottom)
         Else
-            dc_2.DrawRectangle(Pens.Black, Rectangle.FromLTRB(0, 0, CommentIcon.Width - 1, CommentIcon.Height - 1))
+            tipGraphics.DrawRectangle(Pens.Black, Rectangle.FromLTRB(0, 0, CommentIcon.Width - 1, CommentIcon.Height - 1))
         End If
 
-        ll_4 = Rectangle.FromLTRB(2, 2, CommentIcon.Width - 2, CommentIcon.Height - 2)
+        textRect = Rectangle.FromLTRB(2, 2, CommentIcon.Width - 2, CommentIcon.Height - 2)
 
         Using drawFont As New Font("Tahoma", 8, FontStyle.Regular), drawFormat As New StringFormat(StringFormatFlags.NoWrap)
-            dc_2.DrawString(HoverText, drawFont, Brushes.Black, ll_4, drawFormat)
+            tipGraphics.DrawString(HoverText, drawFont, Brushes.Black, textRect, drawFormat)
         End Using
         Dim oldImage As Image = CommentIcon.Image
-        CommentIcon.Image = ii_2
+        CommentIcon.Image = tipImage
         If oldImage IsNot Nothing Then oldImage.Dispose()
-        dc_2.Dispose()
+        tipGraphics.Dispose()
     End Sub
 #End Region
 

@@ -644,18 +644,18 @@ Partial Public Class grdView
                     ' Static keeps the tick across calls on this instance. Reorder feedback is
                     ' updated at most once every 50 ms.
                     Static LastTickCount As Integer
-                    Dim blnThrottled As Boolean
+                    Dim throttled As Boolean
                     Dim blnCleared As Boolean
                     ' With IsMouseDown the move drives column or row reorder. Otherwise it
                     ' only starts the edge-scroll timer.
                     If IsMouseDown Then
-                        blnThrottled = False
+                        throttled = False
 
-                        If GetTickCount() - LastTickCount < 50 Then blnThrottled = True
+                        If GetTickCount() - LastTickCount < 50 Then throttled = True
 
-                        If blnThrottled = False Then LastTickCount = GetTickCount()
+                        If throttled = False Then LastTickCount = GetTickCount()
 
-                        If DragMode = DragKind.ColumnHeaderDrag AndAlso blnThrottled = False Then
+                        If DragMode = DragKind.ColumnHeaderDrag AndAlso throttled = False Then
                             ' A column dragged out of the frozen range onto scrollable columns
                             ' scrolls back to the minimum once, and IsScrollingLeft is then
                             ' cleared.
@@ -737,7 +737,7 @@ Partial Public Class grdView
                                     DragBuffer.Render(gfx)
                                 End Using
                             End If
-                        ElseIf DragMode = DragKind.RowHeaderDrag AndAlso blnThrottled = False Then
+                        ElseIf DragMode = DragKind.RowHeaderDrag AndAlso throttled = False Then
                             ' Row reorder mirrors the column reorder above, using Y, the
                             ' vertical scroll bar and _fixedRowCount.
                             If IsScrollingUp AndAlso CurrentCell.Width < _firstRow + _fixedRowCount AndAlso intRow >= _firstRow + _fixedRowCount AndAlso VerticalScrollEnabled AndAlso _verticalScrollBar.Value > _verticalScrollBar.Mininum Then

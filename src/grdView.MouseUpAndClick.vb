@@ -30,47 +30,47 @@ Partial Public Class grdView
         On Error Resume Next
 
         Dim a As Integer
-        Dim OrrDosya As Integer
-        Dim Orsutun As Integer
-        Dim cage As RenteTia.CellRange
-        Dim nment As RenteTia.CellRange
+        Dim hitRow As Integer
+        Dim hitCol As Integer
+        Dim newRange As RenteTia.CellRange
+        Dim selRange As RenteTia.CellRange
 
-        OrrDosya = GetRowAt(e.Y)
-        Orsutun = GetColumnAt(e.X)
+        hitRow = GetRowAt(e.Y)
+        hitCol = GetColumnAt(e.X)
 
         ' While an editor is open, a release on the edited cell returns before any event or drag
         ' handling, and so does a release on any cell of the same merged range. The editor keeps
         ' the mouse. Offset is -1 for a cell outside merged ranges; otherwise it indexes
         ' _mergedRanges.
         If _isEditing Then
-            If OrrDosya >= _firstRow AndAlso Orsutun >= _firstColumn Then
-                If _rows(_rowOrder(OrrDosya)).CellDetails(_columnOrder(Orsutun)).Offset = -1 Then
+            If hitRow >= _firstRow AndAlso hitCol >= _firstColumn Then
+                If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).Offset = -1 Then
                     If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset = -1 Then
-                        If OrrDosya = _currentCell.Width AndAlso Orsutun = _currentCell.Height Then
+                        If hitRow = _currentCell.Width AndAlso hitCol = _currentCell.Height Then
 
                             Return
                         End If
                     End If
                 Else
                     If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset <> -1 Then
-                        If _rows(_rowOrder(OrrDosya)).CellDetails(_columnOrder(Orsutun)).Offset = _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset Then
+                        If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).Offset = _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset Then
                             Return
                         End If
                     End If
                 End If
             End If
         End If
-        If OrrDosya <> _emptyIndex Then
-            If Orsutun <> _emptyIndex Then
-                RaiseEvent CellMouseUp(Me, New CellMouseEventArgs(OrrDosya, Orsutun, e))
+        If hitRow <> _emptyIndex Then
+            If hitCol <> _emptyIndex Then
+                RaiseEvent CellMouseUp(Me, New CellMouseEventArgs(hitRow, hitCol, e))
             End If
         End If
         MyBase.OnMouseUp(e)
         ' Everything below runs only for the left button. Releasing another button leaves
         ' DragMode, _dragMode and the timers exactly as they were.
         If e.Button <> Windows.Forms.MouseButtons.Left Then Exit Sub
-        nment = New RenteTia.CellRange
-        cage = New RenteTia.CellRange
+        selRange = New RenteTia.CellRange
+        newRange = New RenteTia.CellRange
 
         If DragMode <> DragKind.Empty Then
             If DragMode = DragKind.ColumnResize AndAlso ColumnResizeStart <> _emptyIndex Then
@@ -127,15 +127,15 @@ Partial Public Class grdView
                         ' and 5..7, drag row 6, and rows 1, 2, 5, 6 and 7 take the new height.
                         If _selectionMode = RenteTia.SelectionMode.ByRow OrElse _selectionMode = RenteTia.SelectionMode.ListBox OrElse _charHandled Then
                             If _selectedRanges.Count > 0 Then
-                                For Each nment In _selectedRanges
-                                    If RowResizeStart >= nment.FirstRow AndAlso RowResizeStart <= nment.LastRow Then
+                                For Each selRange In _selectedRanges
+                                    If RowResizeStart >= selRange.FirstRow AndAlso RowResizeStart <= selRange.LastRow Then
                                         valid = True
                                         Exit For
                                     End If
                                 Next
                                 If valid = True Then
-                                    For Each nment In _selectedRanges
-                                        For a = nment.FirstRow To nment.LastRow
+                                    For Each selRange In _selectedRanges
+                                        For a = selRange.FirstRow To selRange.LastRow
                                             _rows(_rowOrder(a)).Width = RowResizeDelta
                                         Next
                                     Next
@@ -191,36 +191,36 @@ Partial Public Class grdView
                         ' _selectedRanges by their first row as text, so Clear must come before
                         ' Add to keep the key unique.
                         If _selectionMode = RenteTia.SelectionMode.ByColumn Then
-                            cage = New RenteTia.CellRange
-                            cage.Label = CStr(_firstRow)
-                            cage.FirstRow = _firstRow
-                            cage.LastRow = _rowCount - 1
+                            newRange = New RenteTia.CellRange
+                            newRange.Label = CStr(_firstRow)
+                            newRange.FirstRow = _firstRow
+                            newRange.LastRow = _rowCount - 1
 
-                            cage.FirstCol = _currentColumn
-                            cage.LastCol = _currentColumn
+                            newRange.FirstCol = _currentColumn
+                            newRange.LastCol = _currentColumn
                             _selectedRanges.Clear()
-                            _selectedRanges.Add(cage, cage.Label)
+                            _selectedRanges.Add(newRange, newRange.Label)
                         ElseIf _selectionMode = RenteTia.SelectionMode.Free Then
                             If _extendToLastRow AndAlso _multiSelect Then
-                                cage = New RenteTia.CellRange
-                                cage.Label = CStr(_firstRow)
-                                cage.FirstRow = _firstRow
-                                cage.LastRow = _rowCount - 1
+                                newRange = New RenteTia.CellRange
+                                newRange.Label = CStr(_firstRow)
+                                newRange.FirstRow = _firstRow
+                                newRange.LastRow = _rowCount - 1
 
-                                cage.FirstCol = _currentColumn
-                                cage.LastCol = _currentColumn
+                                newRange.FirstCol = _currentColumn
+                                newRange.LastCol = _currentColumn
                                 _selectedRanges.Clear()
-                                _selectedRanges.Add(cage, cage.Label)
+                                _selectedRanges.Add(newRange, newRange.Label)
 
                             Else
-                                cage = New RenteTia.CellRange
-                                cage.Label = CStr(_currentRow)
-                                cage.FirstRow = _currentRow
-                                cage.LastRow = _currentRow
-                                cage.FirstCol = _currentColumn
-                                cage.LastCol = _currentColumn
+                                newRange = New RenteTia.CellRange
+                                newRange.Label = CStr(_currentRow)
+                                newRange.FirstRow = _currentRow
+                                newRange.LastRow = _currentRow
+                                newRange.FirstCol = _currentColumn
+                                newRange.LastCol = _currentColumn
                                 _selectedRanges.Clear()
-                                _selectedRanges.Add(cage, cage.Label)
+                                _selectedRanges.Add(newRange, newRange.Label)
 
                             End If
                         End If
@@ -259,35 +259,35 @@ Partial Public Class grdView
                         ' Row-style modes reselect the whole current row, from _firstColumn to the
                         ' last column.
                         If _selectionMode = RenteTia.SelectionMode.ByRow OrElse _selectionMode = RenteTia.SelectionMode.ListBox Then
-                            cage = New RenteTia.CellRange
-                            cage.Label = CStr(_currentRow)
-                            cage.FirstRow = _currentRow
-                            cage.LastRow = _currentRow
+                            newRange = New RenteTia.CellRange
+                            newRange.Label = CStr(_currentRow)
+                            newRange.FirstRow = _currentRow
+                            newRange.LastRow = _currentRow
 
-                            cage.FirstCol = _firstColumn
-                            cage.LastCol = _columnCount - 1
+                            newRange.FirstCol = _firstColumn
+                            newRange.LastCol = _columnCount - 1
                             _selectedRanges.Clear()
-                            _selectedRanges.Add(cage, cage.Label)
+                            _selectedRanges.Add(newRange, newRange.Label)
                         ElseIf _selectionMode = RenteTia.SelectionMode.Free Then
                             If _extendToLastRow AndAlso _multiSelect Then
-                                cage = New RenteTia.CellRange
-                                cage.Label = CStr(_currentRow)
-                                cage.FirstRow = _currentRow
-                                cage.LastRow = _currentRow
-                                cage.FirstCol = _firstColumn
-                                cage.LastCol = _columnCount - 1
+                                newRange = New RenteTia.CellRange
+                                newRange.Label = CStr(_currentRow)
+                                newRange.FirstRow = _currentRow
+                                newRange.LastRow = _currentRow
+                                newRange.FirstCol = _firstColumn
+                                newRange.LastCol = _columnCount - 1
                                 _selectedRanges.Clear()
-                                _selectedRanges.Add(cage, cage.Label)
+                                _selectedRanges.Add(newRange, newRange.Label)
 
                             Else
-                                cage = New RenteTia.CellRange
-                                cage.Label = CStr(_currentRow)
-                                cage.FirstRow = _currentRow
-                                cage.LastRow = _currentRow
-                                cage.FirstCol = _currentColumn
-                                cage.LastCol = _currentColumn
+                                newRange = New RenteTia.CellRange
+                                newRange.Label = CStr(_currentRow)
+                                newRange.FirstRow = _currentRow
+                                newRange.LastRow = _currentRow
+                                newRange.FirstCol = _currentColumn
+                                newRange.LastCol = _currentColumn
                                 _selectedRanges.Clear()
-                                _selectedRanges.Add(cage, cage.Label)
+                                _selectedRanges.Add(newRange, newRange.Label)
 
                             End If
                         End If
@@ -302,7 +302,7 @@ Partial Public Class grdView
             ElseIf DragMode = DragKind.CellDrag Then
                 ' A CellDrag ends by applying the cell action at the release point, which may
                 ' differ from the press point.
-                ProcessCellAction(OrrDosya, Orsutun, EditAction.[On])
+                ProcessCellAction(hitRow, hitCol, EditAction.[On])
             End If
         End If
         ' Fixed mode folds every selected range that touches or overlaps _activeRange into it.
@@ -310,79 +310,79 @@ Partial Public Class grdView
         ' range 8..10 sets EndRow to 10, a range 6..9 sets EndRow to 9, and a range 5..6 is simply
         ' dropped.
         If _dragMode = DragMode2.Fixed Then
-            For Each nment In _selectedRanges
-                If _activeRange.StartRow - nment.LastRow = 1 Then
-                    _activeRange.StartRow = nment.FirstRow
-                    _selectedRanges.Remove(nment.Label)
+            For Each selRange In _selectedRanges
+                If _activeRange.StartRow - selRange.LastRow = 1 Then
+                    _activeRange.StartRow = selRange.FirstRow
+                    _selectedRanges.Remove(selRange.Label)
 
-                ElseIf nment.FirstRow >= _activeRange.StartRow AndAlso nment.LastRow <= _activeRange.EndRow Then
-                    _selectedRanges.Remove(nment.Label)
+                ElseIf selRange.FirstRow >= _activeRange.StartRow AndAlso selRange.LastRow <= _activeRange.EndRow Then
+                    _selectedRanges.Remove(selRange.Label)
 
-                ElseIf nment.FirstRow >= _activeRange.StartRow AndAlso nment.FirstRow <= _activeRange.EndRow AndAlso nment.LastRow > _activeRange.EndRow Then
+                ElseIf selRange.FirstRow >= _activeRange.StartRow AndAlso selRange.FirstRow <= _activeRange.EndRow AndAlso selRange.LastRow > _activeRange.EndRow Then
 
-                    _activeRange.EndRow = nment.LastRow
-                    _selectedRanges.Remove(nment.Label)
+                    _activeRange.EndRow = selRange.LastRow
+                    _selectedRanges.Remove(selRange.Label)
 
-                ElseIf nment.FirstRow - _activeRange.EndRow = 1 Then
+                ElseIf selRange.FirstRow - _activeRange.EndRow = 1 Then
 
-                    _activeRange.EndRow = nment.LastRow
-                    _selectedRanges.Remove(nment.Label)
+                    _activeRange.EndRow = selRange.LastRow
+                    _selectedRanges.Remove(selRange.Label)
 
                 End If
 
             Next
-            cage = New RenteTia.CellRange
+            newRange = New RenteTia.CellRange
             ' The merged range is keyed by its start row. An existing entry with that key is
             ' removed first, because Collection keys must be unique.
-            cage.Label = CStr(_activeRange.StartRow)
-            cage.FirstRow = _activeRange.StartRow
-            cage.FirstCol = _activeRange.StartColumn
-            cage.LastRow = _activeRange.EndRow
-            cage.LastCol = _activeRange.EndColumn
-            If _selectedRanges.Contains(cage.Label) = True Then
-                _selectedRanges.Remove(cage.Label)
+            newRange.Label = CStr(_activeRange.StartRow)
+            newRange.FirstRow = _activeRange.StartRow
+            newRange.FirstCol = _activeRange.StartColumn
+            newRange.LastRow = _activeRange.EndRow
+            newRange.LastCol = _activeRange.EndColumn
+            If _selectedRanges.Contains(newRange.Label) = True Then
+                _selectedRanges.Remove(newRange.Label)
             End If
-            _selectedRanges.Add(cage, cage.Label)
+            _selectedRanges.Add(newRange, newRange.Label)
             If _autoRedraw Then
                 RedrawGrid(True)
             End If
         ElseIf _dragMode = DragMode2.Fit Then
-            For Each nment In _selectedRanges
+            For Each selRange In _selectedRanges
                 ' A range that encloses the active rows is split in two. The lower part always
                 ' spans every column from _firstColumn on, whatever columns the original had.
-                If nment.FirstRow < _activeRange.StartRow AndAlso nment.LastRow > _activeRange.EndRow Then
-                    a = nment.LastRow
-                    nment.LastRow = _activeRange.StartRow - 1
-                    cage = New RenteTia.CellRange
-                    cage.FirstRow = _activeRange.EndRow + 1
-                    cage.LastRow = a
-                    cage.FirstCol = _firstColumn
-                    cage.LastCol = _columnCount - 1
-                    cage.Label = CStr(cage.FirstRow)
-                    If _selectedRanges.Contains(cage.Label) = True Then
-                        _selectedRanges.Remove(cage.Label)
+                If selRange.FirstRow < _activeRange.StartRow AndAlso selRange.LastRow > _activeRange.EndRow Then
+                    a = selRange.LastRow
+                    selRange.LastRow = _activeRange.StartRow - 1
+                    newRange = New RenteTia.CellRange
+                    newRange.FirstRow = _activeRange.EndRow + 1
+                    newRange.LastRow = a
+                    newRange.FirstCol = _firstColumn
+                    newRange.LastCol = _columnCount - 1
+                    newRange.Label = CStr(newRange.FirstRow)
+                    If _selectedRanges.Contains(newRange.Label) = True Then
+                        _selectedRanges.Remove(newRange.Label)
                     End If
-                    _selectedRanges.Add(cage, cage.Label)
+                    _selectedRanges.Add(newRange, newRange.Label)
                     ' No later range is examined after a split.
                     Exit For
-                ElseIf nment.FirstRow < _activeRange.StartRow AndAlso nment.LastRow >= _activeRange.StartRow Then
-                    nment.LastRow = _activeRange.StartRow - 1
-                ElseIf nment.FirstRow >= _activeRange.StartRow AndAlso nment.LastRow <= _activeRange.EndRow Then
-                    _selectedRanges.Remove(nment.Label)
-                ElseIf nment.LastRow > _activeRange.EndRow AndAlso nment.FirstRow <= _activeRange.EndRow Then
-                    cage = New RenteTia.CellRange
-                    cage.FirstRow = _activeRange.EndRow + 1
-                    cage.LastRow = nment.LastRow
-                    cage.FirstCol = nment.FirstCol
-                    cage.LastCol = nment.LastCol
-                    cage.Label = CStr(cage.FirstRow)
-                    If _selectedRanges.Contains(cage.Label) = True Then
-                        _selectedRanges.Remove(cage.Label)
+                ElseIf selRange.FirstRow < _activeRange.StartRow AndAlso selRange.LastRow >= _activeRange.StartRow Then
+                    selRange.LastRow = _activeRange.StartRow - 1
+                ElseIf selRange.FirstRow >= _activeRange.StartRow AndAlso selRange.LastRow <= _activeRange.EndRow Then
+                    _selectedRanges.Remove(selRange.Label)
+                ElseIf selRange.LastRow > _activeRange.EndRow AndAlso selRange.FirstRow <= _activeRange.EndRow Then
+                    newRange = New RenteTia.CellRange
+                    newRange.FirstRow = _activeRange.EndRow + 1
+                    newRange.LastRow = selRange.LastRow
+                    newRange.FirstCol = selRange.FirstCol
+                    newRange.LastCol = selRange.LastCol
+                    newRange.Label = CStr(newRange.FirstRow)
+                    If _selectedRanges.Contains(newRange.Label) = True Then
+                        _selectedRanges.Remove(newRange.Label)
                     End If
                     ' The fourth argument inserts the trimmed range before the old one, so it
                     ' keeps the old range's position in the collection.
-                    _selectedRanges.Add(cage, cage.Label, nment.Label, Nothing)
-                    _selectedRanges.Remove(nment.Label)
+                    _selectedRanges.Add(newRange, newRange.Label, selRange.Label, Nothing)
+                    _selectedRanges.Remove(selRange.Label)
                 End If
 
             Next
@@ -478,25 +478,25 @@ Partial Public Class grdView
     Protected Overrides Sub OnMouseClick(ByVal e As MouseEventArgs)   'when mouse click
         On Error Resume Next 'click
 
-        Dim OrrDosya As Integer
-        Dim Orsutun As Integer
+        Dim hitRow As Integer
+        Dim hitCol As Integer
 
 
-        OrrDosya = GetRowAt(e.Y)
-        Orsutun = GetColumnAt(e.X)
+        hitRow = GetRowAt(e.Y)
+        hitCol = GetColumnAt(e.X)
 
         If _isEditing Then
-            If OrrDosya >= _firstRow AndAlso Orsutun >= _firstColumn Then
-                If _rows(_rowOrder(OrrDosya)).CellDetails(_columnOrder(Orsutun)).Offset = -1 Then
+            If hitRow >= _firstRow AndAlso hitCol >= _firstColumn Then
+                If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).Offset = -1 Then
                     If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset = -1 Then
-                        If OrrDosya = _currentCell.Width AndAlso Orsutun = _currentCell.Height Then
+                        If hitRow = _currentCell.Width AndAlso hitCol = _currentCell.Height Then
 
                             Return
                         End If
                     End If
                 Else
                     If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset <> -1 Then
-                        If _rows(_rowOrder(OrrDosya)).CellDetails(_columnOrder(Orsutun)).Offset = _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset Then
+                        If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).Offset = _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset Then
                             Return
                         End If
                     End If
@@ -505,9 +505,9 @@ Partial Public Class grdView
         End If
 
         MyBase.OnMouseClick(e)
-        If OrrDosya <> _emptyIndex Then
-            If Orsutun <> _emptyIndex Then
-                RaiseEvent CellMouseClick(Me, New CellMouseEventArgs(OrrDosya, Orsutun, e))
+        If hitRow <> _emptyIndex Then
+            If hitCol <> _emptyIndex Then
+                RaiseEvent CellMouseClick(Me, New CellMouseEventArgs(hitRow, hitCol, e))
             End If
         End If
 
@@ -521,8 +521,8 @@ Partial Public Class grdView
         Dim excMvCurrent As Boolean
         On Error Resume Next 'double click
 
-        Dim OrrDosya As Integer 'mousedoubleclick
-        Dim Orsutun As Integer
+        Dim hitRow As Integer 'mousedoubleclick
+        Dim hitCol As Integer
         Dim shiftPressed As Boolean
         Dim ctrlPressed As Boolean
         Dim targetColumn As Integer
@@ -531,22 +531,22 @@ Partial Public Class grdView
         Dim celvals As Object
         Dim oCellVal As CellValueEventArgs
 
-        OrrDosya = GetRowAt(e.Y)
-        Orsutun = GetColumnAt(e.X)
+        hitRow = GetRowAt(e.Y)
+        hitCol = GetColumnAt(e.X)
 
         If _isEditing Then
 
-            If OrrDosya >= _firstRow AndAlso Orsutun >= _firstColumn Then
-                If _rows(_rowOrder(OrrDosya)).CellDetails(_columnOrder(Orsutun)).Offset = -1 Then
+            If hitRow >= _firstRow AndAlso hitCol >= _firstColumn Then
+                If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).Offset = -1 Then
                     If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset = -1 Then
-                        If OrrDosya = _currentCell.Width AndAlso Orsutun = _currentCell.Height Then
+                        If hitRow = _currentCell.Width AndAlso hitCol = _currentCell.Height Then
 
                             Return
                         End If
                     End If
                 Else
                     If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset <> -1 Then
-                        If _rows(_rowOrder(OrrDosya)).CellDetails(_columnOrder(Orsutun)).Offset = _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset Then
+                        If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).Offset = _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset Then
                             Return
                         End If
                     End If
@@ -555,9 +555,9 @@ Partial Public Class grdView
         End If
 
         MyBase.OnMouseDoubleClick(e)
-        If OrrDosya <> _emptyIndex Then
-            If Orsutun <> _emptyIndex Then
-                RaiseEvent CellMouseDoubleClick(Me, New CellMouseEventArgs(OrrDosya, Orsutun, e))
+        If hitRow <> _emptyIndex Then
+            If hitCol <> _emptyIndex Then
+                RaiseEvent CellMouseDoubleClick(Me, New CellMouseEventArgs(hitRow, hitCol, e))
             End If
         End If
         If _isEditing Then
@@ -572,7 +572,7 @@ Partial Public Class grdView
 
         ' Ordinary cells only. Shift or Ctrl held makes the double-click do nothing beyond the
         ' event.
-        If OrrDosya >= _firstRow AndAlso Orsutun >= _firstColumn Then 'hucredoubleclicks
+        If hitRow >= _firstRow AndAlso hitCol >= _firstColumn Then 'hucredoubleclicks
             shiftPressed = (Control.ModifierKeys And Keys.Shift) = Keys.Shift
             ctrlPressed = (Control.ModifierKeys And Keys.Control) = Keys.Control
             If Not shiftPressed Then
@@ -580,9 +580,9 @@ Partial Public Class grdView
                     ' A cell of a merged range acts through the range's top-left cell. That cell
                     ' is scrolled into view only if editable, only if it lies above or left of the
                     ' scroll position, and only if it lies outside the fixed rows and columns.
-                    If _rows(_rowOrder(OrrDosya)).CellDetails(_columnOrder(Orsutun)).Offset <> -1 Then
-                        targetRow = _mergedRanges(_rows(_rowOrder(OrrDosya)).CellDetails(_columnOrder(Orsutun)).Offset).Range.StartRow
-                        targetColumn = _mergedRanges(_rows(_rowOrder(OrrDosya)).CellDetails(_columnOrder(Orsutun)).Offset).Range.StartColumn
+                    If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).Offset <> -1 Then
+                        targetRow = _mergedRanges(_rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).Offset).Range.StartRow
+                        targetColumn = _mergedRanges(_rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).Offset).Range.StartColumn
                         If CanEditCell(targetRow, targetColumn) Then
                             If targetRow < _scrollTopRow Then
                                 If targetRow >= (_firstRow + _fixedRowCount) Then
@@ -600,8 +600,8 @@ Partial Public Class grdView
                             End If
                         End If
                     Else
-                        targetRow = OrrDosya
-                        targetColumn = Orsutun
+                        targetRow = hitRow
+                        targetColumn = hitCol
 
                     End If
                     ' An editor opens only on the cell that is already current, or on any cell of
@@ -670,7 +670,7 @@ Partial Public Class grdView
         Else
             ' Double-clicking a column edge inside the header rows auto-fits that column, but only
             ' if ResizeBehavior allows columns.
-            If ColumnResizeStart <> _emptyIndex AndAlso OrrDosya >= 0 AndAlso OrrDosya < _firstRow Then 'columnwidthatauto
+            If ColumnResizeStart <> _emptyIndex AndAlso hitRow >= 0 AndAlso hitRow < _firstRow Then 'columnwidthatauto
                 DrawVerticalDashes(DragBuffer.Graphics, e.X, 0, ResizeLimit.Y, True, False, True)
                 DrawHorizontalDashes(DragBuffer.Graphics, e.X, 0, ResizeLimit.Y, True, False, True)
 
@@ -683,7 +683,7 @@ Partial Public Class grdView
                         Cursor = Cursors.Default
                     End If
                 End If
-            ElseIf RowResizeStart <> _emptyIndex AndAlso Orsutun >= 0 AndAlso Orsutun < _firstColumn Then 'rowheightatauto
+            ElseIf RowResizeStart <> _emptyIndex AndAlso hitCol >= 0 AndAlso hitCol < _firstColumn Then 'rowheightatauto
                 DrawVerticalDashes(DragBuffer.Graphics, 0, e.Y, ResizeLimit.X, False, False, True)
                 DrawHorizontalDashes(DragBuffer.Graphics, 0, e.Y, ResizeLimit.X, False, False, True)
                 Using gfx As Graphics = CreateGraphics()
@@ -695,10 +695,10 @@ Partial Public Class grdView
                         Cursor = Cursors.Default
                     End If
                 End If
-            ElseIf ColumnResizeStart = _emptyIndex AndAlso Orsutun >= _firstColumn AndAlso OrrDosya >= 0 AndAlso OrrDosya < _firstRow Then
+            ElseIf ColumnResizeStart = _emptyIndex AndAlso hitCol >= _firstColumn AndAlso hitRow >= 0 AndAlso hitRow < _firstRow Then
                 If _autoSortEnabled Then
                     _isSorting = True
-                    Sort(Orsutun, SortOrder.Auto, -1, SortOrder.Auto)
+                    Sort(hitCol, SortOrder.Auto, -1, SortOrder.Auto)
                     _isSorting = False
                 End If
             End If
@@ -712,26 +712,26 @@ Partial Public Class grdView
 
 
     Protected Overrides Sub OnClick(ByVal e As EventArgs)
-        Dim OrrDosya As Integer
-        Dim Orsutun As Integer
+        Dim hitRow As Integer
+        Dim hitCol As Integer
 
         ' EventArgs carries no position, so the pointer is read when the event is handled.
-        OrrDosya = Me.GetRowAt(Me.PointToClient(Control.MousePosition).Y)
-        Orsutun = Me.GetColumnAt(Me.PointToClient(Control.MousePosition).X)
+        hitRow = Me.GetRowAt(Me.PointToClient(Control.MousePosition).Y)
+        hitCol = Me.GetColumnAt(Me.PointToClient(Control.MousePosition).X)
 
         If _isEditing Then
 
-            If OrrDosya >= _firstRow AndAlso Orsutun >= _firstColumn Then
+            If hitRow >= _firstRow AndAlso hitCol >= _firstColumn Then
 
-                If _rows(_rowOrder(OrrDosya)).CellDetails(_columnOrder(Orsutun)).Offset = -1 Then
+                If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).Offset = -1 Then
                     If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset = -1 Then
-                        If OrrDosya = _currentCell.Width AndAlso Orsutun = _currentCell.Height Then
+                        If hitRow = _currentCell.Width AndAlso hitCol = _currentCell.Height Then
                             Return
                         End If
                     End If
                 Else
                     If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset <> -1 Then
-                        If _rows(_rowOrder(OrrDosya)).CellDetails(_columnOrder(Orsutun)).Offset = _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset Then
+                        If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).Offset = _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset Then
                             Return
                         End If
                     End If
@@ -740,9 +740,9 @@ Partial Public Class grdView
         End If
 
         MyBase.OnClick(e)
-        If OrrDosya <> _emptyIndex Then
-            If Orsutun <> _emptyIndex Then
-                RaiseEvent CellClick(Me, New CellEventArgs(OrrDosya, Orsutun))
+        If hitRow <> _emptyIndex Then
+            If hitCol <> _emptyIndex Then
+                RaiseEvent CellClick(Me, New CellEventArgs(hitRow, hitCol))
             End If
         End If
 
@@ -750,25 +750,25 @@ Partial Public Class grdView
 
     Protected Overrides Sub OnDoubleClick(ByVal e As EventArgs) ' grdclmcidoubl
 
-        Dim OrrDosya As Integer
-        Dim Orsutun As Integer
+        Dim hitRow As Integer
+        Dim hitCol As Integer
 
-        OrrDosya = Me.GetRowAt(Me.PointToClient(Control.MousePosition).Y)
-        Orsutun = Me.GetColumnAt(Me.PointToClient(Control.MousePosition).X)
+        hitRow = Me.GetRowAt(Me.PointToClient(Control.MousePosition).Y)
+        hitCol = Me.GetColumnAt(Me.PointToClient(Control.MousePosition).X)
 
         If _isEditing Then
 
-            If OrrDosya >= _firstRow AndAlso Orsutun >= _firstColumn Then
+            If hitRow >= _firstRow AndAlso hitCol >= _firstColumn Then
 
-                If _rows(_rowOrder(OrrDosya)).CellDetails(_columnOrder(Orsutun)).Offset = -1 Then
+                If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).Offset = -1 Then
                     If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset = -1 Then
-                        If OrrDosya = _currentCell.Width AndAlso Orsutun = _currentCell.Height Then
+                        If hitRow = _currentCell.Width AndAlso hitCol = _currentCell.Height Then
                             Return
                         End If
                     End If
                 Else
                     If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset <> -1 Then
-                        If _rows(_rowOrder(OrrDosya)).CellDetails(_columnOrder(Orsutun)).Offset = _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset Then
+                        If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).Offset = _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset Then
                             Return
                         End If
                     End If
@@ -778,9 +778,9 @@ Partial Public Class grdView
         End If
 
         MyBase.OnDoubleClick(e)
-        If OrrDosya <> _emptyIndex Then
-            If Orsutun <> _emptyIndex Then
-                RaiseEvent CellDoubleClick(Me, New CellEventArgs(OrrDosya, Orsutun))
+        If hitRow <> _emptyIndex Then
+            If hitCol <> _emptyIndex Then
+                RaiseEvent CellDoubleClick(Me, New CellEventArgs(hitRow, hitCol))
             End If
         End If
 
@@ -798,25 +798,25 @@ Partial Public Class grdView
 
         MyBase.OnMouseEnter(e)
         _mouseLeft = False
-        Dim Cd As Integer
-        Dim Ss As Integer
-        Cd = Me.GetRowAt(Me.PointToClient(Control.MousePosition).Y)
-        Ss = Me.GetColumnAt(Me.PointToClient(Control.MousePosition).X)
+        Dim hitRow As Integer
+        Dim hitCol As Integer
+        hitRow = Me.GetRowAt(Me.PointToClient(Control.MousePosition).Y)
+        hitCol = Me.GetColumnAt(Me.PointToClient(Control.MousePosition).X)
 
         If _isEditing Then
 
 
-            If Cd >= _firstRow AndAlso Ss >= _firstColumn Then
+            If hitRow >= _firstRow AndAlso hitCol >= _firstColumn Then
 
-                If _rows(_rowOrder(Cd)).CellDetails(_columnOrder(Ss)).Offset = -1 Then
+                If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).Offset = -1 Then
                     If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset = -1 Then
-                        If Cd = _currentCell.Width AndAlso Ss = _currentCell.Height Then
+                        If hitRow = _currentCell.Width AndAlso hitCol = _currentCell.Height Then
                             Return
                         End If
                     End If
                 Else
                     If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset <> -1 Then
-                        If _rows(_rowOrder(Cd)).CellDetails(_columnOrder(Ss)).Offset = _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset Then
+                        If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).Offset = _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset Then
                             Return
                         End If
                     End If
@@ -825,14 +825,14 @@ Partial Public Class grdView
             End If
         End If
 
-        If Cd <> _emptyIndex Then
-            If Ss <> _emptyIndex Then
-                RaiseEvent CellMouseEnter(Me, New CellEventArgs(Cd, Ss))
+        If hitRow <> _emptyIndex Then
+            If hitCol <> _emptyIndex Then
+                RaiseEvent CellMouseEnter(Me, New CellEventArgs(hitRow, hitCol))
             End If
         End If
 
-        CurrentMouseCell.Width = Cd
-        CurrentMouseCell.Height = Ss
+        CurrentMouseCell.Width = hitRow
+        CurrentMouseCell.Height = hitCol
 
     End Sub
 
