@@ -760,9 +760,9 @@ Partial Public Class grdView
 
         ' IsMerged records that an Initialized handler is attached, so that at most one is ever
         ' added.
-        Dim stubInit As ISupportInitializeNotification = TryCast(_dataSource, ISupportInitializeNotification)
-        If stubInit IsNot Nothing AndAlso _editState.IsMerged = True Then
-            RemoveHandler stubInit.Initialized, AddressOf Me.OnSourceInitialized
+        Dim initNotifier As ISupportInitializeNotification = TryCast(_dataSource, ISupportInitializeNotification)
+        If initNotifier IsNot Nothing AndAlso _editState.IsMerged = True Then
+            RemoveHandler initNotifier.Initialized, AddressOf Me.OnSourceInitialized
             _editState.IsMerged = False
         End If
 
@@ -778,12 +778,12 @@ Partial Public Class grdView
             ' DBNull counts as no source. Without a BindingContext, no currency manager can be
             ' obtained.
             If _dataSource IsNot Nothing AndAlso MyBase.BindingContext IsNot Nothing AndAlso _dataSource IsNot Convert.DBNull Then
-                stubInit = TryCast(_dataSource, ISupportInitializeNotification)
+                initNotifier = TryCast(_dataSource, ISupportInitializeNotification)
                 ' A source that is still initializing is left unbound for now. OnSourceInitialized
                 ' binds it once the source reports ready.
-                If stubInit IsNot Nothing AndAlso Not stubInit.IsInitialized Then
+                If initNotifier IsNot Nothing AndAlso Not initNotifier.IsInitialized Then
                     If _editState.IsMerged = False Then
-                        AddHandler stubInit.Initialized, AddressOf Me.OnSourceInitialized
+                        AddHandler initNotifier.Initialized, AddressOf Me.OnSourceInitialized
                         _editState.IsMerged = True
                     End If
 
@@ -806,9 +806,9 @@ Partial Public Class grdView
     ''' the source initialized and binds it.
     ''' </summary>
     Private Sub OnSourceInitialized(ByVal sender As Object, ByVal e As EventArgs)
-        Dim stubInit As ISupportInitializeNotification = TryCast(_dataSource, ISupportInitializeNotification)
-        If stubInit IsNot Nothing Then
-            RemoveHandler stubInit.Initialized, AddressOf Me.OnSourceInitialized
+        Dim initNotifier As ISupportInitializeNotification = TryCast(_dataSource, ISupportInitializeNotification)
+        If initNotifier IsNot Nothing Then
+            RemoveHandler initNotifier.Initialized, AddressOf Me.OnSourceInitialized
         End If
 
         _editState.IsMerged = False

@@ -1193,17 +1193,17 @@ Partial Public Class grdView
                 End If
             Next
         End If
-        ' II is the default format index. Cells whose Padding equals II omit the Format attribute,
+        ' Cells whose Padding equals defaultFormatIndex omit the Format attribute,
         ' so a reader must apply DEF to any cell without one.
-        Dim II As Integer = GetDefaultFormatIndex()
-        Dim IU As Integer = UBound(_cellFormats)
+        Dim defaultFormatIndex As Integer = GetDefaultFormatIndex()
+        Dim lastIndex As Integer = UBound(_cellFormats)
         xmlChildAttrib = xmlDoc.CreateElement("Formats")
         ' TTL is the upper bound of the array, not a count. An array of 4 formats gives TTL = 3,
         ' and a reader sizes its table to TTL + 1.
-        xmlChildAttrib.SetAttribute("TTL", IU)
-        xmlChildAttrib.SetAttribute("DEF", II)
+        xmlChildAttrib.SetAttribute("TTL", lastIndex)
+        xmlChildAttrib.SetAttribute("DEF", defaultFormatIndex)
         xmlRootNode.AppendChild(xmlChildAttrib)
-        For I = 0 To IU
+        For I = 0 To lastIndex
             ' BorderWeight is written as RefCount and acts as a use count. A format with a count
             ' of 0 or less is skipped, which leaves gaps in the IDs. ID keeps the array index so
             ' that cell Format attributes still point at the right entry.
@@ -1363,8 +1363,8 @@ Partial Public Class grdView
         ' Merge slots work the same way. Only slots flagged IsAnchored are saved, each under its
         ' own index as ID, which a cell's Merge attribute refers to. TTL is the upper bound of the
         ' slot array.
-        IU = UBound(_mergedRanges)
-        For I = 0 To IU
+        lastIndex = UBound(_mergedRanges)
+        For I = 0 To lastIndex
             If _mergedRanges(I).IsAnchored Then
                 HasData = True
                 Exit For
@@ -1373,12 +1373,12 @@ Partial Public Class grdView
 
         If HasData Then
             xmlChildElement = xmlDoc.CreateElement("MergeCells")
-            xmlChildElement.SetAttribute("TTL", IU)
+            xmlChildElement.SetAttribute("TTL", lastIndex)
             xmlRootNode.AppendChild(xmlChildElement)
 
             ' This loop resumes from the first anchored slot found above. Slots before it are all
             ' unused.
-            For I = I To IU
+            For I = I To lastIndex
                 If _mergedRanges(I).IsAnchored Then
                     Dim xmlMerge As XmlElement = xmlDoc.CreateElement("Span")
                     xmlMerge.SetAttribute("ID", I)
@@ -1392,10 +1392,10 @@ Partial Public Class grdView
         End If
 
         HasData = False
-        IU = UBound(CellStyles)
+        lastIndex = UBound(CellStyles)
         ' The border table is scanned from index 1, so slot 0 is never saved. Weight is tested as
         ' a Boolean, and any non-zero value marks the slot as in use.
-        For I = 1 To IU
+        For I = 1 To lastIndex
             If CellStyles(I).Weight Then
                 HasData = True
                 Exit For
@@ -1404,11 +1404,11 @@ Partial Public Class grdView
 
         If HasData Then
             xmlChildElement = xmlDoc.CreateElement("Borders")
-            xmlChildElement.SetAttribute("TTL", IU)
+            xmlChildElement.SetAttribute("TTL", lastIndex)
             xmlRootNode.AppendChild(xmlChildElement)
             ' This loop resumes from the first used slot found above. ID keeps the array index
             ' because cell Border attributes refer to it.
-            For I = I To IU
+            For I = I To lastIndex
                 If CellStyles(I).Weight Then
                     Dim xmlBorder As XmlElement = xmlDoc.CreateElement("Border")
                     xmlBorder.SetAttribute("ID", I)
@@ -1530,7 +1530,7 @@ Partial Public Class grdView
                         RaiseEvent CellToolTipTextNeeded(Me, E2)
                         _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Suffix = E2.ToolTipText
                         ' A cell is written only if it carries something beyond defaults: any
-                        ' text, a format other than the default index II, an image (Indent other
+                        ' text, a format other than defaultFormatIndex, an image (Indent other
                         ' than -1), a merge (Offset other than -1), or a non-zero Spacing. A cell
                         ' with nothing set produces no element, so a reader must treat any missing
                         ' Row/Col pair as an empty default cell.
@@ -1539,7 +1539,7 @@ Partial Public Class grdView
                             OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Suffix) > 0 _
                             OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Format) > 0 _
                             OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Description) > 0 _
-                            OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Padding <> II _
+                            OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Padding <> defaultFormatIndex _
                             OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Indent <> -1 _
                             OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Offset <> -1 _
                             OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Spacing Then
@@ -1551,7 +1551,7 @@ Partial Public Class grdView
                             ' match the loader: Padding goes to Format, Indent to Image, Offset to
                             ' Merge, Spacing to Border, Prefix to ErrorText, Suffix to
                             ' ToolTipText, Format to CommentText, and Description to Tag.
-                            If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Padding <> II Then xmlChildAttrib.SetAttribute("Format", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Padding)
+                            If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Padding <> defaultFormatIndex Then xmlChildAttrib.SetAttribute("Format", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Padding)
                             If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Indent <> -1 Then xmlChildAttrib.SetAttribute("Image", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Indent)
                             If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Offset <> -1 Then xmlChildAttrib.SetAttribute("Merge", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Offset)
                             If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Spacing Then xmlChildAttrib.SetAttribute("Border", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Spacing)
@@ -1575,7 +1575,7 @@ Partial Public Class grdView
                             _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Suffix = E2.ToolTipText
                             If Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Caption) > 0 _
                                 OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Suffix) > 0 _
-                                OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Padding <> II _
+                                OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Padding <> defaultFormatIndex _
                                 OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Indent <> -1 _
                                 OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Offset <> -1 _
                                 OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Spacing Then
@@ -1603,7 +1603,7 @@ Partial Public Class grdView
                                     OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Suffix) > 0 _
                                     OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Format) > 0 _
                                     OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Description) > 0 _
-                                    OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Padding <> II _
+                                    OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Padding <> defaultFormatIndex _
                                     OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Indent <> -1 _
                                     OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Offset <> -1 _
                                     OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Spacing Then
@@ -1618,7 +1618,7 @@ Partial Public Class grdView
                             xmlChildAttrib.InnerText = N
                             xmlChildAttrib.SetAttribute("Row", I2)
                             xmlChildAttrib.SetAttribute("Col", I)
-                            If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Padding <> II Then xmlChildAttrib.SetAttribute("Format", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Padding)
+                            If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Padding <> defaultFormatIndex Then xmlChildAttrib.SetAttribute("Format", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Padding)
                             If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Indent <> -1 Then xmlChildAttrib.SetAttribute("Image", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Indent)
                             If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Offset <> -1 Then xmlChildAttrib.SetAttribute("Merge", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Offset)
                             If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Spacing <> 0 Then xmlChildAttrib.SetAttribute("Border", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Spacing)
@@ -1639,7 +1639,7 @@ Partial Public Class grdView
                             _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Suffix = E2.ToolTipText
                             If Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Caption) > 0 _
                                 OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Suffix) > 0 _
-                                OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Padding <> II _
+                                OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Padding <> defaultFormatIndex _
                                 OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Indent <> -1 _
                                 OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Offset <> -1 _
                                 OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Spacing Then
@@ -1667,7 +1667,7 @@ Partial Public Class grdView
                                     OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Suffix) > 0 _
                                     OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Format) > 0 _
                                     OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Description) > 0 _
-                                    OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Padding <> II _
+                                    OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Padding <> defaultFormatIndex _
                                     OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Indent <> -1 _
                                     OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Offset <> -1 _
                                     OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Spacing Then
@@ -1682,7 +1682,7 @@ Partial Public Class grdView
                             xmlChildAttrib.InnerText = N
                             xmlChildAttrib.SetAttribute("Row", I2)
                             xmlChildAttrib.SetAttribute("Col", I)
-                            If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Padding <> II Then xmlChildAttrib.SetAttribute("Format", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Padding)
+                            If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Padding <> defaultFormatIndex Then xmlChildAttrib.SetAttribute("Format", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Padding)
                             If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Indent <> -1 Then xmlChildAttrib.SetAttribute("Image", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Indent)
                             If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Offset <> -1 Then xmlChildAttrib.SetAttribute("Merge", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Offset)
                             If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Spacing <> 0 Then xmlChildAttrib.SetAttribute("Border", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Spacing)
@@ -1704,7 +1704,7 @@ Partial Public Class grdView
                         OrElse Len(_rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Suffix) > 0 _
                         OrElse Len(_rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Format) > 0 _
                         OrElse Len(_rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Description) > 0 _
-                        OrElse _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Padding <> II _
+                        OrElse _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Padding <> defaultFormatIndex _
                         OrElse _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Indent <> -1 _
                         OrElse _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Offset <> -1 _
                         OrElse _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Spacing Then
@@ -1728,7 +1728,7 @@ Partial Public Class grdView
                             OrElse Len(_rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Suffix) > 0 _
                             OrElse Len(_rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Format) > 0 _
                             OrElse Len(_rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Description) > 0 _
-                            OrElse _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Padding <> II _
+                            OrElse _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Padding <> defaultFormatIndex _
                             OrElse _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Indent <> -1 _
                             OrElse _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Offset <> -1 _
                             OrElse _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Spacing Then
@@ -1736,7 +1736,7 @@ Partial Public Class grdView
                             xmlChildAttrib.InnerText = _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Caption
                             xmlChildAttrib.SetAttribute("Row", I)
                             xmlChildAttrib.SetAttribute("Col", I2)
-                            If _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Padding <> II Then xmlChildAttrib.SetAttribute("Format", _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Padding)
+                            If _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Padding <> defaultFormatIndex Then xmlChildAttrib.SetAttribute("Format", _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Padding)
                             If _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Indent <> -1 Then xmlChildAttrib.SetAttribute("Image", _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Indent)
                             If _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Offset <> -1 Then xmlChildAttrib.SetAttribute("Merge", _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Offset)
                             If _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Spacing Then xmlChildAttrib.SetAttribute("Border", _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Spacing)

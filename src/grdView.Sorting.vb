@@ -83,8 +83,8 @@ Partial Public Class grdView
         End If
       End If
       If _isSorting Then
-        Dim previousOrder As SortOrder = _columns(_columnOrder(Column)).SortOrder
-        Dim beforeArgs As New BeforeSortEventArgs(Column, previousOrder)
+        Dim newOrder As SortOrder = _columns(_columnOrder(Column)).SortOrder
+        Dim beforeArgs As New BeforeSortEventArgs(Column, newOrder)
         RaiseEvent BeforeSort(Me, beforeArgs)
         ' A handler that leaves None or Auto cancels the sort. The columns go back to the orders
         ' they had before this call.
