@@ -17,7 +17,7 @@ Partial Public Class grdView
 
     Private _editPending As Boolean
     Private _textEditor As MaskedInputBox
-    Private _listEditor As DateEntryControl
+    Private _dateEditor As DateEntryControl
     Private _dropEditor As MaskedEditControl
 
     Private _pendingPictureAlignment As Integer
@@ -267,7 +267,7 @@ Partial Public Class grdView
                 RaiseEvent BeforeEdit(Me, cancelArgs)
                 If cancelArgs.Cancel Then Exit Sub
 
-                With _listEditor
+                With _dateEditor
                     .Visible = False
                     .Style = _columns(_columnOrder(colIndex)).DateStyle
                     .DateFormat = _defaultDateFormat
@@ -302,11 +302,11 @@ Partial Public Class grdView
                 _editTextValue = _dropEditor.Text
             ElseIf _textEditor.Visible Then
                 _editTextValue = _textEditor.Text
-            ElseIf _listEditor.Visible Then
+            ElseIf _dateEditor.Visible Then
                 ' A date that fails Validate is committed as an empty string, which clears the
                 ' cell.
-                If _listEditor.Validate Then
-                    _editTextValue = _listEditor.Value
+                If _dateEditor.Validate Then
+                    _editTextValue = _dateEditor.Value
                 Else
                     _editTextValue = ""
                 End If
@@ -395,7 +395,7 @@ ApplyValue:  If valueChanged Then
             CType(_editorControls.Item(editorKey), DropDownComboBox).Text = ""
         End If
 
-        If _listEditor.Visible Then _listEditor.Visible = False : _listEditor.Clear("")
+        If _dateEditor.Visible Then _dateEditor.Visible = False : _dateEditor.Clear("")
 
         ' -1 means no picture alignment is waiting. Otherwise it is applied to the edited cell's
         ' style, found through Padding, and then reset.

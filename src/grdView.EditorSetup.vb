@@ -355,8 +355,8 @@ Partial Public Class grdView
 				Dim cancelArgs As New CellCancelEventArgs(_currentCell.Row, _currentCell.Column)
 				RaiseEvent BeforeEdit(Me, cancelArgs)
 				If cancelArgs.Cancel = True Then Return False
-				' The calendar editor is _listEditor, which must be a DateEntryControl.
-				Dim dateEditor As DateEntryControl = CType(Me._listEditor, DateEntryControl)
+				' The calendar editor is _dateEditor, which must be a DateEntryControl.
+				Dim dateEditor As DateEntryControl = CType(Me._dateEditor, DateEntryControl)
 				dateEditor.Visible = False : dateEditor.Style = _columns(_columnOrder(_currentCell.Column)).DateStyle : dateEditor.DateFormat = _defaultDateFormat
 				dateEditor.DateSeparator = _dateSeparatorText
 				ConfigureEditor(_currentCell.Row, _currentCell.Column, CellType.Calendar)
@@ -629,7 +629,7 @@ Partial Public Class grdView
                     .SetBounds(editorLeft, editorTop, editorWidth, editorHeight)
                 End With
             Case CellType.Calendar
-                With Me._listEditor
+                With Me._dateEditor
                     .BackColor = editBackColor
                     .ForeColor = editForeColor
                     .Font = CType(IIf(_currencyManager Is Nothing, _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).Padding).CellFont.Clone(), _columns(_columnOrder(column)).CellFont.Clone()), Font)

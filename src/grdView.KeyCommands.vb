@@ -39,7 +39,7 @@ Partial Public Class grdView
 #Region " Key Handler "
 
     ''' <summary>
-    ''' Ends in-place editing and commits nothing. It hides and empties the text, list and drop
+    ''' Ends in-place editing and commits nothing. It hides and empties the text, date and drop
     ''' editors and the column's combo box. On Escape, EscapeEditing is asked first, and its Cancel
     ''' keeps the editor open.
     ''' </summary>
@@ -75,9 +75,9 @@ Partial Public Class grdView
             _textEditor.Visible = False
             _textEditor.Text = ""
         End If
-        If _listEditor.Visible Then
-            _listEditor.Visible = False
-            _listEditor.Clear("")
+        If _dateEditor.Visible Then
+            _dateEditor.Visible = False
+            _dateEditor.Clear("")
         End If
         columnKey = _columns(_columnOrder(_currentCell.Height)).Index.ToString()
         ' Contains is checked first because indexing a Collection with a missing key throws.

@@ -482,7 +482,7 @@ finded:
                 Return _dropEditor.SelectedText
             End If
             ' The date editor has no text selection, so it reads as empty.
-            If _listEditor.Visible Then
+            If _dateEditor.Visible Then
                 Return ""
             End If
 
@@ -530,9 +530,9 @@ finded:
                 Return _textEditor.Text
             End If
 
-            If _listEditor.Visible Then
+            If _dateEditor.Visible Then
                 ' A date that fails Validate reads as empty text rather than as the partial input.
-                If _listEditor.Validate Then Return _listEditor.Value
+                If _dateEditor.Validate Then Return _dateEditor.Value
                 Return ""
             End If
 
@@ -553,8 +553,8 @@ finded:
                 _textEditor.Text = Value
             End If
 
-            If _listEditor.Visible Then
-                _listEditor.Value = Value
+            If _dateEditor.Visible Then
+                _dateEditor.Value = Value
             End If
 
             Dim key As String
@@ -903,7 +903,7 @@ Public Property VirtualMode() As Boolean
         Set(ByVal Value As String)
             _languageConfigPath = Value
             ' The date editor is given the same file.
-            _listEditor.LanguageConfig = Value
+            _dateEditor.LanguageConfig = Value
         End Set
 
     End Property

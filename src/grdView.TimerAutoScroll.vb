@@ -65,9 +65,9 @@ Partial Public Class grdView
                     CType(_editorControls(key), DropDownComboBox).Text = ""
                 End If
 
-                If _listEditor.Visible Then
-                    _listEditor.Visible = False
-                    _listEditor.Clear("")
+                If _dateEditor.Visible Then
+                    _dateEditor.Visible = False
+                    _dateEditor.Clear("")
                 End If
 
                 ' -1 means no picture alignment is waiting. Any other value is written back to the

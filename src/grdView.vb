@@ -369,7 +369,7 @@ Partial Public Class grdView
     ''' </summary>
     Private Sub InitializeControls()
         Me._textEditor = New MaskedInputBox()
-        Me._listEditor = New DateEntryControl()
+        Me._dateEditor = New DateEntryControl()
         Me._dropEditor = New MaskedEditControl()
         _topPanel = New Panel()
         _horizontalScrollPanel = New Panel()
@@ -401,18 +401,18 @@ Partial Public Class grdView
         AddHandler Me._textEditor.KeyUp, AddressOf OnCheckEditorKeyUp
         AddHandler Me._textEditor.ButtonClick, AddressOf OnButtonEditorClick
         Me.Controls.Add(Me._textEditor)
-        Me._listEditor.Visible = False
-        Me._listEditor.Name = "ckp"
-        Me._listEditor.BackColor = Color.White
-        Me._listEditor.ForeColor = Color.Black
-        AddHandler Me._listEditor.KeyDown, AddressOf OnDateEditorKeyDown
-        AddHandler Me._listEditor.KeyPress, AddressOf OnDateEditorKeyPress
-        AddHandler Me._listEditor.ValueChanged, AddressOf OnDateEditorValueChanging
-        AddHandler Me._listEditor.KeyUp, AddressOf OnDateEditorKeyUp
-        AddHandler Me._listEditor.DropDown, AddressOf OnEditorFocusEnter
-        AddHandler Me._listEditor.CloseUp, AddressOf OnEditorFocusLeave
-        AddHandler Me._listEditor.ClickUpDown, AddressOf OnEditorInteraction
-        Me.Controls.Add(Me._listEditor)
+        Me._dateEditor.Visible = False
+        Me._dateEditor.Name = "ckp"
+        Me._dateEditor.BackColor = Color.White
+        Me._dateEditor.ForeColor = Color.Black
+        AddHandler Me._dateEditor.KeyDown, AddressOf OnDateEditorKeyDown
+        AddHandler Me._dateEditor.KeyPress, AddressOf OnDateEditorKeyPress
+        AddHandler Me._dateEditor.ValueChanged, AddressOf OnDateEditorValueChanging
+        AddHandler Me._dateEditor.KeyUp, AddressOf OnDateEditorKeyUp
+        AddHandler Me._dateEditor.DropDown, AddressOf OnEditorFocusEnter
+        AddHandler Me._dateEditor.CloseUp, AddressOf OnEditorFocusLeave
+        AddHandler Me._dateEditor.ClickUpDown, AddressOf OnEditorInteraction
+        Me.Controls.Add(Me._dateEditor)
         _verticalScrollBar.Name = "cmt"
         ' _verticalScrollBar is given vertical orientation and lives inside _topPanel.
         _verticalScrollBar.Orientation = ScrollBarControl.sbOrientationCts.Vertical
@@ -491,16 +491,16 @@ Partial Public Class grdView
             _textEditor.Dispose()
             _textEditor = Nothing
         End If
-        RemoveHandler _listEditor.KeyDown, AddressOf OnDateEditorKeyDown
-        RemoveHandler _listEditor.KeyPress, AddressOf OnDateEditorKeyPress
-        RemoveHandler _listEditor.ValueChanged, AddressOf OnDateEditorValueChanging
-        RemoveHandler _listEditor.KeyUp, AddressOf OnDateEditorKeyUp
-        RemoveHandler _listEditor.DropDown, AddressOf OnEditorFocusEnter
-        RemoveHandler _listEditor.CloseUp, AddressOf OnEditorFocusLeave
-        RemoveHandler _listEditor.ClickUpDown, AddressOf OnEditorInteraction
-        If Not _listEditor Is Nothing Then
-            _listEditor.Dispose()
-            _listEditor = Nothing
+        RemoveHandler _dateEditor.KeyDown, AddressOf OnDateEditorKeyDown
+        RemoveHandler _dateEditor.KeyPress, AddressOf OnDateEditorKeyPress
+        RemoveHandler _dateEditor.ValueChanged, AddressOf OnDateEditorValueChanging
+        RemoveHandler _dateEditor.KeyUp, AddressOf OnDateEditorKeyUp
+        RemoveHandler _dateEditor.DropDown, AddressOf OnEditorFocusEnter
+        RemoveHandler _dateEditor.CloseUp, AddressOf OnEditorFocusLeave
+        RemoveHandler _dateEditor.ClickUpDown, AddressOf OnEditorInteraction
+        If Not _dateEditor Is Nothing Then
+            _dateEditor.Dispose()
+            _dateEditor = Nothing
         End If
         RemoveHandler _verticalScrollBar.PreMouseDown, AddressOf SyncHorizontalScroll
         RemoveHandler _verticalScrollBar.MouseMove, AddressOf ResetHoverOnHorizontalMouseMove

@@ -316,7 +316,7 @@ Public Class KeyboardEditTests
                 Press(grid, Keys.Tab)
             Next
             Type(grid, "2")
-            Dim dateBox As DateEntryControl = CType(Field(grid, "_listEditor"), DateEntryControl)
+            Dim dateBox As DateEntryControl = CType(Field(grid, "_dateEditor"), DateEntryControl)
             Click(dateBox.DropButton, 5, 5)
             Dim popup As PictureBox = dateBox.CalendarPopup
             Assert.True(popup.Visible)
