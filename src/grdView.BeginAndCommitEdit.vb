@@ -398,9 +398,9 @@ ApplyValue:  If valueChanged Then
         If _dateEditor.Visible Then _dateEditor.Visible = False : _dateEditor.Clear("")
 
         ' -1 means no picture alignment is waiting. Otherwise it is applied to the edited cell's
-        ' style, found through Padding, and then reset.
+        ' style, found through FormatIndex, and then reset.
         If _pendingPictureAlignment <> -1 Then
-            _cellFormats(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Padding).PictureAlign = _pendingPictureAlignment
+            _cellFormats(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).FormatIndex).PictureAlign = _pendingPictureAlignment
             _pendingPictureAlignment = -1
         End If
 
@@ -461,11 +461,11 @@ ApplyValue:  If valueChanged Then
                     For h = newColumnCount To _columnCount - 1
                         For i = 0 To _rowCount - 1
                             ' BorderWeight works as a count of the cells that use a style. Each
-                            ' removed cell gives one back, and a Spacing of 0 means the cell holds
+                            ' removed cell gives one back, and a BorderIndex of 0 means the cell holds
                             ' no CellStyles entry to release. Keep these counts in step with every
                             ' add or remove of cells.
-                            _cellFormats(_rows(i).CellDetails(_columnOrder(h)).Padding).BorderWeight -= 1
-                            If _rows(i).CellDetails(_columnOrder(h)).Spacing <> 0 Then CellStyles(_rows(i).CellDetails(_columnOrder(h)).Spacing).Weight -= 1
+                            _cellFormats(_rows(i).CellDetails(_columnOrder(h)).FormatIndex).BorderWeight -= 1
+                            If _rows(i).CellDetails(_columnOrder(h)).BorderIndex <> 0 Then CellStyles(_rows(i).CellDetails(_columnOrder(h)).BorderIndex).Weight -= 1
                         Next
                         ' The removed column's combo is unhooked from every grid handler before
                         ' disposal, so the disposed control cannot call back into the grid.
@@ -518,11 +518,11 @@ ApplyValue:  If valueChanged Then
                                  _mergedRanges(i).Range.EndColumn >= newColumnCount Then
                                 ' A single-row range that would be left with only its start column
                                 ' is no longer a merge. It is unanchored, and its anchor cell's
-                                ' Offset goes back to -1, as on a new cell. Any other straddling
+                                ' MergeIndex goes back to -1, as on a new cell. Any other straddling
                                 ' range is clipped to the last kept column.
                                 If _mergedRanges(i).Range.StartColumn = newColumnCount - 1 AndAlso _mergedRanges(i).Range.StartRow = _mergedRanges(i).Range.EndRow Then
                                     _mergedRanges(i).IsAnchored = False
-                                    _rows(_rowOrder(_mergedRanges(i).Range.StartRow)).CellDetails(_columnOrder(_mergedRanges(i).Range.StartColumn)).Offset = -1
+                                    _rows(_rowOrder(_mergedRanges(i).Range.StartRow)).CellDetails(_columnOrder(_mergedRanges(i).Range.StartColumn)).MergeIndex = -1
                                 Else
                                     _mergedRanges(i).Range.EndColumn = newColumnCount - 1
                                 End If
@@ -555,12 +555,12 @@ ApplyValue:  If valueChanged Then
                         _columns(_columnOrder(h)).WordWrap = _defaultWordWrap
                         _columns(_columnOrder(h)).Indent = -1
                         For i = 0 To _rowCount - 1
-                            _rows(i).CellDetails(h).Caption = "" : _rows(i).CellDetails(h).Prefix = "" : _rows(i).CellDetails(h).Suffix = ""
-                            _rows(i).CellDetails(h).Format = "" : _rows(i).CellDetails(h).Description = ""
-                            ' Padding indexes _cellFormats, so new cells point at the default
-                            ' style whose count was raised above. An Offset of -1 marks a cell as
+                            _rows(i).CellDetails(h).Caption = "" : _rows(i).CellDetails(h).ErrorText = "" : _rows(i).CellDetails(h).ToolTipText = ""
+                            _rows(i).CellDetails(h).CommentText = "" : _rows(i).CellDetails(h).Description = ""
+                            ' FormatIndex indexes _cellFormats, so new cells point at the default
+                            ' style whose count was raised above. An MergeIndex of -1 marks a cell as
                             ' outside any merge.
-                            _rows(i).CellDetails(h).Padding = defaultStyle : _rows(i).CellDetails(h).Offset = -1 : _rows(i).CellDetails(h).Indent = -1
+                            _rows(i).CellDetails(h).FormatIndex = defaultStyle : _rows(i).CellDetails(h).MergeIndex = -1 : _rows(i).CellDetails(h).ImageIndex = -1
                         Next
                     Next
                 End If
@@ -576,8 +576,8 @@ ApplyValue:  If valueChanged Then
                     Dim searchStart As Integer = 0
                     For i = newRowCount To _rowCount - 1
                         For j = 0 To _columnCount - 1
-                            _cellFormats(_rows(_rowOrder(i)).CellDetails(j).Padding).BorderWeight -= 1
-                            If _rows(_rowOrder(i)).CellDetails(j).Spacing <> 0 Then CellStyles(_rows(_rowOrder(i)).CellDetails(j).Spacing).Weight -= 1
+                            _cellFormats(_rows(_rowOrder(i)).CellDetails(j).FormatIndex).BorderWeight -= 1
+                            If _rows(_rowOrder(i)).CellDetails(j).BorderIndex <> 0 Then CellStyles(_rows(_rowOrder(i)).CellDetails(j).BorderIndex).Weight -= 1
                         Next
                         ' This is the same compaction as for columns, applied to _rowOrder. Whole
                         ' GridRow entries are moved, so their cell arrays move with them.
@@ -602,11 +602,11 @@ ApplyValue:  If valueChanged Then
                             ElseIf _mergedRanges(i).Range.StartRow < newRowCount AndAlso
                                 _mergedRanges(i).Range.EndRow >= newRowCount Then
                                 ' This mirrors the column case: a single-column range reduced to
-                                ' its start row is unanchored and its anchor Offset reset.
+                                ' its start row is unanchored and its anchor MergeIndex reset.
                                 ' Otherwise the range is clipped to the last kept row.
                                 If _mergedRanges(i).Range.StartRow = newRowCount - 1 AndAlso _mergedRanges(i).Range.StartColumn = _mergedRanges(i).Range.EndColumn Then
                                     _mergedRanges(i).IsAnchored = False
-                                    _rows(_rowOrder(_mergedRanges(i).Range.StartRow)).CellDetails(_columnOrder(_mergedRanges(i).Range.StartColumn)).Offset = -1
+                                    _rows(_rowOrder(_mergedRanges(i).Range.StartRow)).CellDetails(_columnOrder(_mergedRanges(i).Range.StartColumn)).MergeIndex = -1
                                 Else
                                     _mergedRanges(i).Range.EndRow = newRowCount - 1
                                 End If
@@ -624,7 +624,7 @@ ApplyValue:  If valueChanged Then
                         _rows(i).Caption = String.Empty : _rows(i).Description = String.Empty
                         ReDim _rows(i).CellDetails(_columnCount)
                         For j = 0 To _columnCount - 1
-                            _rows(i).CellDetails(j).Padding = defaultStyle : _rows(i).CellDetails(j).Offset = -1 : _rows(i).CellDetails(j).Indent = -1
+                            _rows(i).CellDetails(j).FormatIndex = defaultStyle : _rows(i).CellDetails(j).MergeIndex = -1 : _rows(i).CellDetails(j).ImageIndex = -1
                         Next
                     Next
                     ' The placeholder row must stay the last display row. The old last row swaps

@@ -19,23 +19,23 @@ Partial Public Class grdView
                         Return
                     End If
                     ' Inside lines are skipped when both corner cells are in the same merged
-                    ' range, since no inner edge can be seen there. Offset -1 marks a cell that is
+                    ' range, since no inner edge can be seen there. MergeIndex -1 marks a cell that is
                     ' not merged.
-                    If Not (_rows(_rowOrder(topRow)).CellDetails(_columnOrder(leftCol)).Offset = -1) And _rows(_rowOrder(topRow)).CellDetails(_columnOrder(leftCol)).Offset = _rows(_rowOrder(bottomRow)).CellDetails(_columnOrder(rightCol)).Offset Then
+                    If Not (_rows(_rowOrder(topRow)).CellDetails(_columnOrder(leftCol)).MergeIndex = -1) And _rows(_rowOrder(topRow)).CellDetails(_columnOrder(leftCol)).MergeIndex = _rows(_rowOrder(bottomRow)).CellDetails(_columnOrder(rightCol)).MergeIndex Then
                         Return
                     End If
                 Case CellBorders.InsideVertical
                     If leftCol = rightCol Then
                         Return
                     End If
-                    If Not (_rows(_rowOrder(topRow)).CellDetails(_columnOrder(leftCol)).Offset = -1) And _rows(_rowOrder(topRow)).CellDetails(_columnOrder(leftCol)).Offset = _rows(_rowOrder(bottomRow)).CellDetails(_columnOrder(rightCol)).Offset Then
+                    If Not (_rows(_rowOrder(topRow)).CellDetails(_columnOrder(leftCol)).MergeIndex = -1) And _rows(_rowOrder(topRow)).CellDetails(_columnOrder(leftCol)).MergeIndex = _rows(_rowOrder(bottomRow)).CellDetails(_columnOrder(rightCol)).MergeIndex Then
                         Return
                     End If
                 Case CellBorders.InsideHorizontal
                     If topRow = bottomRow Then
                         Return
                     End If
-                    If Not (_rows(_rowOrder(topRow)).CellDetails(_columnOrder(leftCol)).Offset = -1) And _rows(_rowOrder(topRow)).CellDetails(_columnOrder(leftCol)).Offset = _rows(_rowOrder(bottomRow)).CellDetails(_columnOrder(rightCol)).Offset Then
+                    If Not (_rows(_rowOrder(topRow)).CellDetails(_columnOrder(leftCol)).MergeIndex = -1) And _rows(_rowOrder(topRow)).CellDetails(_columnOrder(leftCol)).MergeIndex = _rows(_rowOrder(bottomRow)).CellDetails(_columnOrder(rightCol)).MergeIndex Then
                         Return
                     End If
             End Select
@@ -50,49 +50,49 @@ Partial Public Class grdView
                         ' The shared edge is also recoloured on the neighbour outside the range,
                         ' but only when the style checked for that neighbour is not
                         ' LineStyle.None, so a neighbour with no line is not given a colour.
-                        If leftCol > 0 AndAlso CellStyles(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(leftCol - 1)).Spacing).LeftStyle <> LineStyle.None Then
+                        If leftCol > 0 AndAlso CellStyles(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(leftCol - 1)).BorderIndex).LeftStyle <> LineStyle.None Then
                             SetCellProperty(intRow, leftCol - 1, BorderEdge.Commit, value)
                         End If
                         SetCellProperty(intRow, rightCol, BorderEdge.Commit, value)
-                        If rightCol < _columnCount - 1 AndAlso CellStyles(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(rightCol + 1)).Spacing).TopStyle <> LineStyle.None Then
+                        If rightCol < _columnCount - 1 AndAlso CellStyles(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(rightCol + 1)).BorderIndex).TopStyle <> LineStyle.None Then
                             SetCellProperty(intRow, rightCol + 1, BorderEdge.Close, value)
                         End If
                     Next intRow
                     For intCol = leftCol To rightCol
                         SetCellProperty(topRow, intCol, BorderEdge.Verify, value)
-                        If topRow > 0 AndAlso CellStyles(_rows(_rowOrder(topRow - 1)).CellDetails(_columnOrder(intCol)).Spacing).RightStyle <> LineStyle.None Then
+                        If topRow > 0 AndAlso CellStyles(_rows(_rowOrder(topRow - 1)).CellDetails(_columnOrder(intCol)).BorderIndex).RightStyle <> LineStyle.None Then
                             SetCellProperty(topRow - 1, intCol, BorderEdge.Retry, value)
                         End If
                         SetCellProperty(bottomRow, intCol, BorderEdge.Retry, value)
-                        If bottomRow < _rowCount - 1 AndAlso CellStyles(_rows(_rowOrder(bottomRow + 1)).CellDetails(_columnOrder(intCol)).Spacing).BottomStyle <> LineStyle.None Then
+                        If bottomRow < _rowCount - 1 AndAlso CellStyles(_rows(_rowOrder(bottomRow + 1)).CellDetails(_columnOrder(intCol)).BorderIndex).BottomStyle <> LineStyle.None Then
                             SetCellProperty(bottomRow + 1, intCol, BorderEdge.Verify, value)
                         End If
                     Next intCol
                 Case CellBorders.Left
                     For intRow = topRow To bottomRow
                         SetCellProperty(intRow, leftCol, BorderEdge.Close, value)
-                        If leftCol > 0 AndAlso CellStyles(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(leftCol - 1)).Spacing).LeftStyle <> LineStyle.None Then
+                        If leftCol > 0 AndAlso CellStyles(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(leftCol - 1)).BorderIndex).LeftStyle <> LineStyle.None Then
                             SetCellProperty(intRow, leftCol - 1, BorderEdge.Commit, value)
                         End If
                     Next intRow
                 Case CellBorders.Top
                     For intCol = leftCol To rightCol
                         SetCellProperty(topRow, intCol, BorderEdge.Verify, value)
-                        If topRow > 0 AndAlso CellStyles(_rows(_rowOrder(topRow - 1)).CellDetails(_columnOrder(intCol)).Spacing).RightStyle <> LineStyle.None Then
+                        If topRow > 0 AndAlso CellStyles(_rows(_rowOrder(topRow - 1)).CellDetails(_columnOrder(intCol)).BorderIndex).RightStyle <> LineStyle.None Then
                             SetCellProperty(topRow - 1, intCol, BorderEdge.Retry, value)
                         End If
                     Next intCol
                 Case CellBorders.Right
                     For intRow = topRow To bottomRow
                         SetCellProperty(intRow, rightCol, BorderEdge.Commit, value)
-                        If rightCol < _columnCount - 1 AndAlso CellStyles(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(rightCol + 1)).Spacing).TopStyle <> LineStyle.None Then
+                        If rightCol < _columnCount - 1 AndAlso CellStyles(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(rightCol + 1)).BorderIndex).TopStyle <> LineStyle.None Then
                             SetCellProperty(intRow, rightCol + 1, BorderEdge.Close, value)
                         End If
                     Next intRow
                 Case CellBorders.Bottom
                     For intCol = leftCol To rightCol
                         SetCellProperty(bottomRow, intCol, BorderEdge.Retry, value)
-                        If bottomRow < _rowCount - 1 AndAlso CellStyles(_rows(_rowOrder(bottomRow + 1)).CellDetails(_columnOrder(intCol)).Spacing).BottomStyle <> LineStyle.None Then
+                        If bottomRow < _rowCount - 1 AndAlso CellStyles(_rows(_rowOrder(bottomRow + 1)).CellDetails(_columnOrder(intCol)).BorderIndex).BottomStyle <> LineStyle.None Then
                             SetCellProperty(bottomRow + 1, intCol, BorderEdge.Verify, value)
                         End If
                     Next intCol
@@ -111,62 +111,62 @@ Partial Public Class grdView
                 Case CellBorders.Inside
                     For intRow = topRow To bottomRow - 1
                         For intCol = leftCol To rightCol
-                            ' Offset is the cell's index into _mergedRanges, or -1 when the cell
+                            ' MergeIndex is the cell's index into _mergedRanges, or -1 when the cell
                             ' is not merged. Row and column indices here are display positions,
                             ' mapped through _rowOrder and _columnOrder.
-                            If _rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset = -1 Then
+                            If _rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).MergeIndex = -1 Then
                                 SetCellProperty(intRow, intCol, BorderEdge.Retry, value)
-                            ElseIf _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset).Range.StartRow >= topRow And _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset).Range.EndRow < bottomRow Then
-                                SetCellProperty(_mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset).Range.EndRow, intCol, BorderEdge.Retry, value)
+                            ElseIf _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).MergeIndex).Range.StartRow >= topRow And _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).MergeIndex).Range.EndRow < bottomRow Then
+                                SetCellProperty(_mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).MergeIndex).Range.EndRow, intCol, BorderEdge.Retry, value)
                             End If
-                            If _rows(_rowOrder(intRow + 1)).CellDetails(_columnOrder(intCol)).Offset = -1 Then
+                            If _rows(_rowOrder(intRow + 1)).CellDetails(_columnOrder(intCol)).MergeIndex = -1 Then
                                 SetCellProperty(intRow + 1, intCol, BorderEdge.Verify, value)
-                            ElseIf _mergedRanges(_rows(_rowOrder(intRow + 1)).CellDetails(_columnOrder(intCol)).Offset).Range.StartRow > topRow And _mergedRanges(_rows(_rowOrder(intRow + 1)).CellDetails(_columnOrder(intCol)).Offset).Range.EndRow <= bottomRow Then
-                                SetCellProperty(_mergedRanges(_rows(_rowOrder(intRow + 1)).CellDetails(_columnOrder(intCol)).Offset).Range.StartRow, intCol, BorderEdge.Verify, value)
+                            ElseIf _mergedRanges(_rows(_rowOrder(intRow + 1)).CellDetails(_columnOrder(intCol)).MergeIndex).Range.StartRow > topRow And _mergedRanges(_rows(_rowOrder(intRow + 1)).CellDetails(_columnOrder(intCol)).MergeIndex).Range.EndRow <= bottomRow Then
+                                SetCellProperty(_mergedRanges(_rows(_rowOrder(intRow + 1)).CellDetails(_columnOrder(intCol)).MergeIndex).Range.StartRow, intCol, BorderEdge.Verify, value)
                             End If
                         Next intCol
                     Next intRow
                     For intCol = leftCol To rightCol - 1
                         For intRow = topRow To bottomRow
-                            If _rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset = -1 Then
+                            If _rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).MergeIndex = -1 Then
                                 SetCellProperty(intRow, intCol, BorderEdge.Commit, value)
-                            ElseIf _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset).Range.StartColumn >= leftCol And _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset).Range.EndColumn < rightCol Then
-                                SetCellProperty(intRow, _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset).Range.EndColumn, BorderEdge.Commit, value)
+                            ElseIf _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).MergeIndex).Range.StartColumn >= leftCol And _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).MergeIndex).Range.EndColumn < rightCol Then
+                                SetCellProperty(intRow, _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).MergeIndex).Range.EndColumn, BorderEdge.Commit, value)
                             End If
-                            If _rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol + 1)).Offset = -1 Then
+                            If _rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol + 1)).MergeIndex = -1 Then
                                 SetCellProperty(intRow, intCol + 1, BorderEdge.Close, value)
-                            ElseIf _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol + 1)).Offset).Range.StartColumn > leftCol And _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol + 1)).Offset).Range.EndColumn <= rightCol Then
-                                SetCellProperty(intRow, _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol + 1)).Offset).Range.StartColumn, BorderEdge.Close, value)
+                            ElseIf _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol + 1)).MergeIndex).Range.StartColumn > leftCol And _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol + 1)).MergeIndex).Range.EndColumn <= rightCol Then
+                                SetCellProperty(intRow, _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol + 1)).MergeIndex).Range.StartColumn, BorderEdge.Close, value)
                             End If
                         Next intRow
                     Next intCol
                 Case CellBorders.InsideVertical
                     For intCol = leftCol To rightCol - 1
                         For intRow = topRow To bottomRow
-                            If _rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset = -1 Then
+                            If _rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).MergeIndex = -1 Then
                                 SetCellProperty(intRow, intCol, BorderEdge.Commit, value)
-                            ElseIf _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset).Range.StartColumn >= leftCol And _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset).Range.EndColumn < rightCol Then
-                                SetCellProperty(intRow, _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset).Range.EndColumn, BorderEdge.Commit, value)
+                            ElseIf _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).MergeIndex).Range.StartColumn >= leftCol And _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).MergeIndex).Range.EndColumn < rightCol Then
+                                SetCellProperty(intRow, _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).MergeIndex).Range.EndColumn, BorderEdge.Commit, value)
                             End If
-                            If _rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol + 1)).Offset = -1 Then
+                            If _rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol + 1)).MergeIndex = -1 Then
                                 SetCellProperty(intRow, intCol + 1, BorderEdge.Close, value)
-                            ElseIf _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol + 1)).Offset).Range.StartColumn > leftCol And _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol + 1)).Offset).Range.EndColumn <= rightCol Then
-                                SetCellProperty(intRow, _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol + 1)).Offset).Range.StartColumn, BorderEdge.Close, value)
+                            ElseIf _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol + 1)).MergeIndex).Range.StartColumn > leftCol And _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol + 1)).MergeIndex).Range.EndColumn <= rightCol Then
+                                SetCellProperty(intRow, _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol + 1)).MergeIndex).Range.StartColumn, BorderEdge.Close, value)
                             End If
                         Next intRow
                     Next intCol
                 Case CellBorders.InsideHorizontal
                     For intRow = topRow To bottomRow - 1
                         For intCol = leftCol To rightCol
-                            If _rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset = -1 Then
+                            If _rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).MergeIndex = -1 Then
                                 SetCellProperty(intRow, intCol, BorderEdge.Retry, value)
-                            ElseIf _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset).Range.StartRow >= topRow And _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset).Range.EndRow < bottomRow Then
-                                SetCellProperty(_mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).Offset).Range.EndRow, intCol, BorderEdge.Retry, value)
+                            ElseIf _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).MergeIndex).Range.StartRow >= topRow And _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).MergeIndex).Range.EndRow < bottomRow Then
+                                SetCellProperty(_mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intCol)).MergeIndex).Range.EndRow, intCol, BorderEdge.Retry, value)
                             End If
-                            If _rows(_rowOrder(intRow + 1)).CellDetails(_columnOrder(intCol)).Offset = -1 Then
+                            If _rows(_rowOrder(intRow + 1)).CellDetails(_columnOrder(intCol)).MergeIndex = -1 Then
                                 SetCellProperty(intRow + 1, intCol, BorderEdge.Verify, value)
-                            ElseIf _mergedRanges(_rows(_rowOrder(intRow + 1)).CellDetails(_columnOrder(intCol)).Offset).Range.StartRow > topRow And _mergedRanges(_rows(_rowOrder(intRow + 1)).CellDetails(_columnOrder(intCol)).Offset).Range.EndRow <= bottomRow Then
-                                SetCellProperty(_mergedRanges(_rows(_rowOrder(intRow + 1)).CellDetails(_columnOrder(intCol)).Offset).Range.StartRow, intCol, BorderEdge.Verify, value)
+                            ElseIf _mergedRanges(_rows(_rowOrder(intRow + 1)).CellDetails(_columnOrder(intCol)).MergeIndex).Range.StartRow > topRow And _mergedRanges(_rows(_rowOrder(intRow + 1)).CellDetails(_columnOrder(intCol)).MergeIndex).Range.EndRow <= bottomRow Then
+                                SetCellProperty(_mergedRanges(_rows(_rowOrder(intRow + 1)).CellDetails(_columnOrder(intCol)).MergeIndex).Range.StartRow, intCol, BorderEdge.Verify, value)
                             End If
                         Next intCol
                     Next intRow

@@ -24,16 +24,16 @@ Partial Public Class grdView
 			Select Case border
 				Case CellBorders.Inside
 					If startRow = endRow AndAlso startCol = endCol Then Exit Property
-					' Offset -1 marks an unmerged cell. When both corners share one merged range
+					' MergeIndex -1 marks an unmerged cell. When both corners share one merged range
 					' index, the whole range is a single merged cell and has no inside lines to
 					' set.
-					If (_rows(_rowOrder(startRow)).CellDetails(_columnOrder(startCol)).Offset <> -1) And _rows(_rowOrder(startRow)).CellDetails(_columnOrder(startCol)).Offset = _rows(_rowOrder(endRow)).CellDetails(_columnOrder(endCol)).Offset Then Exit Property
+					If (_rows(_rowOrder(startRow)).CellDetails(_columnOrder(startCol)).MergeIndex <> -1) And _rows(_rowOrder(startRow)).CellDetails(_columnOrder(startCol)).MergeIndex = _rows(_rowOrder(endRow)).CellDetails(_columnOrder(endCol)).MergeIndex Then Exit Property
 				Case CellBorders.InsideVertical
 					If startCol = endCol Then Exit Property
-					If (_rows(_rowOrder(startRow)).CellDetails(_columnOrder(startCol)).Offset <> -1) And _rows(_rowOrder(startRow)).CellDetails(_columnOrder(startCol)).Offset = _rows(_rowOrder(endRow)).CellDetails(_columnOrder(endCol)).Offset Then Exit Property
+					If (_rows(_rowOrder(startRow)).CellDetails(_columnOrder(startCol)).MergeIndex <> -1) And _rows(_rowOrder(startRow)).CellDetails(_columnOrder(startCol)).MergeIndex = _rows(_rowOrder(endRow)).CellDetails(_columnOrder(endCol)).MergeIndex Then Exit Property
 				Case CellBorders.InsideHorizontal
 					If startRow = endRow Then Exit Property
-					If (_rows(_rowOrder(startRow)).CellDetails(_columnOrder(startCol)).Offset <> -1) And _rows(_rowOrder(startRow)).CellDetails(_columnOrder(startCol)).Offset = _rows(_rowOrder(endRow)).CellDetails(_columnOrder(endCol)).Offset Then Exit Property
+					If (_rows(_rowOrder(startRow)).CellDetails(_columnOrder(startCol)).MergeIndex <> -1) And _rows(_rowOrder(startRow)).CellDetails(_columnOrder(startCol)).MergeIndex = _rows(_rowOrder(endRow)).CellDetails(_columnOrder(endCol)).MergeIndex Then Exit Property
 
 			End Select
 
@@ -59,13 +59,13 @@ Partial Public Class grdView
 						' too. This happens only when its style entry already has a line on the
 						' checked side. The bound check keeps it within the visible columns.
 						If startCol > 0 Then
-							If CellStyles(_rows(_rowOrder(aroundRow)).CellDetails(_columnOrder(startCol - 1)).Spacing).LeftStyle <> LineStyle.None Then
+							If CellStyles(_rows(_rowOrder(aroundRow)).CellDetails(_columnOrder(startCol - 1)).BorderIndex).LeftStyle <> LineStyle.None Then
 								SetCellProperty(aroundRow, startCol - 1, BorderEdge.Body, Value)
 							End If
 						End If
 						SetCellProperty(aroundRow, endCol, BorderEdge.Body, Value)
 						If endCol < Me._columnCount - 1 Then
-							If CellStyles(_rows(_rowOrder(aroundRow)).CellDetails(_columnOrder(endCol + 1)).Spacing).TopStyle <> LineStyle.None Then
+							If CellStyles(_rows(_rowOrder(aroundRow)).CellDetails(_columnOrder(endCol + 1)).BorderIndex).TopStyle <> LineStyle.None Then
 								SetCellProperty(aroundRow, endCol + 1, BorderEdge.Start, Value)
 							End If
 						End If
@@ -74,13 +74,13 @@ Partial Public Class grdView
 					For aroundCol = startCol To endCol
 						SetCellProperty(startRow, aroundCol, BorderEdge.Header, Value)
 						If startRow > 0 Then
-							If CellStyles(_rows(_rowOrder(startRow - 1)).CellDetails(_columnOrder(aroundCol)).Spacing).RightStyle <> LineStyle.None Then
+							If CellStyles(_rows(_rowOrder(startRow - 1)).CellDetails(_columnOrder(aroundCol)).BorderIndex).RightStyle <> LineStyle.None Then
 								SetCellProperty(startRow - 1, aroundCol, BorderEdge.Footer, Value)
 							End If
 						End If
 						SetCellProperty(endRow, aroundCol, BorderEdge.Footer, Value)
 						If endRow < Me._rowCount - 1 Then
-							If CellStyles(_rows(_rowOrder(endRow + 1)).CellDetails(_columnOrder(aroundCol)).Spacing).BottomStyle <> LineStyle.None Then
+							If CellStyles(_rows(_rowOrder(endRow + 1)).CellDetails(_columnOrder(aroundCol)).BorderIndex).BottomStyle <> LineStyle.None Then
 								SetCellProperty(endRow + 1, aroundCol, BorderEdge.Header, Value)
 							End If
 						End If
@@ -89,7 +89,7 @@ Partial Public Class grdView
 					For leftRow = startRow To endRow
 						SetCellProperty(leftRow, startCol, BorderEdge.Start, Value)
 						If startCol > 0 Then
-							If CellStyles(_rows(_rowOrder(leftRow)).CellDetails(_columnOrder(startCol - 1)).Spacing).LeftStyle <> LineStyle.None Then
+							If CellStyles(_rows(_rowOrder(leftRow)).CellDetails(_columnOrder(startCol - 1)).BorderIndex).LeftStyle <> LineStyle.None Then
 								SetCellProperty(leftRow, startCol - 1, BorderEdge.Body, Value)
 							End If
 						End If
@@ -98,7 +98,7 @@ Partial Public Class grdView
 					For topCol = startCol To endCol
 						SetCellProperty(startRow, topCol, BorderEdge.Header, Value)
 						If startRow > 0 Then
-							If CellStyles(_rows(_rowOrder(startRow - 1)).CellDetails(_columnOrder(topCol)).Spacing).RightStyle <> LineStyle.None Then
+							If CellStyles(_rows(_rowOrder(startRow - 1)).CellDetails(_columnOrder(topCol)).BorderIndex).RightStyle <> LineStyle.None Then
 								SetCellProperty(startRow - 1, topCol, BorderEdge.Footer, Value)
 							End If
 						End If
@@ -107,7 +107,7 @@ Partial Public Class grdView
 					For rightRow = startRow To endRow
 						SetCellProperty(rightRow, endCol, BorderEdge.Body, Value)
 						If endCol < Me._columnCount - 1 Then
-							If CellStyles(_rows(_rowOrder(rightRow)).CellDetails(_columnOrder(endCol + 1)).Spacing).TopStyle <> LineStyle.None Then
+							If CellStyles(_rows(_rowOrder(rightRow)).CellDetails(_columnOrder(endCol + 1)).BorderIndex).TopStyle <> LineStyle.None Then
 								SetCellProperty(rightRow, endCol + 1, BorderEdge.Start, Value)
 							End If
 						End If
@@ -116,7 +116,7 @@ Partial Public Class grdView
 					For bottomCol = startCol To endCol
 						SetCellProperty(endRow, bottomCol, BorderEdge.Footer, Value)
 						If endRow < Me._rowCount - 1 Then
-							If CellStyles(_rows(_rowOrder(endRow + 1)).CellDetails(_columnOrder(bottomCol)).Spacing).BottomStyle <> LineStyle.None Then
+							If CellStyles(_rows(_rowOrder(endRow + 1)).CellDetails(_columnOrder(bottomCol)).BorderIndex).BottomStyle <> LineStyle.None Then
 								SetCellProperty(endRow + 1, bottomCol, BorderEdge.Header, Value)
 							End If
 						End If
@@ -142,7 +142,7 @@ Partial Public Class grdView
 					For insideRow = startRow To endRow - 1
 						For insideCol = startCol To endCol
 							'first do horizontal borders
-							If _rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol)).Offset = -1 Then
+							If _rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol)).MergeIndex = -1 Then
 								SetCellProperty(insideRow, insideCol, BorderEdge.Footer, Value)
 							Else
 								' A merged cell gets its Footer on its last row only when the
@@ -150,19 +150,19 @@ Partial Public Class grdView
 								' Example: for range rows 2 to 5, a merge over rows 2 to 3 gets a
 								' line under row 3, set once per covered row with the same value.
 								' A merge over rows 4 to 6 is skipped.
-								If _mergedRanges(_rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol)).Offset).Range.StartRow >= startRow And _mergedRanges(_rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol)).Offset).Range.EndRow < endRow Then
-									SetCellProperty(_mergedRanges(_rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol)).Offset).Range.EndRow, insideCol, BorderEdge.Footer, Value)
+								If _mergedRanges(_rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol)).MergeIndex).Range.StartRow >= startRow And _mergedRanges(_rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol)).MergeIndex).Range.EndRow < endRow Then
+									SetCellProperty(_mergedRanges(_rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol)).MergeIndex).Range.EndRow, insideCol, BorderEdge.Footer, Value)
 								End If
 							End If
 
-							If _rows(_rowOrder(insideRow + 1)).CellDetails(_columnOrder(insideCol)).Offset = -1 Then
+							If _rows(_rowOrder(insideRow + 1)).CellDetails(_columnOrder(insideCol)).MergeIndex = -1 Then
 								SetCellProperty(insideRow + 1, insideCol, BorderEdge.Header, Value)
 							Else
 								' Mirror of the Footer rule: the Header goes on the merge's first
 								' row only when that row is below startRow and the merge ends by
 								' endRow.
-								If _mergedRanges(_rows(_rowOrder(insideRow + 1)).CellDetails(_columnOrder(insideCol)).Offset).Range.StartRow > startRow And _mergedRanges(_rows(_rowOrder(insideRow + 1)).CellDetails(_columnOrder(insideCol)).Offset).Range.EndRow <= endRow Then
-									SetCellProperty(_mergedRanges(_rows(_rowOrder(insideRow + 1)).CellDetails(_columnOrder(insideCol)).Offset).Range.StartRow, insideCol, BorderEdge.Header, Value)
+								If _mergedRanges(_rows(_rowOrder(insideRow + 1)).CellDetails(_columnOrder(insideCol)).MergeIndex).Range.StartRow > startRow And _mergedRanges(_rows(_rowOrder(insideRow + 1)).CellDetails(_columnOrder(insideCol)).MergeIndex).Range.EndRow <= endRow Then
+									SetCellProperty(_mergedRanges(_rows(_rowOrder(insideRow + 1)).CellDetails(_columnOrder(insideCol)).MergeIndex).Range.StartRow, insideCol, BorderEdge.Header, Value)
 								End If
 							End If
 
@@ -172,24 +172,24 @@ Partial Public Class grdView
 					For insideCol = startCol To endCol - 1
 						For insideRow = startRow To endRow
 							'first do vertical borders
-							If _rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol)).Offset = -1 Then
+							If _rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol)).MergeIndex = -1 Then
 								SetCellProperty(insideRow, insideCol, BorderEdge.Body, Value)
 							Else
 								' Same rule by columns: a merged cell gets its Body edge at its
 								' EndColumn only when the merge starts at or after startCol and
 								' ends before endCol.
-								If _mergedRanges(_rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol)).Offset).Range.StartColumn >= startCol And _mergedRanges(_rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol)).Offset).Range.EndColumn < endCol Then
-									SetCellProperty(insideRow, _mergedRanges(_rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol)).Offset).Range.EndColumn, BorderEdge.Body, Value)
+								If _mergedRanges(_rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol)).MergeIndex).Range.StartColumn >= startCol And _mergedRanges(_rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol)).MergeIndex).Range.EndColumn < endCol Then
+									SetCellProperty(insideRow, _mergedRanges(_rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol)).MergeIndex).Range.EndColumn, BorderEdge.Body, Value)
 								End If
 							End If
 
-							If _rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol + 1)).Offset = -1 Then
+							If _rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol + 1)).MergeIndex = -1 Then
 								SetCellProperty(insideRow, insideCol + 1, BorderEdge.Start, Value)
 							Else
 								' The Start edge goes on the merge's first column only when that
 								' column is right of startCol and the merge ends by endCol.
-								If _mergedRanges(_rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol + 1)).Offset).Range.StartColumn > startCol And _mergedRanges(_rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol + 1)).Offset).Range.EndColumn <= endCol Then
-									SetCellProperty(insideRow, _mergedRanges(_rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol + 1)).Offset).Range.StartColumn, BorderEdge.Start, Value)
+								If _mergedRanges(_rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol + 1)).MergeIndex).Range.StartColumn > startCol And _mergedRanges(_rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol + 1)).MergeIndex).Range.EndColumn <= endCol Then
+									SetCellProperty(insideRow, _mergedRanges(_rows(_rowOrder(insideRow)).CellDetails(_columnOrder(insideCol + 1)).MergeIndex).Range.StartColumn, BorderEdge.Start, Value)
 								End If
 							End If
 
@@ -202,19 +202,19 @@ Partial Public Class grdView
 				Case CellBorders.InsideVertical
 					For vertCol = startCol To endCol - 1
 						For vertRow = startRow To endRow
-							If _rows(_rowOrder(vertRow)).CellDetails(_columnOrder(vertCol)).Offset = -1 Then
+							If _rows(_rowOrder(vertRow)).CellDetails(_columnOrder(vertCol)).MergeIndex = -1 Then
 								SetCellProperty(vertRow, vertCol, BorderEdge.Body, Value)
 							Else
-								If _mergedRanges(_rows(_rowOrder(vertRow)).CellDetails(_columnOrder(vertCol)).Offset).Range.StartColumn >= startCol And _mergedRanges(_rows(_rowOrder(vertRow)).CellDetails(_columnOrder(vertCol)).Offset).Range.EndColumn < endCol Then
-									SetCellProperty(vertRow, _mergedRanges(_rows(_rowOrder(vertRow)).CellDetails(_columnOrder(vertCol)).Offset).Range.EndColumn, BorderEdge.Body, Value)
+								If _mergedRanges(_rows(_rowOrder(vertRow)).CellDetails(_columnOrder(vertCol)).MergeIndex).Range.StartColumn >= startCol And _mergedRanges(_rows(_rowOrder(vertRow)).CellDetails(_columnOrder(vertCol)).MergeIndex).Range.EndColumn < endCol Then
+									SetCellProperty(vertRow, _mergedRanges(_rows(_rowOrder(vertRow)).CellDetails(_columnOrder(vertCol)).MergeIndex).Range.EndColumn, BorderEdge.Body, Value)
 								End If
 							End If
 
-							If _rows(_rowOrder(vertRow)).CellDetails(_columnOrder(vertCol + 1)).Offset = -1 Then
+							If _rows(_rowOrder(vertRow)).CellDetails(_columnOrder(vertCol + 1)).MergeIndex = -1 Then
 								SetCellProperty(vertRow, vertCol + 1, BorderEdge.Start, Value)
 							Else
-								If _mergedRanges(_rows(_rowOrder(vertRow)).CellDetails(_columnOrder(vertCol + 1)).Offset).Range.StartColumn > startCol And _mergedRanges(_rows(_rowOrder(vertRow)).CellDetails(_columnOrder(vertCol + 1)).Offset).Range.EndColumn <= endCol Then
-									SetCellProperty(vertRow, _mergedRanges(_rows(_rowOrder(vertRow)).CellDetails(_columnOrder(vertCol + 1)).Offset).Range.StartColumn, BorderEdge.Start, Value)
+								If _mergedRanges(_rows(_rowOrder(vertRow)).CellDetails(_columnOrder(vertCol + 1)).MergeIndex).Range.StartColumn > startCol And _mergedRanges(_rows(_rowOrder(vertRow)).CellDetails(_columnOrder(vertCol + 1)).MergeIndex).Range.EndColumn <= endCol Then
+									SetCellProperty(vertRow, _mergedRanges(_rows(_rowOrder(vertRow)).CellDetails(_columnOrder(vertCol + 1)).MergeIndex).Range.StartColumn, BorderEdge.Start, Value)
 								End If
 							End If
 
@@ -226,19 +226,19 @@ Partial Public Class grdView
 					For horzRow = startRow To endRow - 1
 						For horzCol = startCol To endCol
 
-							If _rows(_rowOrder(horzRow)).CellDetails(_columnOrder(horzCol)).Offset = -1 Then
+							If _rows(_rowOrder(horzRow)).CellDetails(_columnOrder(horzCol)).MergeIndex = -1 Then
 								SetCellProperty(horzRow, horzCol, BorderEdge.Footer, Value)
 							Else
-								If _mergedRanges(_rows(_rowOrder(horzRow)).CellDetails(_columnOrder(horzCol)).Offset).Range.StartRow >= startRow And _mergedRanges(_rows(_rowOrder(horzRow)).CellDetails(_columnOrder(horzCol)).Offset).Range.EndRow < endRow Then
-									SetCellProperty(_mergedRanges(_rows(_rowOrder(horzRow)).CellDetails(_columnOrder(horzCol)).Offset).Range.EndRow, horzCol, BorderEdge.Footer, Value)
+								If _mergedRanges(_rows(_rowOrder(horzRow)).CellDetails(_columnOrder(horzCol)).MergeIndex).Range.StartRow >= startRow And _mergedRanges(_rows(_rowOrder(horzRow)).CellDetails(_columnOrder(horzCol)).MergeIndex).Range.EndRow < endRow Then
+									SetCellProperty(_mergedRanges(_rows(_rowOrder(horzRow)).CellDetails(_columnOrder(horzCol)).MergeIndex).Range.EndRow, horzCol, BorderEdge.Footer, Value)
 								End If
 							End If
 
-							If _rows(_rowOrder(horzRow + 1)).CellDetails(_columnOrder(horzCol)).Offset = -1 Then
+							If _rows(_rowOrder(horzRow + 1)).CellDetails(_columnOrder(horzCol)).MergeIndex = -1 Then
 								SetCellProperty(horzRow + 1, horzCol, BorderEdge.Header, Value)
 							Else
-								If _mergedRanges(_rows(_rowOrder(horzRow + 1)).CellDetails(_columnOrder(horzCol)).Offset).Range.StartRow > startRow And _mergedRanges(_rows(_rowOrder(horzRow + 1)).CellDetails(_columnOrder(horzCol)).Offset).Range.EndRow <= endRow Then
-									SetCellProperty(_mergedRanges(_rows(_rowOrder(horzRow + 1)).CellDetails(_columnOrder(horzCol)).Offset).Range.StartRow, horzCol, BorderEdge.Header, Value)
+								If _mergedRanges(_rows(_rowOrder(horzRow + 1)).CellDetails(_columnOrder(horzCol)).MergeIndex).Range.StartRow > startRow And _mergedRanges(_rows(_rowOrder(horzRow + 1)).CellDetails(_columnOrder(horzCol)).MergeIndex).Range.EndRow <= endRow Then
+									SetCellProperty(_mergedRanges(_rows(_rowOrder(horzRow + 1)).CellDetails(_columnOrder(horzCol)).MergeIndex).Range.StartRow, horzCol, BorderEdge.Header, Value)
 								End If
 							End If
 

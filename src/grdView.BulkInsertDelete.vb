@@ -91,16 +91,16 @@ Partial Public Class grdView
                 ' _columnCount gives one spare entry.
                 ReDim _rows(_rowOrder(aRow)).CellDetails(_columnCount)
                 For aCol = 0 To _columnCount - 1
-                    _rows(_rowOrder(aRow)).CellDetails(aCol).Offset = -1
-                    _rows(_rowOrder(aRow)).CellDetails(aCol).Indent = -1
-                    vCol = _rows(_rowOrder(aRow - 1)).CellDetails(aCol).Padding
-                    _rows(_rowOrder(aRow)).CellDetails(aCol).Padding = vCol
+                    _rows(_rowOrder(aRow)).CellDetails(aCol).MergeIndex = -1
+                    _rows(_rowOrder(aRow)).CellDetails(aCol).ImageIndex = -1
+                    vCol = _rows(_rowOrder(aRow - 1)).CellDetails(aCol).FormatIndex
+                    _rows(_rowOrder(aRow)).CellDetails(aCol).FormatIndex = vCol
                     ' BorderWeight counts the cells that use a format, and DeleteCols decrements
-                    ' it for each cell removed. A Spacing of 0 means no style and is not counted.
+                    ' it for each cell removed. A BorderIndex of 0 means no style and is not counted.
                     _cellFormats(vCol).BorderWeight += 1
-                    vCol = _rows(_rowOrder(aRow - 1)).CellDetails(aCol).Spacing
+                    vCol = _rows(_rowOrder(aRow - 1)).CellDetails(aCol).BorderIndex
                     If vCol <> 0 Then
-                        _rows(_rowOrder(aRow)).CellDetails(aCol).Spacing = vCol
+                        _rows(_rowOrder(aRow)).CellDetails(aCol).BorderIndex = vCol
                         CellStyles(vCol).Weight += 1
                     End If
                 Next
@@ -116,9 +116,9 @@ Partial Public Class grdView
 
                 ReDim _rows(_rowOrder(aRow)).CellDetails(_columnCount)
                 For aCol = 0 To _columnCount - 1
-                    _rows(_rowOrder(aRow)).CellDetails(aCol).Offset = -1
-                    _rows(_rowOrder(aRow)).CellDetails(aCol).Indent = -1
-                    _rows(_rowOrder(aRow)).CellDetails(aCol).Padding = vCol
+                    _rows(_rowOrder(aRow)).CellDetails(aCol).MergeIndex = -1
+                    _rows(_rowOrder(aRow)).CellDetails(aCol).ImageIndex = -1
+                    _rows(_rowOrder(aRow)).CellDetails(aCol).FormatIndex = vCol
                     _cellFormats(vCol).BorderWeight += 1
                 Next
             Next
@@ -127,7 +127,7 @@ Partial Public Class grdView
         ' 2.3) Ajusta las areas combinadas afectadas por las filas insertadas.
         For vCol = 0 To UBound(_mergedRanges)
             ' Inserting at or above StartRow moves the whole range down. Inserting inside it,
-            ' below StartRow, stretches EndRow and sets the new cells' Offset to the range index
+            ' below StartRow, stretches EndRow and sets the new cells' MergeIndex to the range index
             ' so they join the merge. Inserting below EndRow leaves the range alone.
             If _mergedRanges(vCol).IsAnchored Then
                 If lRow <= _mergedRanges(vCol).Range.StartRow Then
@@ -137,7 +137,7 @@ Partial Public Class grdView
                     _mergedRanges(vCol).Range.EndRow += Count
                     For aRow = lRow To lRow + Count - 1
                         For aCol = _mergedRanges(vCol).Range.StartColumn To _mergedRanges(vCol).Range.EndColumn
-                            _rows(_rowOrder(aRow)).CellDetails(_columnOrder(aCol)).Offset = vCol
+                            _rows(_rowOrder(aRow)).CellDetails(_columnOrder(aCol)).MergeIndex = vCol
                         Next
                     Next
                 End If
@@ -322,20 +322,20 @@ Partial Public Class grdView
                 _columns(_columnOrder(aCol)).Indent = -1
                 For aRow = 0 To _rowCount - 1
                     _rows(aRow).CellDetails(_columnOrder(aCol)).Caption = ""
-                    _rows(aRow).CellDetails(_columnOrder(aCol)).Prefix = ""
-                    _rows(aRow).CellDetails(_columnOrder(aCol)).Suffix = ""
-                    _rows(aRow).CellDetails(_columnOrder(aCol)).Format = ""
+                    _rows(aRow).CellDetails(_columnOrder(aCol)).ErrorText = ""
+                    _rows(aRow).CellDetails(_columnOrder(aCol)).ToolTipText = ""
+                    _rows(aRow).CellDetails(_columnOrder(aCol)).CommentText = ""
                     _rows(aRow).CellDetails(_columnOrder(aCol)).Description = ""
-                    _rows(aRow).CellDetails(_columnOrder(aCol)).Offset = -1
-                    _rows(aRow).CellDetails(_columnOrder(aCol)).Indent = -1
+                    _rows(aRow).CellDetails(_columnOrder(aCol)).MergeIndex = -1
+                    _rows(aRow).CellDetails(_columnOrder(aCol)).ImageIndex = -1
                     ' The row loop uses physical indexes directly, so it covers every row whatever
                     ' the display order.
-                    vRow = _rows(aRow).CellDetails(_columnOrder(aCol - 1)).Padding
-                    _rows(aRow).CellDetails(_columnOrder(aCol)).Padding = vRow
+                    vRow = _rows(aRow).CellDetails(_columnOrder(aCol - 1)).FormatIndex
+                    _rows(aRow).CellDetails(_columnOrder(aCol)).FormatIndex = vRow
                     _cellFormats(vRow).BorderWeight += 1
-                    vRow = _rows(aRow).CellDetails(_columnOrder(aCol - 1)).Spacing
+                    vRow = _rows(aRow).CellDetails(_columnOrder(aCol - 1)).BorderIndex
                     If vRow <> 0 Then
-                        _rows(aRow).CellDetails(_columnOrder(aCol)).Spacing = vRow
+                        _rows(aRow).CellDetails(_columnOrder(aCol)).BorderIndex = vRow
                         CellStyles(vRow).Weight += 1
                     End If
                 Next
@@ -366,13 +366,13 @@ Partial Public Class grdView
                 vRow = GetDefaultFormatIndex()
                 For aRow = 0 To _rowCount - 1
                     _rows(aRow).CellDetails(_columnOrder(aCol)).Caption = ""
-                    _rows(aRow).CellDetails(_columnOrder(aCol)).Prefix = ""
-                    _rows(aRow).CellDetails(_columnOrder(aCol)).Suffix = ""
-                    _rows(aRow).CellDetails(_columnOrder(aCol)).Format = ""
+                    _rows(aRow).CellDetails(_columnOrder(aCol)).ErrorText = ""
+                    _rows(aRow).CellDetails(_columnOrder(aCol)).ToolTipText = ""
+                    _rows(aRow).CellDetails(_columnOrder(aCol)).CommentText = ""
                     _rows(aRow).CellDetails(_columnOrder(aCol)).Description = ""
-                    _rows(aRow).CellDetails(_columnOrder(aCol)).Offset = -1
-                    _rows(aRow).CellDetails(_columnOrder(aCol)).Indent = -1
-                    _rows(aRow).CellDetails(_columnOrder(aCol)).Padding = vRow
+                    _rows(aRow).CellDetails(_columnOrder(aCol)).MergeIndex = -1
+                    _rows(aRow).CellDetails(_columnOrder(aCol)).ImageIndex = -1
+                    _rows(aRow).CellDetails(_columnOrder(aCol)).FormatIndex = vRow
                     _cellFormats(vRow).BorderWeight += 1
                 Next
             Next
@@ -390,7 +390,7 @@ Partial Public Class grdView
                     _mergedRanges(vRow).Range.EndColumn += Count
                     For aRow = _mergedRanges(vRow).Range.StartRow To _mergedRanges(vRow).Range.EndRow
                         For aCol = lCol To lCol + Count - 1
-                            _rows(_rowOrder(aRow)).CellDetails(_columnOrder(aCol)).Offset = vRow
+                            _rows(_rowOrder(aRow)).CellDetails(_columnOrder(aCol)).MergeIndex = vRow
                         Next
                     Next
                 End If
@@ -488,12 +488,12 @@ Partial Public Class grdView
                     _mergedRanges(lCol).Range.StartColumn = _mergedRanges(lCol).Range.StartColumn - Count
                     _mergedRanges(lCol).Range.EndColumn = _mergedRanges(lCol).Range.EndColumn - Count
                 ElseIf StartCol <= _mergedRanges(lCol).Range.StartColumn AndAlso StartCol + Count > _mergedRanges(lCol).Range.StartColumn Then
-                    ' Every adjustment loop here skips an unanchored range. Its cells get Offset
+                    ' Every adjustment loop here skips an unanchored range. Its cells get MergeIndex
                     ' -1, the value used for cells outside any merge.
                     _mergedRanges(lCol).IsAnchored = False
                     For aRow = _mergedRanges(lCol).Range.StartRow To _mergedRanges(lCol).Range.EndRow
                         For aCol = _mergedRanges(lCol).Range.StartColumn To _mergedRanges(lCol).Range.EndColumn
-                            _rows(_rowOrder(aRow)).CellDetails(_columnOrder(aCol)).Offset = -1
+                            _rows(_rowOrder(aRow)).CellDetails(_columnOrder(aCol)).MergeIndex = -1
                         Next
                     Next
                 ElseIf StartCol > _mergedRanges(lCol).Range.StartColumn AndAlso StartCol + Count <= _mergedRanges(lCol).Range.EndColumn Then
@@ -514,7 +514,7 @@ Partial Public Class grdView
                 _cursorState.MinSize.Height = _emptyIndex
 
                 ' Walks upward from the row above _firstRow through the visible rows of column
-                ' MinWidth and stops at the first cell with Offset -1, which becomes MinSize
+                ' MinWidth and stops at the first cell with MergeIndex -1, which becomes MinSize
                 ' (Width holds the row, Height the column). If nothing stops the loop, aRow ends
                 ' at -1 and the merged range of the nearest visible merged cell supplies its
                 ' anchor instead. If no visible row exists, MinSize stays empty.
@@ -522,7 +522,7 @@ Partial Public Class grdView
                     lCol = _emptyIndex
                     For aRow = _firstRow - 1 To 0 Step -1
                         If Not _rows(_rowOrder(aRow)).IsHidden Then
-                            If _rows(_rowOrder(aRow)).CellDetails(_columnOrder(_cursorState.MinWidth)).Offset = -1 Then
+                            If _rows(_rowOrder(aRow)).CellDetails(_columnOrder(_cursorState.MinWidth)).MergeIndex = -1 Then
                                 Exit For
                             Else
                                 If lCol = _emptyIndex Then lCol = aRow
@@ -534,8 +534,8 @@ Partial Public Class grdView
                         _cursorState.MinSize.Height = _cursorState.MinWidth
                     Else
                         If lCol <> _emptyIndex Then
-                            _cursorState.MinSize.Width = _mergedRanges(_rows(_rowOrder(lCol)).CellDetails(_columnOrder(_cursorState.MinWidth)).Offset).Range.StartRow
-                            _cursorState.MinSize.Height = _mergedRanges(_rows(_rowOrder(lCol)).CellDetails(_columnOrder(_cursorState.MinWidth)).Offset).Range.StartColumn
+                            _cursorState.MinSize.Width = _mergedRanges(_rows(_rowOrder(lCol)).CellDetails(_columnOrder(_cursorState.MinWidth)).MergeIndex).Range.StartRow
+                            _cursorState.MinSize.Height = _mergedRanges(_rows(_rowOrder(lCol)).CellDetails(_columnOrder(_cursorState.MinWidth)).MergeIndex).Range.StartColumn
                         End If
                     End If
                 End If
@@ -558,7 +558,7 @@ Partial Public Class grdView
                     lCol = _emptyIndex
                     For aRow = _firstRow - 1 To 0 Step -1
                         If Not _rows(_rowOrder(aRow)).IsHidden Then
-                            If _rows(_rowOrder(aRow)).CellDetails(_columnOrder(_cursorState.MinHeight)).Offset = -1 Then
+                            If _rows(_rowOrder(aRow)).CellDetails(_columnOrder(_cursorState.MinHeight)).MergeIndex = -1 Then
                                 Exit For
                             Else
                                 If lCol = _emptyIndex Then lCol = aRow
@@ -570,8 +570,8 @@ Partial Public Class grdView
                         _cursorState.MaxSize.Height = _cursorState.MinHeight
                     Else
                         If lCol <> _emptyIndex Then
-                            _cursorState.MaxSize.Width = _mergedRanges(_rows(_rowOrder(lCol)).CellDetails(_columnOrder(_cursorState.MinHeight)).Offset).Range.StartRow
-                            _cursorState.MaxSize.Height = _mergedRanges(_rows(_rowOrder(lCol)).CellDetails(_columnOrder(_cursorState.MinHeight)).Offset).Range.StartColumn
+                            _cursorState.MaxSize.Width = _mergedRanges(_rows(_rowOrder(lCol)).CellDetails(_columnOrder(_cursorState.MinHeight)).MergeIndex).Range.StartRow
+                            _cursorState.MaxSize.Height = _mergedRanges(_rows(_rowOrder(lCol)).CellDetails(_columnOrder(_cursorState.MinHeight)).MergeIndex).Range.StartColumn
                             ' Keeps MaxSize from naming the same merged anchor as MinSize.
                             If _cursorState.MinSize.Width = _cursorState.MaxSize.Width AndAlso _
                                _cursorState.MinSize.Height = _cursorState.MaxSize.Height Then
@@ -597,11 +597,11 @@ Partial Public Class grdView
             nCol = _columnOrder(StartCol + lCol)
             For aRow = 0 To _rowCount - 1
                 ' Releases the per-cell references taken on insertion. Every cell counts once in
-                ' its Padding format's BorderWeight, and once in its Spacing style's Weight unless
-                ' Spacing is 0.
-                _cellFormats(_rows(aRow).CellDetails(nCol).Padding).BorderWeight -= 1
-                If _rows(aRow).CellDetails(nCol).Spacing <> 0 Then _
-                    CellStyles(_rows(aRow).CellDetails(nCol).Spacing).Weight -= 1
+                ' its FormatIndex format's BorderWeight, and once in its BorderIndex style's Weight unless
+                ' BorderIndex is 0.
+                _cellFormats(_rows(aRow).CellDetails(nCol).FormatIndex).BorderWeight -= 1
+                If _rows(aRow).CellDetails(nCol).BorderIndex <> 0 Then _
+                    CellStyles(_rows(aRow).CellDetails(nCol).BorderIndex).Weight -= 1
             Next
             ' Index -1 marks a column without an editor. Otherwise Index, as a string, is the key
             ' of its drop-down in _editorControls. The handlers are detached before the control is

@@ -138,14 +138,14 @@ Partial Public Class grdView
                 ' and before any cell is marked for redraw.
                 RaiseEvent CellValueChanged(Me, New CellEventArgs(row, col))
                 If _autoRedraw Then
-                    ' Offset is an index into _mergedRanges, and -1 means the cell is in no merged
+                    ' MergeIndex is an index into _mergedRanges, and -1 means the cell is in no merged
                     ' range. For a merged cell, every cell of its range is marked, so the range is
                     ' redrawn as a whole. For example, rows 2 to 3 and columns 1 to 2 mark four
                     ' cells. The range bounds go through _rowOrder and _columnOrder just like row
                     ' and col.
-                    If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
-                        For r As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow
-                            For c As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn
+                    If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex <> -1 Then
+                        For r As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndRow
+                            For c As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndColumn
                                 _rows(_rowOrder(r)).CellDetails(_columnOrder(c)).IsVisible = True
                             Next
                         Next
@@ -163,7 +163,7 @@ Partial Public Class grdView
         Get
             Call ThrowIfInvalidCell(row, col)
 
-            Return _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Indent
+            Return _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).ImageIndex
 
         End Get
         Set(ByVal Value As Integer)
@@ -172,15 +172,15 @@ Partial Public Class grdView
                 Return
             End If
 
-            ' Indent has no range check. Every accepted write marks the cell for redraw, even if
+            ' ImageIndex has no range check. Every accepted write marks the cell for redraw, even if
             ' the value is the same, and no CellValueChanged is raised.
-            _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Indent = Value
+            _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).ImageIndex = Value
 
             If _autoRedraw Then
                 ' This uses the same redraw steps as Items, but without a change check.
-                If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset > -1 Then
-                    For r As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow
-                        For c As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn
+                If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex > -1 Then
+                    For r As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndRow
+                        For c As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndColumn
                             _rows(_rowOrder(r)).CellDetails(_columnOrder(c)).IsVisible = True
                         Next
                     Next
@@ -197,9 +197,9 @@ Partial Public Class grdView
         Get
             Call ThrowIfInvalidCell(row, col)
 
-            ' The cell's Padding value is the index into _cellFormats, where all its style entries
+            ' The cell's FormatIndex value is the index into _cellFormats, where all its style entries
             ' are read from.
-            Return _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).TextAlign
+            Return _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).TextAlign
 
         End Get
         Set(ByVal Value As TextAlignment)
@@ -220,9 +220,9 @@ Partial Public Class grdView
             Call SetCellProperty(row, col, CellProperty.Open, Value)
 
             If _autoRedraw Then
-                If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset > -1 Then
-                    For r As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow
-                        For c As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn
+                If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex > -1 Then
+                    For r As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndRow
+                        For c As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndColumn
                             _rows(_rowOrder(r)).CellDetails(_columnOrder(c)).IsVisible = True
                         Next
                     Next
@@ -238,7 +238,7 @@ Partial Public Class grdView
         Get
             Call ThrowIfInvalidCell(row, col)
 
-            Return _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).PictureAlign
+            Return _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).PictureAlign
 
         End Get
         Set(ByVal Value As PictureAlignment)
@@ -259,9 +259,9 @@ Partial Public Class grdView
             Call SetCellProperty(row, col, CellProperty.Save2, Value)
 
             If _autoRedraw Then
-                If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset > -1 Then
-                    For r As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow
-                        For c As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn
+                If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex > -1 Then
+                    For r As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndRow
+                        For c As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndColumn
                             _rows(_rowOrder(r)).CellDetails(_columnOrder(c)).IsVisible = True
                         Next
                     Next
@@ -277,7 +277,7 @@ Partial Public Class grdView
         Get
             Call ThrowIfInvalidCell(row, col)
 
-            Return _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).BackColor
+            Return _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).BackColor
 
         End Get
         Set(ByVal Value As Color)
@@ -290,9 +290,9 @@ Partial Public Class grdView
             Call SetCellProperty(row, col, CellProperty.Print, Value)
 
             If _autoRedraw Then
-                If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset > -1 Then
-                    For r As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow
-                        For c As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn
+                If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex > -1 Then
+                    For r As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndRow
+                        For c As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndColumn
                             _rows(_rowOrder(r)).CellDetails(_columnOrder(c)).IsVisible = True
                         Next
                     Next
@@ -309,7 +309,7 @@ Partial Public Class grdView
         Get
             Call ThrowIfInvalidCell(row, col)
 
-            Return _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).ForeColor
+            Return _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).ForeColor
 
         End Get
         Set(ByVal Value As Color)
@@ -321,9 +321,9 @@ Partial Public Class grdView
             Call SetCellProperty(row, col, CellProperty.Preview, Value)
 
             If _autoRedraw Then
-                If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset > -1 Then
-                    For r As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow
-                        For c As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn
+                If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex > -1 Then
+                    For r As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndRow
+                        For c As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndColumn
                             _rows(_rowOrder(r)).CellDetails(_columnOrder(c)).IsVisible = True
                         Next
                     Next
@@ -340,7 +340,7 @@ Partial Public Class grdView
         Get
             Call ThrowIfInvalidCell(row, col)
 
-            Return _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont
+            Return _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont
 
         End Get
         Set(ByVal Value As Font)
@@ -354,9 +354,9 @@ Partial Public Class grdView
             Call SetCellProperty(row, col, CellProperty.Close, Value.Clone())
 
             If _autoRedraw Then
-                If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset > -1 Then
-                    For r As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow
-                        For c As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn
+                If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex > -1 Then
+                    For r As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndRow
+                        For c As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndColumn
                             _rows(_rowOrder(r)).CellDetails(_columnOrder(c)).IsVisible = True
                         Next
                     Next
@@ -373,7 +373,7 @@ Partial Public Class grdView
         Get
             Call ThrowIfInvalidCell(row, col)
 
-            Return _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Name
+            Return _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.Name
 
         End Get
         Set(ByVal Value As String)
@@ -385,12 +385,12 @@ Partial Public Class grdView
             ' Only the family changes; size and style are copied from the current font. The new
             ' Font is measured in points, so a font held in another unit whose SizeInPoints is 12
             ' comes back as a 12-point font.
-            Call SetCellProperty(row, col, CellProperty.Close, New Font(Value, _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.SizeInPoints, _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Style))
+            Call SetCellProperty(row, col, CellProperty.Close, New Font(Value, _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.SizeInPoints, _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.Style))
 
             If _autoRedraw Then
-                If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset > -1 Then
-                    For r As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow
-                        For c As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn
+                If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex > -1 Then
+                    For r As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndRow
+                        For c As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndColumn
                             _rows(_rowOrder(r)).CellDetails(_columnOrder(c)).IsVisible = True
                         Next
                     Next
@@ -406,7 +406,7 @@ Partial Public Class grdView
         Get
             Call ThrowIfInvalidCell(row, col)
 
-            Return _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.SizeInPoints
+            Return _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.SizeInPoints
 
         End Get
         Set(ByVal Value As Single)
@@ -418,12 +418,12 @@ Partial Public Class grdView
             ' The size is taken in points, and the family and style are kept. A size of zero or
             ' less makes the Font constructor throw before SetCellProperty runs, so the cell keeps
             ' its old font.
-            Call SetCellProperty(row, col, CellProperty.Close, New Font(_cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Name, Value, _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Style))
+            Call SetCellProperty(row, col, CellProperty.Close, New Font(_cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.Name, Value, _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.Style))
 
             If _autoRedraw Then
-                If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset > -1 Then
-                    For r As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow
-                        For c As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn
+                If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex > -1 Then
+                    For r As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndRow
+                        For c As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndColumn
                             _rows(_rowOrder(r)).CellDetails(_columnOrder(c)).IsVisible = True
                         Next
                     Next
@@ -440,7 +440,7 @@ Partial Public Class grdView
         Get
             Call ThrowIfInvalidCell(row, col)
 
-            Return _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Bold
+            Return _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.Bold
 
         End Get
         Set(ByVal Value As Boolean)
@@ -457,41 +457,41 @@ Partial Public Class grdView
             If Value Then
                 Dim style As FontStyle = FontStyle.Bold
 
-                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Italic Then
+                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.Italic Then
                     style = style Or FontStyle.Italic
                 End If
 
-                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Underline Then
+                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.Underline Then
                     style = style Or FontStyle.Underline
                 End If
 
-                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Strikeout Then
+                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.Strikeout Then
                     style = style Or FontStyle.Strikeout
                 End If
 
-                Call SetCellProperty(row, col, CellProperty.Close, New Font(_cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont, style))
+                Call SetCellProperty(row, col, CellProperty.Close, New Font(_cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont, style))
             Else
                 Dim style As FontStyle = FontStyle.Regular
 
-                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Italic Then
+                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.Italic Then
                     style = style Or FontStyle.Italic
                 End If
 
-                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Underline Then
+                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.Underline Then
                     style = style Or FontStyle.Underline
                 End If
 
-                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Strikeout Then
+                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.Strikeout Then
                     style = style Or FontStyle.Strikeout
                 End If
 
-                Call SetCellProperty(row, col, CellProperty.Close, New Font(_cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont, style))
+                Call SetCellProperty(row, col, CellProperty.Close, New Font(_cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont, style))
             End If
 
             If _autoRedraw Then
-                If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset > -1 Then
-                    For r As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow
-                        For c As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn
+                If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex > -1 Then
+                    For r As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndRow
+                        For c As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndColumn
                             _rows(_rowOrder(r)).CellDetails(_columnOrder(c)).IsVisible = True
                         Next
                     Next
@@ -507,7 +507,7 @@ Partial Public Class grdView
         Get
             Call ThrowIfInvalidCell(row, col)
 
-            Return _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Italic
+            Return _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.Italic
 
         End Get
         Set(ByVal Value As Boolean)
@@ -521,41 +521,41 @@ Partial Public Class grdView
             If Value Then
                 Dim style As FontStyle = FontStyle.Italic
 
-                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Bold Then
+                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.Bold Then
                     style = style Or FontStyle.Bold
                 End If
 
-                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Underline Then
+                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.Underline Then
                     style = style Or FontStyle.Underline
                 End If
 
-                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Strikeout Then
+                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.Strikeout Then
                     style = style Or FontStyle.Strikeout
                 End If
 
-                Call SetCellProperty(row, col, CellProperty.Close, New Font(_cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont, style))
+                Call SetCellProperty(row, col, CellProperty.Close, New Font(_cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont, style))
             Else
                 Dim style As FontStyle = FontStyle.Regular
 
-                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Bold Then
+                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.Bold Then
                     style = style Or FontStyle.Bold
                 End If
 
-                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Underline Then
+                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.Underline Then
                     style = style Or FontStyle.Underline
                 End If
 
-                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Strikeout Then
+                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.Strikeout Then
                     style = style Or FontStyle.Strikeout
                 End If
 
-                Call SetCellProperty(row, col, CellProperty.Close, New Font(_cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont, style))
+                Call SetCellProperty(row, col, CellProperty.Close, New Font(_cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont, style))
             End If
 
             If _autoRedraw Then
-                If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset > -1 Then
-                    For r As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow
-                        For c As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn
+                If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex > -1 Then
+                    For r As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndRow
+                        For c As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndColumn
                             _rows(_rowOrder(r)).CellDetails(_columnOrder(c)).IsVisible = True
                         Next
                     Next
@@ -572,7 +572,7 @@ Partial Public Class grdView
         Get
             Call ThrowIfInvalidCell(row, col)
 
-            Return _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Underline
+            Return _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.Underline
 
         End Get
         Set(ByVal Value As Boolean)
@@ -586,41 +586,41 @@ Partial Public Class grdView
             If Value Then
                 Dim style As FontStyle = FontStyle.Underline
 
-                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Bold Then
+                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.Bold Then
                     style = style Or FontStyle.Bold
                 End If
 
-                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Italic Then
+                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.Italic Then
                     style = style Or FontStyle.Italic
                 End If
 
-                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Strikeout Then
+                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.Strikeout Then
                     style = style Or FontStyle.Strikeout
                 End If
 
-                Call SetCellProperty(row, col, CellProperty.Close, New Font(_cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont, style))
+                Call SetCellProperty(row, col, CellProperty.Close, New Font(_cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont, style))
             Else
                 Dim style As FontStyle = FontStyle.Regular
 
-                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Bold Then
+                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.Bold Then
                     style = style Or FontStyle.Bold
                 End If
 
-                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Italic Then
+                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.Italic Then
                     style = style Or FontStyle.Italic
                 End If
 
-                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Strikeout Then
+                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.Strikeout Then
                     style = style Or FontStyle.Strikeout
                 End If
 
-                Call SetCellProperty(row, col, CellProperty.Close, New Font(_cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont, style))
+                Call SetCellProperty(row, col, CellProperty.Close, New Font(_cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont, style))
             End If
 
             If _autoRedraw Then
-                If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset > -1 Then
-                    For r As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow
-                        For c As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn
+                If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex > -1 Then
+                    For r As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndRow
+                        For c As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndColumn
                             _rows(_rowOrder(r)).CellDetails(_columnOrder(c)).IsVisible = True
                         Next
                     Next
@@ -637,7 +637,7 @@ Partial Public Class grdView
         Get
             Call ThrowIfInvalidCell(row, col)
 
-            Return _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Strikeout
+            Return _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.Strikeout
 
         End Get
         Set(ByVal Value As Boolean)
@@ -650,41 +650,41 @@ Partial Public Class grdView
             If Value Then
                 Dim style As FontStyle = FontStyle.Strikeout
 
-                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Bold Then
+                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.Bold Then
                     style = style Or FontStyle.Bold
                 End If
 
-                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Italic Then
+                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.Italic Then
                     style = style Or FontStyle.Italic
                 End If
 
-                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Underline Then
+                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.Underline Then
                     style = style Or FontStyle.Underline
                 End If
 
-                Call SetCellProperty(row, col, CellProperty.Close, New Font(_cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont, style))
+                Call SetCellProperty(row, col, CellProperty.Close, New Font(_cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont, style))
             Else
                 Dim style As FontStyle = FontStyle.Regular
 
-                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Bold Then
+                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.Bold Then
                     style = style Or FontStyle.Bold
                 End If
 
-                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Italic Then
+                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.Italic Then
                     style = style Or FontStyle.Italic
                 End If
 
-                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Underline Then
+                If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.Underline Then
                     style = style Or FontStyle.Underline
                 End If
 
-                Call SetCellProperty(row, col, CellProperty.Close, New Font(_cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont, style))
+                Call SetCellProperty(row, col, CellProperty.Close, New Font(_cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont, style))
             End If
 
             If _autoRedraw Then
-                If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset > -1 Then
-                    For r As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow
-                        For c As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn
+                If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex > -1 Then
+                    For r As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndRow
+                        For c As Integer = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndColumn
                             _rows(_rowOrder(r)).CellDetails(_columnOrder(c)).IsVisible = True
                         Next
                     Next
@@ -704,7 +704,7 @@ Partial Public Class grdView
         Get
             Call ThrowIfInvalidCell(row, col)
 
-            Return _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).Kind
+            Return _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).Kind
 
         End Get
     End Property

@@ -66,12 +66,12 @@ Partial Public Class grdView
 
 
         ' bMerged is set when this cell and the current cell share one merged range, meaning the
-        ' same Offset other than -1. Every cell of that range is then coloured and focused like
+        ' same MergeIndex other than -1. Every cell of that range is then coloured and focused like
         ' the current cell.
-        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
+        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex <> -1 Then
             If _currentRow <> -1 AndAlso _currentColumn <> -1 Then
-                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset <> -1 Then
-                    If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset = _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset Then
+                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex <> -1 Then
+                    If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex = _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex Then
                         bMerged = True
                     End If
                 End If
@@ -91,7 +91,7 @@ Partial Public Class grdView
                 ' Within those modes it is drawn for unmerged cells and when highlighting is off.
                 ' In Free selection it is also drawn when no click or key is pending, or when
                 ' _extendToLastRow and _multiSelect are not both set.
-                If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset = -1 OrElse
+                If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex = -1 OrElse
                   (Not _clickPending AndAlso Not _charHandled AndAlso _selectionMode = RenteTia.SelectionMode.Free) OrElse
                   _highlightMode = HighLightMode.Never OrElse
                   ((Not _extendToLastRow OrElse Not _multiSelect) AndAlso _selectionMode = RenteTia.SelectionMode.Free) Then
@@ -116,7 +116,7 @@ Partial Public Class grdView
                 End If
                 ' An unmerged current cell always takes the selection path; merged ranges continue
                 ' to the pending-input tests.
-                If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset = -1 Then
+                If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex = -1 Then
                     GoTo la1
                 End If
                 ' A handled key press keeps the normal colours. In Free mode with nothing pending
@@ -143,12 +143,12 @@ la0:
                     BackColor = _cellBackColorAlt
                 End If
                 ' Unbound grids (_currencyManager Nothing) read colours from the cell's format
-                ' entry indexed by its Padding value; bound grids read them from the column.
+                ' entry indexed by its FormatIndex value; bound grids read them from the column.
                 If _currencyManager Is Nothing Then
                     If row < _firstRow + _fixedRowCount OrElse col < _firstColumn + _fixedColumnCount Then
                         ForeColor = _frozenForeColor
                     Else
-                        ForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).ForeColor
+                        ForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).ForeColor
                     End If
                 Else
                     ForeColor = _columns(_columnOrder(col)).ForeColor
@@ -159,18 +159,18 @@ la0:
                 ' for every frozen cell.
                 If row < _firstRow + _fixedRowCount OrElse col < _firstColumn + _fixedColumnCount Then
                     If _frozenBackColor = _defaultFrozenBackColor Then
-                        BackColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).BackColor
+                        BackColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).BackColor
                     Else
                         BackColor = _frozenBackColor
                     End If
                     If _frozenForeColor = _defaultFrozenForeColor Then
-                        ForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).ForeColor
+                        ForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).ForeColor
                     Else
                         ForeColor = _frozenForeColor
                     End If
                 Else
-                    BackColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).BackColor
-                    ForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).ForeColor
+                    BackColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).BackColor
+                    ForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).ForeColor
                 End If
             Else
                 BackColor = _columns(_columnOrder(col)).BackColor
@@ -196,7 +196,7 @@ la1:
                         If row < _firstRow + _fixedRowCount OrElse col < _firstColumn + _fixedColumnCount Then
                             ForeColor = _frozenForeColor
                         Else
-                            ForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).ForeColor
+                            ForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).ForeColor
                         End If
                     Else
                         ForeColor = _columns(_columnOrder(col)).ForeColor
@@ -204,18 +204,18 @@ la1:
                 ElseIf _currencyManager Is Nothing Then
                     If row < _firstRow + _fixedRowCount OrElse col < _firstColumn + _fixedColumnCount Then
                         If _frozenBackColor = _defaultFrozenBackColor Then
-                            BackColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).BackColor
+                            BackColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).BackColor
                         Else
                             BackColor = _frozenBackColor
                         End If
                         If _frozenForeColor = _defaultFrozenForeColor Then
-                            ForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).ForeColor
+                            ForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).ForeColor
                         Else
                             ForeColor = _frozenForeColor
                         End If
                     Else
-                        BackColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).BackColor
-                        ForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).ForeColor
+                        BackColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).BackColor
+                        ForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).ForeColor
                     End If
                 Else
                     BackColor = _columns(_columnOrder(col)).BackColor
@@ -231,7 +231,7 @@ la1:
             ' only in Free mode with no click or key pending. Otherwise they get normal colours at
             ' la2, and any highlight is painted strip by strip after the background fill.
             If _highlightMode <> HighLightMode.Never Then
-                If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <= -1 Then
+                If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex <= -1 Then
                     GoTo la3
                 End If
                 If Not _clickPending Then
@@ -254,7 +254,7 @@ la2:
                     If row < _firstRow + _fixedRowCount OrElse col < _firstColumn + _fixedColumnCount Then
                         ForeColor = _frozenForeColor
                     Else
-                        ForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).ForeColor
+                        ForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).ForeColor
                     End If
                 Else
                     ForeColor = _columns(_columnOrder(col)).ForeColor
@@ -262,18 +262,18 @@ la2:
             ElseIf _currencyManager Is Nothing Then
                 If row < _firstRow + _fixedRowCount OrElse col < _firstColumn + _fixedColumnCount Then
                     If _frozenBackColor = _defaultFrozenBackColor Then
-                        BackColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).BackColor
+                        BackColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).BackColor
                     Else
                         BackColor = _frozenBackColor
                     End If
                     If _frozenForeColor = _defaultFrozenForeColor Then
-                        ForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).ForeColor
+                        ForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).ForeColor
                     Else
                         ForeColor = _frozenForeColor
                     End If
                 Else
-                    BackColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).BackColor
-                    ForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).ForeColor
+                    BackColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).BackColor
+                    ForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).ForeColor
                 End If
             Else
                 BackColor = _columns(_columnOrder(col)).BackColor
@@ -295,7 +295,7 @@ la3:
                     If row < _firstRow + _fixedRowCount OrElse col < _firstColumn + _fixedColumnCount Then
                         ForeColor = _frozenForeColor
                     Else
-                        ForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).ForeColor
+                        ForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).ForeColor
                     End If
                 Else
                     ForeColor = _columns(_columnOrder(col)).ForeColor
@@ -303,18 +303,18 @@ la3:
             ElseIf _currencyManager Is Nothing Then
                 If row < _firstRow + _fixedRowCount OrElse col < _firstColumn + _fixedColumnCount Then
                     If _frozenBackColor = _defaultFrozenBackColor Then
-                        BackColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).BackColor
+                        BackColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).BackColor
                     Else
                         BackColor = _frozenBackColor
                     End If
                     If _frozenForeColor = _defaultFrozenForeColor Then
-                        ForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).ForeColor
+                        ForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).ForeColor
                     Else
                         ForeColor = _frozenForeColor
                     End If
                 Else
-                    BackColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).BackColor
-                    ForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).ForeColor
+                    BackColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).BackColor
+                    ForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).ForeColor
                 End If
             Else
                 BackColor = _columns(_columnOrder(col)).BackColor
@@ -331,7 +331,7 @@ la4:
         End Using
 
 
-        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
+        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex <> -1 Then
             If Not _clickPending AndAlso Not _charHandled AndAlso _selectionMode = RenteTia.SelectionMode.Free Then
                 GoTo jump
             End If
@@ -345,8 +345,8 @@ la4:
                 ' While editing, the range whose start matches the position held in _currentCell
                 ' gets no per-strip highlight, so its background stays as filled above.
                 If Not _isEditing OrElse
-                    _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartRow <> _currentCell.Width OrElse
-                    _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartColumn <> _currentCell.Height Then
+                    _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartRow <> _currentCell.Width OrElse
+                    _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartColumn <> _currentCell.Height Then
                     If _selectionMode = RenteTia.SelectionMode.ByColumn OrElse
                         (_clickPending AndAlso _selectionMode = RenteTia.SelectionMode.Free) Then
                         selCount = 0
@@ -354,7 +354,7 @@ la4:
                         ' column widens it by that column's Height and then moves it right, so
                         ' hidden columns take no space.
                         modWin32API.SetRect(rc, CInt(_headerBounds.Left), CInt(_headerBounds.Top), CInt(_headerBounds.Left), CInt(_headerBounds.Bottom))
-                        For j = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn
+                        For j = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndColumn
                             If Not _columns(_columnOrder(j)).IsHidden Then
                                 If IsSelectedCell(row, j) Then
                                     selCount += 1
@@ -363,8 +363,8 @@ la4:
                                     ' When the next visible column of the range is not selected, a
                                     ' single-width grid line at this strip's right edge separates
                                     ' highlighted from unhighlighted columns.
-                                    If j + 1 <= _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn Then
-                                        For k = j + 1 To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn
+                                    If j + 1 <= _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndColumn Then
+                                        For k = j + 1 To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndColumn
                                             If Not _columns(_columnOrder(k)).IsHidden Then
                                                 Exit For
                                             End If
@@ -374,14 +374,14 @@ la4:
                                         ' loop that runs to completion leaves its counter one step
                                         ' beyond the limit. The k <= EndColumn test relies on
                                         ' that.
-                                        If k <= _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn AndAlso Not IsSelectedCell(row, k) Then
+                                        If k <= _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndColumn AndAlso Not IsSelectedCell(row, k) Then
                                             If _gridLines = RenteTia.GridLines.Both OrElse _gridLines = RenteTia.GridLines.Vertical Then
                                                 g.DrawLine(New Pen(_gridLineColor, _gridLineWidth), rc.Right - 1, rc.Top, rc.Right - 1, rc.Bottom)
                                             End If
                                         End If
                                     End If
-                                ElseIf j + 1 <= _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn Then
-                                    For k = j + 1 To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn
+                                ElseIf j + 1 <= _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndColumn Then
+                                    For k = j + 1 To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndColumn
                                         If Not _columns(_columnOrder(k)).IsHidden Then
                                             Exit For
                                         End If
@@ -389,7 +389,7 @@ la4:
                                     ' The opposite boundary case: this column is unselected and
                                     ' the next visible one is selected, so the edge gets a
                                     ' double-width grid line at rc.Left plus this column's Height.
-                                    If k <= _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn AndAlso IsSelectedCell(row, k) Then
+                                    If k <= _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndColumn AndAlso IsSelectedCell(row, k) Then
                                         If _gridLines = RenteTia.GridLines.Both OrElse _gridLines = RenteTia.GridLines.Vertical Then
                                             g.DrawLine(New Pen(_gridLineColor, _gridLineWidth * 2), rc.Left + _columns(_columnOrder(j)).Height, rc.Top, rc.Left + _columns(_columnOrder(j)).Height, rc.Bottom)
                                         End If
@@ -406,8 +406,8 @@ la4:
                         Next
                         ' The text switches to the selection fore colour only when every column of
                         ' the range is selected; a range over columns 3 to 5 needs selCount = 3.
-                        If selCount = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn -
-                               _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartColumn + 1 Then
+                        If selCount = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndColumn -
+                               _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartColumn + 1 Then
                             ForeColor = _selectionForeColor
                         End If
                     End If
@@ -419,33 +419,33 @@ la4:
                        (_charHandled AndAlso _selectionMode = RenteTia.SelectionMode.Free) Then
                         selCount = 0
                         modWin32API.SetRect(rc, CInt(_headerBounds.Left), CInt(_headerBounds.Top), CInt(_headerBounds.Right), CInt(_headerBounds.Top))
-                        For i = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow
+                        For i = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndRow
                             If Not _rows(_rowOrder(i)).IsHidden Then
                                 If IsSelectedCell(i, col) Then
                                     selCount += 1
                                     rc.Bottom = rc.Top + _rows(_rowOrder(i)).Width
                                     g.FillRectangle(New SolidBrush(_selectionBackColor), RectangleF.FromLTRB(rc.Left, rc.Top, rc.Right, rc.Bottom))
-                                    If i + 1 <= _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow Then
-                                        For k = i + 1 To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow
+                                    If i + 1 <= _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndRow Then
+                                        For k = i + 1 To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndRow
                                             If Not _rows(_rowOrder(k)).IsHidden Then
                                                 Exit For
                                             End If
                                         Next
                                         ' As with columns, k past EndRow means no visible row
                                         ' follows i inside the range.
-                                        If k <= _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow AndAlso Not IsSelectedCell(k, col) Then
+                                        If k <= _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndRow AndAlso Not IsSelectedCell(k, col) Then
                                             If _gridLines = RenteTia.GridLines.Both OrElse _gridLines = RenteTia.GridLines.Horizontal Then
                                                 g.DrawLine(New Pen(_gridLineColor, _gridLineWidth), rc.Left, rc.Bottom - 1, rc.Right, rc.Bottom - 1)
                                             End If
                                         End If
                                     End If
-                                ElseIf i + 1 <= _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow Then
-                                    For k = i + 1 To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow
+                                ElseIf i + 1 <= _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndRow Then
+                                    For k = i + 1 To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndRow
                                         If Not _rows(_rowOrder(k)).IsHidden Then
                                             Exit For
                                         End If
                                     Next
-                                    If k <= _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow AndAlso IsSelectedCell(k, col) Then
+                                    If k <= _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndRow AndAlso IsSelectedCell(k, col) Then
                                         If _gridLines = RenteTia.GridLines.Both OrElse _gridLines = RenteTia.GridLines.Horizontal Then
                                             g.DrawLine(New Pen(_gridLineColor, _gridLineWidth * 2), rc.Left, rc.Top + _rows(_rowOrder(i)).Width, rc.Right, rc.Top + _rows(_rowOrder(i)).Width)
                                         End If
@@ -457,8 +457,8 @@ la4:
                                 selCount += 1
                             End If
                         Next
-                        If selCount = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow -
-                               _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartRow + 1 Then
+                        If selCount = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndRow -
+                               _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartRow + 1 Then
                             ForeColor = _selectionForeColor
                         End If
                     End If
@@ -467,14 +467,14 @@ la4:
         End If
 jump:
         ' Display settings come from the cell's format entry in unbound grids and from the column
-        ' in bound ones. The image index comes from the cell's or the column's Indent.
+        ' in bound ones. The image index comes from the cell's ImageIndex or the column's Indent.
         If _currencyManager Is Nothing Then
-            ta = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).TextAlign
-            pa = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).PictureAlign
-            fmt = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).Format
-            wordWrap = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).WordWrap
-            imageIndex = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Indent
-            cellKind = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).Kind
+            ta = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).TextAlign
+            pa = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).PictureAlign
+            fmt = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).Format
+            wordWrap = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).WordWrap
+            imageIndex = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).ImageIndex
+            cellKind = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).Kind
         Else
             ta = _columns(_columnOrder(col)).TextAlign
             pa = _columns(_columnOrder(col)).PictureAlign
@@ -605,7 +605,7 @@ jump:
                 ' Empty text, or a text clip with no area, skips all font and layout work.
                 If cellContent IsNot Nothing AndAlso cellContent.ToString.Length > 0 AndAlso
                 (_textClip.Width > 0 AndAlso _textClip.Height > 0) Then
-                    Dim f1 As Font = CType(If(_currencyManager Is Nothing, _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Clone, _columns(_columnOrder(col)).CellFont.Clone), Font)
+                    Dim f1 As Font = CType(If(_currencyManager Is Nothing, _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.Clone, _columns(_columnOrder(col)).CellFont.Clone), Font)
                     Dim stringformat As New StringFormat
 
                     ' With word wrap, centre and bottom alignments measure the wrapped height at
@@ -787,17 +787,17 @@ jump:
           (_headerBounds.Width >= 18 AndAlso _headerBounds.Height >= 18) Then
             ' Bound and virtual grids ask the CellErrorTextNeeded handler on every paint of a cell
             ' at or past _firstRow and _firstColumn. The stored text is passed in and the
-            ' handler's answer is stored back in the cell's Prefix. Other grids draw from Prefix
+            ' handler's answer is stored back in the cell's ErrorText. Other grids draw from ErrorText
             ' as stored.
             If _currencyManager IsNot Nothing OrElse IsVirtualMode Then
                 If row >= _firstRow AndAlso col >= _firstColumn Then
-                    Dim errorArgs = New CellErrorTextNeededEventArgs(row, col, _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Prefix)
+                    Dim errorArgs = New CellErrorTextNeededEventArgs(row, col, _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).ErrorText)
                     RaiseEvent CellErrorTextNeeded(Me, errorArgs)
-                    _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Prefix = errorArgs.ErrorText
+                    _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).ErrorText = errorArgs.ErrorText
                 End If
             End If
             ' Blank or whitespace-only error text draws no icon.
-            If Len(Trim(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Prefix)) > 0 Then
+            If Len(Trim(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).ErrorText)) > 0 Then
                 Using errIcon As New Icon(Me.GetType, "Error.ico")
                     g.DrawIcon(errIcon, CInt(_headerBounds.Right - 16), CInt(_headerBounds.Top + (_headerBounds.Height - 14) / 2))
                 End Using
@@ -814,12 +814,12 @@ jump:
             ' keep it in the cell's Format field.
             If _currencyManager IsNot Nothing OrElse IsVirtualMode Then
                 If row >= _firstRow AndAlso col >= _firstColumn Then
-                    Dim commentArgs = New CellCommentTextNeededEventArgs(row, col, _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Format)
+                    Dim commentArgs = New CellCommentTextNeededEventArgs(row, col, _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).CommentText)
                     RaiseEvent CellCommentTextNeeded(Me, commentArgs)
-                    _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Format = commentArgs.CommentText
+                    _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).CommentText = commentArgs.CommentText
                 End If
             End If
-            If Len(Trim(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Format)) > 0 Then
+            If Len(Trim(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).CommentText)) > 0 Then
                 Dim indicatorPoints(2) As Point
                 indicatorPoints(0) = New Point(CInt(_headerBounds.Right - CommentIndicatorSize3), CInt(_headerBounds.Top))
                 indicatorPoints(1) = New Point(CInt(_headerBounds.Right), CInt(_headerBounds.Top))
@@ -836,7 +836,7 @@ jump:
         ' Borders of an unmerged cell; each cell draws only its bottom and right edges. When no
         ' visible row or column follows, the loops leave nextRow = _rowCount or nextCol =
         ' _columnCount, and the neighbour lookups below are skipped.
-        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset = -1 Then
+        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex = -1 Then
             For nextRow = row + 1 To _rowCount - 1
                 If Not _rows(_rowOrder(nextRow)).IsHidden Then
                     Exit For
@@ -850,12 +850,12 @@ jump:
             ' The bottom edge uses this cell's RightStyle, else the BottomStyle of the cell in the
             ' next visible row. Pens are centred on the edge, so only half of the 2 or 4 px width
             ' lies inside _headerBounds.
-            If CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).RightStyle <> LineStyle.None Then
-                Linestyle1 = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).RightStyle
-                linecolor = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).RightColor
-            ElseIf nextRow < _rowCount AndAlso CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(col)).Spacing).BottomStyle <> LineStyle.None Then
-                Linestyle1 = CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(col)).Spacing).BottomStyle
-                linecolor = CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(col)).Spacing).BottomColor
+            If CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).RightStyle <> LineStyle.None Then
+                Linestyle1 = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).RightStyle
+                linecolor = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).RightColor
+            ElseIf nextRow < _rowCount AndAlso CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(col)).BorderIndex).BottomStyle <> LineStyle.None Then
+                Linestyle1 = CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(col)).BorderIndex).BottomStyle
+                linecolor = CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(col)).BorderIndex).BottomColor
             End If
             ' linewidth records the bottom line's thickness. The right-edge grid line below stops
             ' that many pixels above Bottom so it does not cover the bottom border, so this Select
@@ -887,12 +887,12 @@ jump:
 
             ' The right edge uses this cell's LeftStyle, else the TopStyle of the cell in the next
             ' visible column.
-            If CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).LeftStyle <> LineStyle.None Then
-                Linestyle2 = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).LeftStyle
-                linecolor2 = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).LeftColor
-            ElseIf nextCol < _columnCount AndAlso CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(nextCol)).Spacing).TopStyle <> LineStyle.None Then
-                Linestyle2 = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(nextCol)).Spacing).TopStyle
-                linecolor2 = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(nextCol)).Spacing).TopColor
+            If CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).LeftStyle <> LineStyle.None Then
+                Linestyle2 = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).LeftStyle
+                linecolor2 = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).LeftColor
+            ElseIf nextCol < _columnCount AndAlso CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(nextCol)).BorderIndex).TopStyle <> LineStyle.None Then
+                Linestyle2 = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(nextCol)).BorderIndex).TopStyle
+                linecolor2 = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(nextCol)).BorderIndex).TopColor
             End If
             Select Case Linestyle2
                 Case LineStyle.Thin
@@ -910,34 +910,34 @@ jump:
             ' bottom-right corner in cornerColor. Each side is 1 px for thin or dotted and 2 px
             ' for thick, and both x and y must be positive.
             If nextRow < _rowCount AndAlso nextCol < _columnCount Then
-                If CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(nextCol)).Spacing).BottomStyle <> LineStyle.None Then
-                    If CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(nextCol)).Spacing).BottomStyle = LineStyle.Thick Then
+                If CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(nextCol)).BorderIndex).BottomStyle <> LineStyle.None Then
+                    If CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(nextCol)).BorderIndex).BottomStyle = LineStyle.Thick Then
                         y = 2
                     Else
                         y = 1
                     End If
-                ElseIf CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(nextCol)).Spacing).RightStyle <> LineStyle.None Then
-                    If CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(nextCol)).Spacing).RightStyle = LineStyle.Thick Then
+                ElseIf CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(nextCol)).BorderIndex).RightStyle <> LineStyle.None Then
+                    If CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(nextCol)).BorderIndex).RightStyle = LineStyle.Thick Then
                         y = 2
                     Else
                         y = 1
                     End If
                 End If
 
-                If CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(nextCol)).Spacing).TopStyle <> LineStyle.None Then
-                    If CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(nextCol)).Spacing).TopStyle = LineStyle.Thick Then
+                If CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(nextCol)).BorderIndex).TopStyle <> LineStyle.None Then
+                    If CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(nextCol)).BorderIndex).TopStyle = LineStyle.Thick Then
                         x = 2
                     Else
                         x = 1
                     End If
-                    cornerColor = CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(nextCol)).Spacing).TopColor
-                ElseIf CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(col)).Spacing).LeftStyle <> LineStyle.None Then
-                    If CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(col)).Spacing).LeftStyle = LineStyle.Thick Then
+                    cornerColor = CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(nextCol)).BorderIndex).TopColor
+                ElseIf CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(col)).BorderIndex).LeftStyle <> LineStyle.None Then
+                    If CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(col)).BorderIndex).LeftStyle = LineStyle.Thick Then
                         x = 2
                     Else
                         x = 1
                     End If
-                    cornerColor = CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(col)).Spacing).LeftColor
+                    cornerColor = CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(col)).BorderIndex).LeftColor
                 End If
 
 
@@ -950,13 +950,13 @@ jump:
             ' Borders of a merged range. The searches start after the range's end row and end
             ' column, so the neighbours are the first visible row below and the first visible
             ' column right of the whole range.
-            For nextRow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow + 1 To _rowCount - 1
+            For nextRow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndRow + 1 To _rowCount - 1
                 If Not _rows(_rowOrder(nextRow)).IsHidden Then
                     Exit For
                 End If
             Next
 
-            For nextCol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn + 1 To _columnCount - 1
+            For nextCol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndColumn + 1 To _columnCount - 1
                 If Not _columns(_columnOrder(nextCol)).IsHidden Then Exit For
             Next
             ' The bottom border is drawn per visible column of the range, advancing x by each
@@ -964,7 +964,7 @@ jump:
             If nextRow < _rowCount Then
                 x = CInt(_headerBounds.Left)
                 prevCol = -1
-                For gcol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn
+                For gcol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndColumn
                     If Not _columns(_columnOrder(gcol)).IsHidden AndAlso _columns(_columnOrder(gcol)).Height <> 0 Then
 
                         ' joinWidth stretches a segment left by 1 or 2 px into the joint with the
@@ -975,14 +975,14 @@ jump:
                         joinWidth = 0
                         If prevCol >= 0 Then
 
-                            If CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(gcol)).Spacing).TopStyle <> LineStyle.None Then
-                                If CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(gcol)).Spacing).TopStyle = LineStyle.Thick Then
+                            If CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(gcol)).BorderIndex).TopStyle <> LineStyle.None Then
+                                If CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(gcol)).BorderIndex).TopStyle = LineStyle.Thick Then
                                     joinWidth = 2
                                 Else
                                     joinWidth = 1
                                 End If
-                            ElseIf CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(prevCol)).Spacing).LeftStyle <> LineStyle.None Then
-                                If CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(prevCol)).Spacing).LeftStyle = LineStyle.Thick Then
+                            ElseIf CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(prevCol)).BorderIndex).LeftStyle <> LineStyle.None Then
+                                If CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(prevCol)).BorderIndex).LeftStyle = LineStyle.Thick Then
                                     joinWidth = 2
                                 Else
                                     joinWidth = 1
@@ -995,15 +995,15 @@ jump:
 
                         ' Styles come from the last visible row of the range, searched upward from
                         ' EndRow.
-                        For grow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartRow Step -1
+                        For grow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartRow Step -1
                             If Not _rows(_rowOrder(grow)).IsHidden Then Exit For
                         Next
-                        If CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(gcol)).Spacing).RightStyle <> LineStyle.None Then
-                            Linestyle1 = CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(gcol)).Spacing).RightStyle
-                            linecolor = CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(gcol)).Spacing).RightColor
-                        ElseIf CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(gcol)).Spacing).BottomStyle <> LineStyle.None Then
-                            Linestyle1 = CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(gcol)).Spacing).BottomStyle
-                            linecolor = CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(gcol)).Spacing).BottomColor
+                        If CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(gcol)).BorderIndex).RightStyle <> LineStyle.None Then
+                            Linestyle1 = CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(gcol)).BorderIndex).RightStyle
+                            linecolor = CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(gcol)).BorderIndex).RightColor
+                        ElseIf CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(gcol)).BorderIndex).BottomStyle <> LineStyle.None Then
+                            Linestyle1 = CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(gcol)).BorderIndex).BottomStyle
+                            linecolor = CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(gcol)).BorderIndex).BottomColor
                         End If
                         Select Case Linestyle1
                             Case LineStyle.Thin
@@ -1027,26 +1027,26 @@ jump:
             Else
                 ' With no visible row below the range, only the range's own RightStyle applies,
                 ' else the grid line.
-                For grow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartRow Step -1
+                For grow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartRow Step -1
                     If Not _rows(_rowOrder(grow)).IsHidden Then
                         Exit For
                     End If
                 Next
 
                 x = CInt(_headerBounds.Left)
-                For gcol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn
+                For gcol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndColumn
                     If Not _columns(_columnOrder(gcol)).IsHidden And Not _columns(_columnOrder(gcol)).Height = 0 Then
-                        If CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(gcol)).Spacing).RightStyle <> LineStyle.None Then
-                            Select Case CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(gcol)).Spacing).RightStyle
+                        If CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(gcol)).BorderIndex).RightStyle <> LineStyle.None Then
+                            Select Case CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(gcol)).BorderIndex).RightStyle
                                 Case LineStyle.Thin
                                     linewidth = 1
-                                    g.DrawLine(New Pen(CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(gcol)).Spacing).RightColor, 2), CSng(x), _headerBounds.Bottom, CSng(x + _columns(_columnOrder(gcol)).Height), _headerBounds.Bottom)
+                                    g.DrawLine(New Pen(CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(gcol)).BorderIndex).RightColor, 2), CSng(x), _headerBounds.Bottom, CSng(x + _columns(_columnOrder(gcol)).Height), _headerBounds.Bottom)
                                 Case LineStyle.Thick
                                     linewidth = 2
-                                    g.DrawLine(New Pen(CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(gcol)).Spacing).RightColor, 4), CSng(x), _headerBounds.Bottom, CSng(x + _columns(_columnOrder(gcol)).Height), _headerBounds.Bottom)
+                                    g.DrawLine(New Pen(CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(gcol)).BorderIndex).RightColor, 4), CSng(x), _headerBounds.Bottom, CSng(x + _columns(_columnOrder(gcol)).Height), _headerBounds.Bottom)
                                 Case LineStyle.Dot
                                     linewidth = 1
-                                    DrawDashedLine(g, x, _headerBounds.Bottom - 1, x + _columns(_columnOrder(gcol)).Height, _headerBounds.Bottom - 1, CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(gcol)).Spacing).RightColor)
+                                    DrawDashedLine(g, x, _headerBounds.Bottom - 1, x + _columns(_columnOrder(gcol)).Height, _headerBounds.Bottom - 1, CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(gcol)).BorderIndex).RightColor)
                             End Select
                         Else
                             If _gridLines = RenteTia.GridLines.Both OrElse _gridLines = RenteTia.GridLines.Horizontal Then
@@ -1065,19 +1065,19 @@ jump:
             If nextCol < _columnCount Then
                 y = CInt(_headerBounds.Top)
                 prevRow = -1
-                For grow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow
+                For grow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndRow
                     If Not _rows(_rowOrder(grow)).IsHidden AndAlso _rows(_rowOrder(grow)).Width <> 0 Then
                         joinHeight = 0
                         If prevRow >= 0 Then
 
-                            If CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(nextCol)).Spacing).BottomStyle <> LineStyle.None Then
-                                If CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(nextCol)).Spacing).BottomStyle = LineStyle.Thick Then
+                            If CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(nextCol)).BorderIndex).BottomStyle <> LineStyle.None Then
+                                If CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(nextCol)).BorderIndex).BottomStyle = LineStyle.Thick Then
                                     joinHeight = 2
                                 Else
                                     joinHeight = 1
                                 End If
-                            ElseIf CellStyles(_rows(_rowOrder(prevRow)).CellDetails(_columnOrder(nextCol)).Spacing).RightStyle <> LineStyle.None Then
-                                If CellStyles(_rows(_rowOrder(prevRow)).CellDetails(_columnOrder(nextCol)).Spacing).RightStyle = LineStyle.Thick Then
+                            ElseIf CellStyles(_rows(_rowOrder(prevRow)).CellDetails(_columnOrder(nextCol)).BorderIndex).RightStyle <> LineStyle.None Then
+                                If CellStyles(_rows(_rowOrder(prevRow)).CellDetails(_columnOrder(nextCol)).BorderIndex).RightStyle = LineStyle.Thick Then
                                     joinHeight = 2
                                 Else
                                     joinHeight = 1
@@ -1086,17 +1086,17 @@ jump:
                         End If
                         prevRow = grow
                         Linestyle2 = LineStyle.None
-                        For gcol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartColumn Step -1
+                        For gcol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartColumn Step -1
                             If Not _columns(_columnOrder(gcol)).IsHidden Then Exit For
                         Next
 
-                        If CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(gcol)).Spacing).LeftStyle <> LineStyle.None Then
+                        If CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(gcol)).BorderIndex).LeftStyle <> LineStyle.None Then
 
-                            Linestyle2 = CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(gcol)).Spacing).LeftStyle
-                            linecolor2 = CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(gcol)).Spacing).LeftColor
-                        ElseIf CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(nextCol)).Spacing).TopStyle <> LineStyle.None Then
-                            Linestyle2 = CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(nextCol)).Spacing).TopStyle
-                            linecolor2 = CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(nextCol)).Spacing).TopColor
+                            Linestyle2 = CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(gcol)).BorderIndex).LeftStyle
+                            linecolor2 = CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(gcol)).BorderIndex).LeftColor
+                        ElseIf CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(nextCol)).BorderIndex).TopStyle <> LineStyle.None Then
+                            Linestyle2 = CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(nextCol)).BorderIndex).TopStyle
+                            linecolor2 = CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(nextCol)).BorderIndex).TopColor
                         End If
 
                         Select Case Linestyle2
@@ -1115,7 +1115,7 @@ jump:
                                     ' Only the last row's grid segment is shortened by linewidth,
                                     ' which still holds the value left by the bottom-border loop
                                     ' above.
-                                    If grow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow Then
+                                    If grow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndRow Then
                                         g.DrawLine(New Pen(_gridLineColor, 2), _headerBounds.Right, CSng(y), _headerBounds.Right, CSng(y + _rows(_rowOrder(grow)).Width - linewidth))
                                     Else
                                         g.DrawLine(New Pen(_gridLineColor, 2), _headerBounds.Right, CSng(y), _headerBounds.Right, CSng(y + _rows(_rowOrder(grow)).Width))
@@ -1128,23 +1128,23 @@ jump:
                     End If
                 Next grow
             Else
-                For gcol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartColumn Step -1
+                For gcol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartColumn Step -1
                     If Not _columns(_columnOrder(gcol)).IsHidden Then
                         Exit For
                     End If
                 Next
                 y = CInt(_headerBounds.Top)
-                For grow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow
+                For grow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndRow
                     If Not _rows(_rowOrder(grow)).IsHidden And Not _rows(_rowOrder(grow)).Width = 0 Then
 
-                        If CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(gcol)).Spacing).LeftStyle <> LineStyle.None Then
-                            Select Case CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(gcol)).Spacing).LeftStyle
+                        If CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(gcol)).BorderIndex).LeftStyle <> LineStyle.None Then
+                            Select Case CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(gcol)).BorderIndex).LeftStyle
                                 Case LineStyle.Thin
-                                    g.DrawLine(New Pen(CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(gcol)).Spacing).LeftColor, 2), _headerBounds.Right, CSng(y), _headerBounds.Right, CSng(y + _rows(_rowOrder(grow)).Width))
+                                    g.DrawLine(New Pen(CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(gcol)).BorderIndex).LeftColor, 2), _headerBounds.Right, CSng(y), _headerBounds.Right, CSng(y + _rows(_rowOrder(grow)).Width))
                                 Case LineStyle.Thick
-                                    g.DrawLine(New Pen(CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(gcol)).Spacing).LeftColor, 4), _headerBounds.Right, CSng(y), _headerBounds.Right, CSng(y + _rows(_rowOrder(grow)).Width))
+                                    g.DrawLine(New Pen(CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(gcol)).BorderIndex).LeftColor, 4), _headerBounds.Right, CSng(y), _headerBounds.Right, CSng(y + _rows(_rowOrder(grow)).Width))
                                 Case LineStyle.Dot
-                                    DrawDashedLine(g, _headerBounds.Right - 1, y, _headerBounds.Right - 1, y + _rows(_rowOrder(grow)).Width, CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(gcol)).Spacing).LeftColor)
+                                    DrawDashedLine(g, _headerBounds.Right - 1, y, _headerBounds.Right - 1, y + _rows(_rowOrder(grow)).Width, CellStyles(_rows(_rowOrder(grow)).CellDetails(_columnOrder(gcol)).BorderIndex).LeftColor)
                             End Select
                         Else
                             If _gridLines = RenteTia.GridLines.Both OrElse _gridLines = RenteTia.GridLines.Vertical Then
@@ -1162,29 +1162,29 @@ jump:
         ' Diagonals are drawn after text and borders, so they lie over them. InnerHorizontalStyle
         ' runs bottom-left to top-right and InnerVerticalStyle top-left to bottom-right; thick
         ' lines are moved in by one more pixel.
-        If CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).InnerHorizontalStyle <> LineStyle.None Then
+        If CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).InnerHorizontalStyle <> LineStyle.None Then
 
-            Select Case CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).InnerHorizontalStyle
+            Select Case CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).InnerHorizontalStyle
                 Case LineStyle.Thin
-                    g.DrawLine(New Pen(CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).HorizontalColor, 1), _headerBounds.Left, _headerBounds.Bottom - 1, _headerBounds.Right - 1, _headerBounds.Top)
+                    g.DrawLine(New Pen(CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).HorizontalColor, 1), _headerBounds.Left, _headerBounds.Bottom - 1, _headerBounds.Right - 1, _headerBounds.Top)
                 Case LineStyle.Thick
-                    g.DrawLine(New Pen(CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).HorizontalColor, 2), _headerBounds.Left, _headerBounds.Bottom - 2, _headerBounds.Right - 2, _headerBounds.Top)
+                    g.DrawLine(New Pen(CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).HorizontalColor, 2), _headerBounds.Left, _headerBounds.Bottom - 2, _headerBounds.Right - 2, _headerBounds.Top)
                 Case LineStyle.Dot
-                    DrawDashedLine(g, _headerBounds.Left, _headerBounds.Bottom - 1, _headerBounds.Right - 1, _headerBounds.Top, CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).HorizontalColor)
+                    DrawDashedLine(g, _headerBounds.Left, _headerBounds.Bottom - 1, _headerBounds.Right - 1, _headerBounds.Top, CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).HorizontalColor)
             End Select
 
         End If
 
 
-        If CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).InnerVerticalStyle <> LineStyle.None Then
+        If CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).InnerVerticalStyle <> LineStyle.None Then
 
-            Select Case CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).InnerVerticalStyle
+            Select Case CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).InnerVerticalStyle
                 Case LineStyle.Thin
-                    g.DrawLine(New Pen(CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).VerticalColor, 1), _headerBounds.Left, _headerBounds.Top, _headerBounds.Right - 1, _headerBounds.Bottom - 1)
+                    g.DrawLine(New Pen(CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).VerticalColor, 1), _headerBounds.Left, _headerBounds.Top, _headerBounds.Right - 1, _headerBounds.Bottom - 1)
                 Case LineStyle.Thick
-                    g.DrawLine(New Pen(CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).VerticalColor, 2), _headerBounds.Left - 1, _headerBounds.Top - 1, _headerBounds.Right - 2, _headerBounds.Bottom - 2)
+                    g.DrawLine(New Pen(CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).VerticalColor, 2), _headerBounds.Left - 1, _headerBounds.Top - 1, _headerBounds.Right - 2, _headerBounds.Bottom - 2)
                 Case LineStyle.Dot
-                    DrawDashedLine(g, _headerBounds.Left, _headerBounds.Top, _headerBounds.Right - 1, _headerBounds.Bottom - 1, CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).VerticalColor)
+                    DrawDashedLine(g, _headerBounds.Left, _headerBounds.Top, _headerBounds.Right - 1, _headerBounds.Bottom - 1, CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).VerticalColor)
             End Select
 
         End If
@@ -1195,15 +1195,15 @@ jump:
         ' border occupies that edge, which keeps the dotted frame inside the lines.
         If drawfocusrect AndAlso _rows(_rowOrder(row)).Width > 1 AndAlso _columns(_columnOrder(col)).Height > 1 Then
             rc.Right = CInt(_headerBounds.Right)
-            If _gridLines = RenteTia.GridLines.Both OrElse _gridLines = RenteTia.GridLines.Vertical OrElse CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).LeftStyle <> LineStyle.None Then
+            If _gridLines = RenteTia.GridLines.Both OrElse _gridLines = RenteTia.GridLines.Vertical OrElse CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).LeftStyle <> LineStyle.None Then
                 rc.Right = CInt(_headerBounds.Right - _gridLineWidth)
-            ElseIf nextCol < _columnCount AndAlso CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(nextCol)).Spacing).TopStyle <> LineStyle.None Then
+            ElseIf nextCol < _columnCount AndAlso CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(nextCol)).BorderIndex).TopStyle <> LineStyle.None Then
                 rc.Right = CInt(_headerBounds.Right - _gridLineWidth)
             End If
             rc.Bottom = CInt(_headerBounds.Bottom)
-            If _gridLines = RenteTia.GridLines.Both OrElse _gridLines = RenteTia.GridLines.Horizontal OrElse CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).RightStyle <> LineStyle.None Then
+            If _gridLines = RenteTia.GridLines.Both OrElse _gridLines = RenteTia.GridLines.Horizontal OrElse CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).RightStyle <> LineStyle.None Then
                 rc.Bottom = CInt(_headerBounds.Bottom - _gridLineWidth)
-            ElseIf nextRow < _rowCount AndAlso CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(col)).Spacing).BottomStyle <> LineStyle.None Then
+            ElseIf nextRow < _rowCount AndAlso CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(col)).BorderIndex).BottomStyle <> LineStyle.None Then
                 rc.Bottom = CInt(_headerBounds.Bottom - _gridLineWidth)
             End If
             modWin32API.SetRect(rc, CInt(_headerBounds.Left), CInt(_headerBounds.Top), rc.Right, rc.Bottom)

@@ -52,9 +52,9 @@ Partial Public Class grdView
         Select Case _comboButtonMode
             Case RenteTia.ShowComboButton.MouseMove
                 If action = EditAction.Off Then
-                    If row >= _firstRow AndAlso col >= _firstColumn AndAlso _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
-                        mergeRow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).range.StartRow
-                        mergeCol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).range.StartColumn
+                    If row >= _firstRow AndAlso col >= _firstColumn AndAlso _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex <> -1 Then
+                        mergeRow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).range.StartRow
+                        mergeCol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).range.StartColumn
                         If CanEditCell(mergeRow, mergeCol) Then
                             ' While a combo list is dropped down, hovering leaves the edit, the
                             ' scroll position and the hover cell untouched.
@@ -110,9 +110,9 @@ Partial Public Class grdView
                         ' The clicked cell is replaced by the anchor of its merged range before
                         ' the cell kind and editability are read. Scrolling happens only when that
                         ' anchor is editable.
-                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
-                            mergeRow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).range.StartRow
-                            mergeCol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).range.StartColumn
+                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex <> -1 Then
+                            mergeRow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).range.StartRow
+                            mergeCol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).range.StartColumn
                             row = mergeRow
                             col = mergeCol
                             If CanEditCell(mergeRow, mergeCol) Then
@@ -126,10 +126,10 @@ Partial Public Class grdView
                         End If
                         ' In bound mode (_currencyManager set) the cell kind comes from the
                         ' column. Otherwise it comes from the cell's own format, found through
-                        ' CellDetails.Padding.
+                        ' CellDetails.FormatIndex.
                         Dim cellKind As CellType
                         If _currencyManager Is Nothing Then
-                            cellKind = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).Kind
+                            cellKind = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).Kind
                         Else
                             cellKind = _columns(_columnOrder(col)).Kind
                         End If
@@ -159,9 +159,9 @@ Partial Public Class grdView
                                     ' click opens it. For a merged cell, the current cell counts
                                     ' as clicked when its own merged range starts at the same
                                     ' anchor row and column.
-                                    If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
+                                    If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex <> -1 Then
                                         If _currentRow > -1 AndAlso _currentColumn > -1 Then
-                                            If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartColumn = col Then
+                                            If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartColumn = col Then
                                                 isCurrent = True
                                             End If
                                         End If
@@ -195,9 +195,9 @@ Partial Public Class grdView
                                 ' A checkbox editor opens only when the click lands on the cell
                                 ' that is already current.
                                 Case CellType.CheckBox
-                                    If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
+                                    If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex <> -1 Then
                                         If _currentRow > -1 AndAlso _currentColumn > -1 Then
-                                            If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartColumn = col Then
+                                            If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartColumn = col Then
                                                 isCurrent = True
                                             End If
                                         End If
@@ -222,9 +222,9 @@ Partial Public Class grdView
                                         linkValue = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Caption
                                     End If
                                     If linkValue IsNot Nothing AndAlso linkValue.ToString().Length > 0 Then
-                                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
+                                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex <> -1 Then
                                             If _currentRow <> _emptyIndex AndAlso _currentColumn <> _emptyIndex Then
-                                                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartColumn = col Then
+                                                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartColumn = col Then
                                                     isCurrent = True
                                                 End If
                                             End If
@@ -241,9 +241,9 @@ Partial Public Class grdView
                                         ' This second test is the same as the one above, so it
                                         ' matters only when the link value was empty, because the
                                         ' first test was then skipped.
-                                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
+                                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex <> -1 Then
                                             If _currentRow <> _emptyIndex AndAlso _currentColumn <> _emptyIndex Then
-                                                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartColumn = col Then
+                                                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartColumn = col Then
                                                     isCurrent = True
                                                 End If
                                             End If
@@ -255,9 +255,9 @@ Partial Public Class grdView
                                         End If
                                     End If
                                 Case CellType.TextBox
-                                    If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
+                                    If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex <> -1 Then
                                         If _currentRow <> _emptyIndex AndAlso _currentColumn <> _emptyIndex Then
-                                            If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartColumn = col Then
+                                            If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartColumn = col Then
                                                 isCurrent = True
                                             End If
                                         End If
@@ -268,9 +268,9 @@ Partial Public Class grdView
                                         BeginCellEdit(row, col, CellType.TextBox)
                                     End If
                                 Case CellType.ComboBox
-                                    If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
+                                    If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex <> -1 Then
                                         If _currentRow <> _emptyIndex AndAlso _currentColumn <> _emptyIndex Then
-                                            If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartColumn = col Then
+                                            If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartColumn = col Then
                                                 isCurrent = True
                                             End If
                                         End If
@@ -281,9 +281,9 @@ Partial Public Class grdView
                                         BeginCellEdit(row, col, CellType.ComboBox)
                                     End If
                                 Case CellType.Calendar
-                                    If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
+                                    If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex <> -1 Then
                                         If _currentRow <> _emptyIndex AndAlso _currentColumn <> _emptyIndex Then
-                                            If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartColumn = col Then
+                                            If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartColumn = col Then
                                                 isCurrent = True
                                             End If
                                         End If
@@ -294,9 +294,9 @@ Partial Public Class grdView
                                         BeginCellEdit(row, col, CellType.Calendar)
                                     End If
                                 Case CellType.Button
-                                    If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
+                                    If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex <> -1 Then
                                         If _currentRow <> _emptyIndex AndAlso _currentColumn <> _emptyIndex Then
-                                            If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartColumn = col Then
+                                            If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartColumn = col Then
                                                 isCurrent = True
                                             End If
                                         End If
@@ -317,16 +317,16 @@ Partial Public Class grdView
                 If action = EditAction.Off Then
                     ' The anchor lookup runs only for cells at or beyond _firstRow and
                     ' _firstColumn. A header cell keeps its own position.
-                    If row >= _firstRow AndAlso col >= _firstColumn AndAlso _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
-                        mergeRow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).range.StartRow
-                        mergeCol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).range.StartColumn
+                    If row >= _firstRow AndAlso col >= _firstColumn AndAlso _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex <> -1 Then
+                        mergeRow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).range.StartRow
+                        mergeCol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).range.StartColumn
                         row = mergeRow
                         col = mergeCol
                     End If
                     If row >= _firstRow AndAlso col >= _firstColumn Then
                         Dim cellKind As CellType
                         If _currencyManager Is Nothing Then
-                            cellKind = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).Kind
+                            cellKind = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).Kind
                         Else
                             cellKind = _columns(_columnOrder(col)).Kind
                         End If
@@ -356,9 +356,9 @@ Partial Public Class grdView
                         If col < 0 Then
                             Return
                         End If
-                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
-                            mergeRow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).range.StartRow
-                            mergeCol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).range.StartColumn
+                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex <> -1 Then
+                            mergeRow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).range.StartRow
+                            mergeCol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).range.StartColumn
                             row = mergeRow
                             col = mergeCol
                             If CanEditCell(mergeRow, mergeCol) Then
@@ -372,7 +372,7 @@ Partial Public Class grdView
                         End If
                         Dim cellKind As CellType
                         If _currencyManager Is Nothing Then
-                            cellKind = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).Kind
+                            cellKind = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).Kind
                         Else
                             cellKind = _columns(_columnOrder(col)).Kind
                         End If
@@ -389,9 +389,9 @@ Partial Public Class grdView
                                     linkValue = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Caption
                                 End If
                                 If linkValue IsNot Nothing AndAlso linkValue.ToString().Length > 0 Then
-                                    If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
+                                    If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex <> -1 Then
                                         If _currentRow <> _emptyIndex AndAlso _currentColumn <> _emptyIndex Then
-                                            If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartColumn = col Then
+                                            If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartColumn = col Then
                                                 isCurrent = True
                                             End If
                                         End If
@@ -417,9 +417,9 @@ Partial Public Class grdView
                                     ' button editors do not open in this mode. Text and link cells
                                     ' do not check these keys.
                                     If Not isShift AndAlso Not isControl Then
-                                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
+                                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex <> -1 Then
                                             If _currentRow <> _emptyIndex AndAlso _currentColumn <> _emptyIndex Then
-                                                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartColumn = col Then
+                                                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartColumn = col Then
                                                     isCurrent = True
                                                 End If
                                             End If
@@ -442,9 +442,9 @@ Partial Public Class grdView
                                         linkValue = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Caption
                                     End If
                                     If linkValue IsNot Nothing AndAlso linkValue.ToString().Length > 0 Then
-                                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
+                                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex <> -1 Then
                                             If _currentRow <> _emptyIndex AndAlso _currentColumn <> _emptyIndex Then
-                                                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartColumn = col Then
+                                                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartColumn = col Then
                                                     isCurrent = True
                                                 End If
                                             End If
@@ -458,9 +458,9 @@ Partial Public Class grdView
                                         End If
                                         RaiseHyperlinkClick(row, col, linkValue.ToString())
                                     ElseIf _singleClickEdit OrElse (_selectionMode = RenteTia.SelectionMode.Free AndAlso _focusRectMode = FocusRectMode.None) Then
-                                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
+                                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex <> -1 Then
                                             If _currentRow <> _emptyIndex AndAlso _currentColumn <> _emptyIndex Then
-                                                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartColumn = col Then
+                                                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartColumn = col Then
                                                     isCurrent = True
                                                 End If
                                             End If
@@ -475,9 +475,9 @@ Partial Public Class grdView
                                 ' single-click condition.
                                 Case CellType.TextBox
                                     If _singleClickEdit OrElse (_selectionMode = RenteTia.SelectionMode.Free AndAlso _focusRectMode = FocusRectMode.None) Then
-                                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
+                                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex <> -1 Then
                                             If _currentRow <> _emptyIndex AndAlso _currentColumn <> _emptyIndex Then
-                                                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartColumn = col Then
+                                                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartColumn = col Then
                                                     isCurrent = True
                                                 End If
                                             End If
@@ -490,9 +490,9 @@ Partial Public Class grdView
                                     End If
                                 Case CellType.ComboBox
                                     If Not isShift AndAlso Not isControl Then
-                                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
+                                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex <> -1 Then
                                             If _currentRow <> _emptyIndex AndAlso _currentColumn <> _emptyIndex Then
-                                                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartColumn = col Then
+                                                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartColumn = col Then
                                                     isCurrent = True
                                                 End If
                                             End If
@@ -505,9 +505,9 @@ Partial Public Class grdView
                                     End If
                                 Case CellType.Calendar
                                     If Not isShift AndAlso Not isControl Then
-                                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
+                                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex <> -1 Then
                                             If _currentRow <> _emptyIndex AndAlso _currentColumn <> _emptyIndex Then
-                                                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartColumn = col Then
+                                                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartColumn = col Then
                                                     isCurrent = True
                                                 End If
                                             End If
@@ -520,9 +520,9 @@ Partial Public Class grdView
                                     End If
                                 Case CellType.Button
                                     If Not isShift AndAlso Not isControl Then
-                                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
+                                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex <> -1 Then
                                             If _currentRow <> _emptyIndex AndAlso _currentColumn <> _emptyIndex Then
-                                                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartColumn = col Then
+                                                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartColumn = col Then
                                                     isCurrent = True
                                                 End If
                                             End If
@@ -542,16 +542,16 @@ Partial Public Class grdView
             ' gated by the single-click condition, and only checkbox also checks Shift and Ctrl.
             Case RenteTia.ShowComboButton.Editing
                 If action = EditAction.Off Then
-                    If row >= _firstRow AndAlso col >= _firstColumn AndAlso _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
-                        mergeRow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).range.StartRow
-                        mergeCol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).range.StartColumn
+                    If row >= _firstRow AndAlso col >= _firstColumn AndAlso _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex <> -1 Then
+                        mergeRow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).range.StartRow
+                        mergeCol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).range.StartColumn
                         row = mergeRow
                         col = mergeCol
                     End If
                     If row >= _firstRow AndAlso col >= _firstColumn Then
                         Dim cellKind As CellType
                         If _currencyManager Is Nothing Then
-                            cellKind = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).Kind
+                            cellKind = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).Kind
                         Else
                             cellKind = _columns(_columnOrder(col)).Kind
                         End If
@@ -577,9 +577,9 @@ Partial Public Class grdView
                         If col < 0 Then
                             Return
                         End If
-                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
-                            mergeRow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).range.StartRow
-                            mergeCol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).range.StartColumn
+                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex <> -1 Then
+                            mergeRow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).range.StartRow
+                            mergeCol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).range.StartColumn
                             row = mergeRow
                             col = mergeCol
                             If CanEditCell(mergeRow, mergeCol) Then
@@ -593,7 +593,7 @@ Partial Public Class grdView
                         End If
                         Dim cellKind As CellType
                         If _currencyManager Is Nothing Then
-                            cellKind = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).Kind
+                            cellKind = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).Kind
                         Else
                             cellKind = _columns(_columnOrder(col)).Kind
                         End If
@@ -610,9 +610,9 @@ Partial Public Class grdView
                                     linkValue = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Caption
                                 End If
                                 If linkValue IsNot Nothing AndAlso linkValue.ToString().Length > 0 Then
-                                    If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
+                                    If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex <> -1 Then
                                         If _currentRow <> _emptyIndex AndAlso _currentColumn <> _emptyIndex Then
-                                            If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartColumn = col Then
+                                            If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartColumn = col Then
                                                 isCurrent = True
                                             End If
                                         End If
@@ -637,9 +637,9 @@ Partial Public Class grdView
                                     ' Only the checkbox editor checks the modifier keys in this
                                     ' mode.
                                     If Not isShift AndAlso Not isControl Then
-                                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
+                                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex <> -1 Then
                                             If _currentRow <> _emptyIndex AndAlso _currentColumn <> _emptyIndex Then
-                                                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartColumn = col Then
+                                                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartColumn = col Then
                                                     isCurrent = True
                                                 End If
                                             End If
@@ -662,9 +662,9 @@ Partial Public Class grdView
                                         linkValue = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Caption
                                     End If
                                     If linkValue IsNot Nothing AndAlso linkValue.ToString().Length > 0 Then
-                                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
+                                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex <> -1 Then
                                             If _currentRow <> _emptyIndex AndAlso _currentColumn <> _emptyIndex Then
-                                                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartColumn = col Then
+                                                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartColumn = col Then
                                                     isCurrent = True
                                                 End If
                                             End If
@@ -678,9 +678,9 @@ Partial Public Class grdView
                                         End If
                                         RaiseHyperlinkClick(row, col, linkValue.ToString())
                                     ElseIf _singleClickEdit OrElse (_selectionMode = RenteTia.SelectionMode.Free AndAlso _focusRectMode = FocusRectMode.None) Then
-                                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
+                                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex <> -1 Then
                                             If _currentRow <> _emptyIndex AndAlso _currentColumn <> _emptyIndex Then
-                                                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartColumn = col Then
+                                                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartColumn = col Then
                                                     isCurrent = True
                                                 End If
                                             End If
@@ -693,9 +693,9 @@ Partial Public Class grdView
                                     End If
                                 Case CellType.TextBox
                                     If _singleClickEdit OrElse (_selectionMode = RenteTia.SelectionMode.Free AndAlso _focusRectMode = FocusRectMode.None) Then
-                                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
+                                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex <> -1 Then
                                             If _currentRow <> _emptyIndex AndAlso _currentColumn <> _emptyIndex Then
-                                                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartColumn = col Then
+                                                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartColumn = col Then
                                                     isCurrent = True
                                                 End If
                                             End If
@@ -710,9 +710,9 @@ Partial Public Class grdView
                                 ' single-click condition, with no modifier check.
                                 Case CellType.ComboBox
                                     If _singleClickEdit OrElse (_selectionMode = RenteTia.SelectionMode.Free AndAlso _focusRectMode = FocusRectMode.None) Then
-                                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
+                                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex <> -1 Then
                                             If _currentRow <> _emptyIndex AndAlso _currentColumn <> _emptyIndex Then
-                                                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartColumn = col Then
+                                                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartColumn = col Then
                                                     isCurrent = True
                                                 End If
                                             End If
@@ -725,9 +725,9 @@ Partial Public Class grdView
                                     End If
                                 Case CellType.Calendar
                                     If _singleClickEdit OrElse (_selectionMode = RenteTia.SelectionMode.Free AndAlso _focusRectMode = FocusRectMode.None) Then
-                                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
+                                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex <> -1 Then
                                             If _currentRow <> _emptyIndex AndAlso _currentColumn <> _emptyIndex Then
-                                                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartColumn = col Then
+                                                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartColumn = col Then
                                                     isCurrent = True
                                                 End If
                                             End If
@@ -740,9 +740,9 @@ Partial Public Class grdView
                                     End If
                                 Case CellType.Button
                                     If _singleClickEdit OrElse (_selectionMode = RenteTia.SelectionMode.Free AndAlso _focusRectMode = FocusRectMode.None) Then
-                                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
+                                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex <> -1 Then
                                             If _currentRow <> _emptyIndex AndAlso _currentColumn <> _emptyIndex Then
-                                                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartColumn = col Then
+                                                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartRow = row AndAlso _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartColumn = col Then
                                                     isCurrent = True
                                                 End If
                                             End If

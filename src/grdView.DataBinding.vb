@@ -53,7 +53,7 @@ Partial Public Class grdView
                 Return False
             End If
             Dim editable As Boolean = True
-            If Not _hasLockedCells OrElse _rows(_rowOrder(row)).IsMerged OrElse _columns(_columnOrder(col)).IsMerged OrElse _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).IsReadOnly Then
+            If Not _hasLockedCells OrElse _rows(_rowOrder(row)).IsMerged OrElse _columns(_columnOrder(col)).IsMerged OrElse _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).IsReadOnly Then
                 editable = False
             End If
             ' When bound, the list must also allow edits, and a column bound to a read-only
@@ -171,13 +171,13 @@ Partial Public Class grdView
                     _columns(_columnOrder(i)).SortOrder = direction
                     ' Walks the header rows upward from the lowest one and skips hidden rows. It
                     ' stops at the first visible row whose cell in the sorted column is not merged
-                    ' (Offset -1).
+                    ' (MergeIndex -1).
                     If _firstRow > 0 Then
                         Dim first_empty_col As Integer = _emptyIndex
                         Dim r As Integer
                         For r = _firstRow - 1 To 0 Step -1
                             If Not _rows(_rowOrder(r)).IsHidden Then
-                                If _rows(_rowOrder(r)).CellDetails(_columnOrder(_cursorState.MinWidth)).Offset = -1 Then Exit For
+                                If _rows(_rowOrder(r)).CellDetails(_columnOrder(_cursorState.MinWidth)).MergeIndex = -1 Then Exit For
                                 ' Keeps the nearest visible header row whose cell is merged, in
                                 ' case no unmerged row is found.
                                 If first_empty_col = _emptyIndex Then first_empty_col = r
@@ -189,8 +189,8 @@ Partial Public Class grdView
                             _cursorState.MinSize.Width = r
                             _cursorState.MinSize.Height = _cursorState.MinWidth
                         ElseIf first_empty_col <> _emptyIndex Then
-                            _cursorState.MinSize.Width = _mergedRanges(_rows(_rowOrder(first_empty_col)).CellDetails(_columnOrder(_cursorState.MinWidth)).Offset).Range.StartRow
-                            _cursorState.MinSize.Height = _mergedRanges(_rows(_rowOrder(first_empty_col)).CellDetails(_columnOrder(_cursorState.MinWidth)).Offset).Range.StartColumn
+                            _cursorState.MinSize.Width = _mergedRanges(_rows(_rowOrder(first_empty_col)).CellDetails(_columnOrder(_cursorState.MinWidth)).MergeIndex).Range.StartRow
+                            _cursorState.MinSize.Height = _mergedRanges(_rows(_rowOrder(first_empty_col)).CellDetails(_columnOrder(_cursorState.MinWidth)).MergeIndex).Range.StartColumn
                         End If
                     End If
                 End If
@@ -316,12 +316,12 @@ Partial Public Class grdView
                 For r = 0 To _rowCount - 1
                     _rowOrder(r) = r
                     _rows(r).Width = _defaultRowHeight
-                    ' Each row holds _columnCount + 1 cells. Offset -1 marks a cell outside any
+                    ' Each row holds _columnCount + 1 cells. MergeIndex -1 marks a cell outside any
                     ' merged range.
                     ReDim _rows(r).CellDetails(_columnCount)
                     For c = 0 To _columnCount - 1
-                        _rows(r).CellDetails(c).Offset = -1
-                        _rows(r).CellDetails(c).Indent = -1
+                        _rows(r).CellDetails(c).MergeIndex = -1
+                        _rows(r).CellDetails(c).ImageIndex = -1
                     Next
                 Next r
             Else
@@ -332,9 +332,9 @@ Partial Public Class grdView
                     ReDim _rows(r).CellDetails(_columnCount)
                     For c = 0 To _columnCount - 1
                         ' In the grouped case every cell refers to the group's format index.
-                        _rows(r).CellDetails(c).Padding = CInt(groups)
-                        _rows(r).CellDetails(c).Offset = -1
-                        _rows(r).CellDetails(c).Indent = -1
+                        _rows(r).CellDetails(c).FormatIndex = CInt(groups)
+                        _rows(r).CellDetails(c).MergeIndex = -1
+                        _rows(r).CellDetails(c).ImageIndex = -1
                     Next
                 Next r
             End If
@@ -433,9 +433,9 @@ Partial Public Class grdView
                 _rows(0).Width = _defaultRowHeight
                 ReDim _rows(0).CellDetails(_columnCount)
                 For lColumnNumber = 0 To _columnCount - 1
-                    _rows(0).CellDetails(lColumnNumber).Padding = CInt(lGroupNumber)
-                    _rows(0).CellDetails(lColumnNumber).Offset = -1
-                    _rows(0).CellDetails(lColumnNumber).Indent = -1
+                    _rows(0).CellDetails(lColumnNumber).FormatIndex = CInt(lGroupNumber)
+                    _rows(0).CellDetails(lColumnNumber).MergeIndex = -1
+                    _rows(0).CellDetails(lColumnNumber).ImageIndex = -1
                 Next lColumnNumber
                 ReDim _mergedRanges(0)
             Else
@@ -452,21 +452,21 @@ Partial Public Class grdView
                     _rowOrder(rNumber) = rNumber
                     _rows(rNumber) = tmp_recarr(rNumber)
                     For lColumnNumber = 0 To _columnCount - 1
-                        _rows(rNumber).CellDetails(lColumnNumber).Padding = CInt(lGroupNumber)
-                        _rows(rNumber).CellDetails(lColumnNumber).Spacing = 0
+                        _rows(rNumber).CellDetails(lColumnNumber).FormatIndex = CInt(lGroupNumber)
+                        _rows(rNumber).CellDetails(lColumnNumber).BorderIndex = 0
                     Next lColumnNumber
                 Next rNumber
 
                 'cope with the merged ranges
                 For x = 0 To _mergedRanges.Length - 1
                     ' A merged range stays anchored only while a kept header cell still refers to
-                    ' it through Offset. Ranges that referred only to discarded data rows are
+                    ' it through MergeIndex. Ranges that referred only to discarded data rows are
                     ' released.
                     If _mergedRanges(x).IsAnchored Then
                         bError = False
                         For rNumber = 0 To _rowCount - 1
                             For lColumnNumber = 0 To _columnCount - 1
-                                If _rows(rNumber).CellDetails(lColumnNumber).Offset = x Then
+                                If _rows(rNumber).CellDetails(lColumnNumber).MergeIndex = x Then
                                     bError = True
                                     Exit For
                                 End If
@@ -504,8 +504,8 @@ Partial Public Class grdView
                     _rows(rNumber).Width = _defaultRowHeight
                     ReDim _rows(rNumber).CellDetails(_columnCount)
                     For lColumnNumber = 0 To _columnCount - 1
-                        _rows(rNumber).CellDetails(lColumnNumber).Offset = -1
-                        _rows(rNumber).CellDetails(lColumnNumber).Indent = -1
+                        _rows(rNumber).CellDetails(lColumnNumber).MergeIndex = -1
+                        _rows(rNumber).CellDetails(lColumnNumber).ImageIndex = -1
                     Next lColumnNumber
                 Next rNumber
             Else
@@ -515,9 +515,9 @@ Partial Public Class grdView
                     _rows(rNumber).Width = _defaultRowHeight
                     ReDim _rows(rNumber).CellDetails(_columnCount)
                     For lColumnNumber = 0 To _columnCount - 1
-                        _rows(rNumber).CellDetails(lColumnNumber).Padding = CInt(lGroupNumber)
-                        _rows(rNumber).CellDetails(lColumnNumber).Offset = -1
-                        _rows(rNumber).CellDetails(lColumnNumber).Indent = -1
+                        _rows(rNumber).CellDetails(lColumnNumber).FormatIndex = CInt(lGroupNumber)
+                        _rows(rNumber).CellDetails(lColumnNumber).MergeIndex = -1
+                        _rows(rNumber).CellDetails(lColumnNumber).ImageIndex = -1
                     Next lColumnNumber
                 Next rNumber
             End If
@@ -618,8 +618,8 @@ Partial Public Class grdView
                 _rowOrder(r) = r
                 _rows(r) = headerRows(r)
                 For c = 0 To _columnCount - 1
-                    _rows(r).CellDetails(c).Padding = CInt(lGroupNumber)
-                    _rows(r).CellDetails(c).Spacing = 0
+                    _rows(r).CellDetails(c).FormatIndex = CInt(lGroupNumber)
+                    _rows(r).CellDetails(c).BorderIndex = 0
                 Next c
             Next r
 
@@ -637,8 +637,8 @@ Partial Public Class grdView
                     _rows(r).Width = _defaultRowHeight
                     ReDim _rows(r).CellDetails(_columnCount)
                     For c = 0 To _columnCount - 1
-                        _rows(r).CellDetails(c).Offset = -1
-                        _rows(r).CellDetails(c).Indent = -1
+                        _rows(r).CellDetails(c).MergeIndex = -1
+                        _rows(r).CellDetails(c).ImageIndex = -1
                     Next c
                 Next r
             Else
@@ -648,9 +648,9 @@ Partial Public Class grdView
                     _rows(r).Width = _defaultRowHeight
                     ReDim _rows(r).CellDetails(_columnCount)
                     For c = 0 To _columnCount - 1
-                        _rows(r).CellDetails(c).Padding = CInt(lGroupNumber)
-                        _rows(r).CellDetails(c).Offset = -1
-                        _rows(r).CellDetails(c).Indent = -1
+                        _rows(r).CellDetails(c).FormatIndex = CInt(lGroupNumber)
+                        _rows(r).CellDetails(c).MergeIndex = -1
+                        _rows(r).CellDetails(c).ImageIndex = -1
                     Next c
                 Next r
             End If

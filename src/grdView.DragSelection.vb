@@ -372,13 +372,13 @@ Partial Public Class grdView
                         CurrentSelection.EndRow = (NewActiveRow)
                         CurrentSelection.StartColumn = (NewActiveCol)
                         CurrentSelection.EndColumn = (NewActiveCol)
-                        ' An Offset of -1 means the cell is not merged. Any other value indexes
+                        ' An MergeIndex of -1 means the cell is not merged. Any other value indexes
                         ' _mergedRanges.
-                        If _rows(_rowOrder(NewActiveRow)).CellDetails(_columnOrder(NewActiveCol)).Offset <> -1 Then
-                            CurrentSelection.StartRow = _mergedRanges(_rows(_rowOrder(NewActiveRow)).CellDetails(_columnOrder(NewActiveCol)).Offset).Range.StartRow
-                            CurrentSelection.EndRow = _mergedRanges(_rows(_rowOrder(NewActiveRow)).CellDetails(_columnOrder(NewActiveCol)).Offset).Range.EndRow
-                            CurrentSelection.StartColumn = _mergedRanges(_rows(_rowOrder(NewActiveRow)).CellDetails(_columnOrder(NewActiveCol)).Offset).Range.StartColumn
-                            CurrentSelection.EndColumn = _mergedRanges(_rows(_rowOrder(NewActiveRow)).CellDetails(_columnOrder(NewActiveCol)).Offset).Range.EndColumn
+                        If _rows(_rowOrder(NewActiveRow)).CellDetails(_columnOrder(NewActiveCol)).MergeIndex <> -1 Then
+                            CurrentSelection.StartRow = _mergedRanges(_rows(_rowOrder(NewActiveRow)).CellDetails(_columnOrder(NewActiveCol)).MergeIndex).Range.StartRow
+                            CurrentSelection.EndRow = _mergedRanges(_rows(_rowOrder(NewActiveRow)).CellDetails(_columnOrder(NewActiveCol)).MergeIndex).Range.EndRow
+                            CurrentSelection.StartColumn = _mergedRanges(_rows(_rowOrder(NewActiveRow)).CellDetails(_columnOrder(NewActiveCol)).MergeIndex).Range.StartColumn
+                            CurrentSelection.EndColumn = _mergedRanges(_rows(_rowOrder(NewActiveRow)).CellDetails(_columnOrder(NewActiveCol)).MergeIndex).Range.EndColumn
                         End If
 #End Region
                     End If
@@ -538,11 +538,11 @@ Partial Public Class grdView
             CurrentSelection.EndRow = (OldActiveRow)
             CurrentSelection.EndColumn = (OldActiveCol)
             ' A merged cell widens the selection to the whole merged range.
-            If _rows(_rowOrder(OldActiveRow)).CellDetails(_columnOrder(OldActiveCol)).Offset <> -1 Then
-                CurrentSelection.StartRow = _mergedRanges(_rows(_rowOrder(OldActiveRow)).CellDetails(_columnOrder(OldActiveCol)).Offset).Range.StartRow
-                CurrentSelection.EndRow = _mergedRanges(_rows(_rowOrder(OldActiveRow)).CellDetails(_columnOrder(OldActiveCol)).Offset).Range.EndRow
-                CurrentSelection.StartColumn = _mergedRanges(_rows(_rowOrder(OldActiveRow)).CellDetails(_columnOrder(OldActiveCol)).Offset).Range.StartColumn
-                CurrentSelection.EndColumn = _mergedRanges(_rows(_rowOrder(OldActiveRow)).CellDetails(_columnOrder(OldActiveCol)).Offset).Range.EndColumn
+            If _rows(_rowOrder(OldActiveRow)).CellDetails(_columnOrder(OldActiveCol)).MergeIndex <> -1 Then
+                CurrentSelection.StartRow = _mergedRanges(_rows(_rowOrder(OldActiveRow)).CellDetails(_columnOrder(OldActiveCol)).MergeIndex).Range.StartRow
+                CurrentSelection.EndRow = _mergedRanges(_rows(_rowOrder(OldActiveRow)).CellDetails(_columnOrder(OldActiveCol)).MergeIndex).Range.EndRow
+                CurrentSelection.StartColumn = _mergedRanges(_rows(_rowOrder(OldActiveRow)).CellDetails(_columnOrder(OldActiveCol)).MergeIndex).Range.StartColumn
+                CurrentSelection.EndColumn = _mergedRanges(_rows(_rowOrder(OldActiveRow)).CellDetails(_columnOrder(OldActiveCol)).MergeIndex).Range.EndColumn
             End If
         End If
 
@@ -616,7 +616,7 @@ Partial Public Class grdView
         ' An unbound grid takes the cell kind from the per-cell style. A grid bound through
         ' _currencyManager takes it from the column.
         If _currencyManager Is Nothing Then
-            CellKind = _cellFormats(_rows(_rowOrder(_lastHoverCell.Width)).CellDetails(_columnOrder(_lastHoverCell.Height)).Padding).Kind
+            CellKind = _cellFormats(_rows(_rowOrder(_lastHoverCell.Width)).CellDetails(_columnOrder(_lastHoverCell.Height)).FormatIndex).Kind
         Else
             CellKind = _columns(_columnOrder(_lastHoverCell.Height)).Kind
         End If
@@ -663,7 +663,7 @@ Partial Public Class grdView
             Else
                 If _currencyManager Is Nothing Then
                     ' HyperLink cells edit with a TextBox editor. Kinds not listed open no editor.
-                    Select Case _cellFormats(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Padding).Kind
+                    Select Case _cellFormats(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).FormatIndex).Kind
                         Case CellType.TextBox, CellType.HyperLink
                             BeginCellEdit(_currentRow, _currentColumn, CellType.TextBox)
                         Case CellType.ComboBox

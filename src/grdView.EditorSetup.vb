@@ -31,9 +31,9 @@ Partial Public Class grdView
 		If CanEditCell(_currentRow, _currentColumn) = False Then Return False
 		' For a merged cell the editor anchors at the merged range's top-left cell. SetCurrentCell
 		' below still gets the clicked cell, but scrolling and the editor use the anchor.
-		If Me._rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset > -1 Then
-			_currentCell.Row = _mergedRanges(Me._rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).Range.StartRow
-			_currentCell.Column = _mergedRanges(Me._rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).Range.StartColumn
+		If Me._rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex > -1 Then
+			_currentCell.Row = _mergedRanges(Me._rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).Range.StartRow
+			_currentCell.Column = _mergedRanges(Me._rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).Range.StartColumn
 		Else
 			_currentCell.Row = _currentRow
 			_currentCell.Column = _currentColumn
@@ -101,7 +101,7 @@ Partial Public Class grdView
 		' Unbound grids take the cell kind from the per-cell format. Bound grids (with a currency
 		' manager) take it from the column.
 		If _currencyManager Is Nothing Then
-			cellKind = _cellFormats(Me._rows(_rowOrder(_currentCell.Row)).CellDetails(_columnOrder(_currentCell.Column)).Padding).Kind
+			cellKind = _cellFormats(Me._rows(_rowOrder(_currentCell.Row)).CellDetails(_columnOrder(_currentCell.Column)).FormatIndex).Kind
 		Else
 			cellKind = _columns(_columnOrder(_currentCell.Column)).Kind
 		End If
@@ -415,17 +415,17 @@ Partial Public Class grdView
         Dim textAlign As TextAlignment
         ' Unbound grids read the look of the cell from its per-cell format entry. Bound grids read
         ' it from the column. MaxLength comes from DecimalPlaces, DecimalLength from Digits, and
-        ' the image index from Indent.
+        ' the image index from ImageIndex (the column's Indent).
         If _currencyManager Is Nothing Then
-            textAlign = _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).Padding).TextAlign
-            pictureAlign = _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).Padding).PictureAlign
-            cellFormat = _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).Padding).Format
-            wordWrap = _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).Padding).WordWrap
-            imageIndex = Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).Indent
-            mask = _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).Padding).EditMask
-            maxChars = _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).Padding).DecimalPlaces
-            decimalDigits = _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).Padding).Digits
-            cellKind = _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).Padding).Kind
+            textAlign = _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).FormatIndex).TextAlign
+            pictureAlign = _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).FormatIndex).PictureAlign
+            cellFormat = _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).FormatIndex).Format
+            wordWrap = _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).FormatIndex).WordWrap
+            imageIndex = Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).ImageIndex
+            mask = _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).FormatIndex).EditMask
+            maxChars = _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).FormatIndex).DecimalPlaces
+            decimalDigits = _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).FormatIndex).Digits
+            cellKind = _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).FormatIndex).Kind
         Else
             textAlign = _columns(_columnOrder(column)).TextAlign
             pictureAlign = _columns(_columnOrder(column)).PictureAlign
@@ -481,12 +481,12 @@ Partial Public Class grdView
                         Me._pendingPictureAlignment = CType(pictureAlign, Integer)
                         Select Case Me._pendingPictureAlignment
                             Case PictureAlignment.CenterTop
-                                _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).Padding).PictureAlign = PictureAlignment.LeftTop
+                                _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).FormatIndex).PictureAlign = PictureAlignment.LeftTop
                             Case PictureAlignment.CenterCenter
-                                _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).Padding).PictureAlign = PictureAlignment.LeftCenter
+                                _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).FormatIndex).PictureAlign = PictureAlignment.LeftCenter
                             ' CenterBottom, and any other value, maps to LeftBottom.
                             Case Else
-                                _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).Padding).PictureAlign = PictureAlignment.LeftBottom
+                                _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).FormatIndex).PictureAlign = PictureAlignment.LeftBottom
                         End Select
                         If _autoRedraw = True Then
                             ' The cell is repainted with the picture on the left before the editor
@@ -545,7 +545,7 @@ Partial Public Class grdView
                 If row < _firstRow + _fixedRowCount OrElse column < _firstColumn + _fixedColumnCount Then
                     editForeColor = Me._frozenForeColor
                 Else
-                    editForeColor = _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).Padding).ForeColor
+                    editForeColor = _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).FormatIndex).ForeColor
                 End If
             Else
                 editForeColor = _columns(_columnOrder(column)).ForeColor
@@ -556,18 +556,18 @@ Partial Public Class grdView
                     ' A frozen cell uses the frozen colour only when it differs from the default.
                     ' Otherwise it uses the cell's own format colour.
                     If Me._frozenBackColor = _defaultFrozenBackColor Then
-                        editBackColor = _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).Padding).BackColor
+                        editBackColor = _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).FormatIndex).BackColor
                     Else
                         editBackColor = Me._frozenBackColor
                     End If
                     If Me._frozenForeColor = _defaultFrozenForeColor Then
-                        editForeColor = _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).Padding).ForeColor
+                        editForeColor = _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).FormatIndex).ForeColor
                     Else
                         editForeColor = Me._frozenForeColor
                     End If
                 Else
-                    editBackColor = _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).Padding).BackColor
-                    editForeColor = _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).Padding).ForeColor
+                    editBackColor = _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).FormatIndex).BackColor
+                    editForeColor = _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).FormatIndex).ForeColor
                 End If
             Else
                 editBackColor = _columns(_columnOrder(column)).BackColor
@@ -594,7 +594,7 @@ Partial Public Class grdView
                     ' IIf evaluates both arguments, so both the cell-format font and the column
                     ' font are cloned. Both must be non-null in either mode. Clone gives the
                     ' editor its own Font object.
-                    .Font = CType(IIf(_currencyManager Is Nothing, _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).Padding).CellFont.Clone(), _columns(_columnOrder(column)).CellFont.Clone()), Font)
+                    .Font = CType(IIf(_currencyManager Is Nothing, _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).FormatIndex).CellFont.Clone(), _columns(_columnOrder(column)).CellFont.Clone()), Font)
                     .EditMask = mask
                     .DecimalLength = decimalDigits
                     .MaxLength = maxChars
@@ -607,7 +607,7 @@ Partial Public Class grdView
                 With combo
                     .BackColor = editBackColor
                     .ForeColor = editForeColor
-                    .Font = CType(IIf(_currencyManager Is Nothing, _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).Padding).CellFont.Clone(), _columns(_columnOrder(column)).CellFont.Clone()), Font)
+                    .Font = CType(IIf(_currencyManager Is Nothing, _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).FormatIndex).CellFont.Clone(), _columns(_columnOrder(column)).CellFont.Clone()), Font)
                     .EditMask = mask
                     .DecimalLength = decimalDigits
                     .MaxLength = maxChars
@@ -618,7 +618,7 @@ Partial Public Class grdView
                 With Me._textEditor
                     .BackColor = editBackColor
                     .ForeColor = editForeColor
-                    .Font = CType(IIf(_currencyManager Is Nothing, _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).Padding).CellFont.Clone(), _columns(_columnOrder(column)).CellFont.Clone()), Font)
+                    .Font = CType(IIf(_currencyManager Is Nothing, _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).FormatIndex).CellFont.Clone(), _columns(_columnOrder(column)).CellFont.Clone()), Font)
                     .EditMask = mask
                     .DecimalLength = decimalDigits
                     .MaxLength = maxChars
@@ -632,7 +632,7 @@ Partial Public Class grdView
                 With Me._dateEditor
                     .BackColor = editBackColor
                     .ForeColor = editForeColor
-                    .Font = CType(IIf(_currencyManager Is Nothing, _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).Padding).CellFont.Clone(), _columns(_columnOrder(column)).CellFont.Clone()), Font)
+                    .Font = CType(IIf(_currencyManager Is Nothing, _cellFormats(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).FormatIndex).CellFont.Clone(), _columns(_columnOrder(column)).CellFont.Clone()), Font)
                     .SetBounds(editorLeft, editorTop, editorWidth, editorHeight)
                 End With
             Case CellType.CheckBox
@@ -643,9 +643,9 @@ Partial Public Class grdView
 	Private Sub EnsureVisible(ByVal row As Integer, ByVal column As Integer)
 		Dim mergedRow As Integer, mergedColumn As Integer
 		' A merged cell scrolls to its range's top-left cell.
-		If Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).Offset <> -1 Then
-			mergedRow = Me._mergedRanges(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).Offset).Range.StartRow
-			mergedColumn = Me._mergedRanges(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).Offset).Range.StartColumn
+		If Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).MergeIndex <> -1 Then
+			mergedRow = Me._mergedRanges(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).MergeIndex).Range.StartRow
+			mergedColumn = Me._mergedRanges(Me._rows(_rowOrder(row)).CellDetails(_columnOrder(column)).MergeIndex).Range.StartColumn
 			row = mergedRow : column = mergedColumn
 		End If
 		' With horizontal scrolling disabled, the column position is left unchanged.

@@ -681,9 +681,9 @@ Partial Public Class grdView
             _rows(i).Width = _defaultRowHeight
             ReDim _rows(i).CellDetails(0 To _columnCount)
             For j = 0 To _columnCount - 1
-                _rows(i).CellDetails(j).Padding = k
-                _rows(i).CellDetails(j).Offset = -1
-                _rows(i).CellDetails(j).Indent = -1
+                _rows(i).CellDetails(j).FormatIndex = k
+                _rows(i).CellDetails(j).MergeIndex = -1
+                _rows(i).CellDetails(j).ImageIndex = -1
             Next
         Next
 
@@ -797,13 +797,13 @@ Partial Public Class grdView
             For Each itemNode In sectionNode.ChildNodes
                 With _rows(CInt(itemNode.GetAttribute("Row"))).CellDetails(CInt(itemNode.GetAttribute("Col")))
                     If Len(itemNode.InnerText) > 0 Then .Caption = itemNode.InnerText
-                    If itemNode.HasAttribute("Format") Then .Padding = CInt(itemNode.GetAttribute("Format"))
-                    If itemNode.HasAttribute("Image") Then .Indent = CInt(itemNode.GetAttribute("Image"))
-                    If itemNode.HasAttribute("Merge") Then .Offset = CInt(itemNode.GetAttribute("Merge"))
-                    If itemNode.HasAttribute("Border") Then .Spacing = CInt(itemNode.GetAttribute("Border"))
-                    If itemNode.HasAttribute("ErrorText") Then .Prefix = itemNode.GetAttribute("ErrorText")
-                    If itemNode.HasAttribute("ToolTipText") Then .Suffix = itemNode.GetAttribute("ToolTipText")
-                    If itemNode.HasAttribute("CommentText") Then .Format = itemNode.GetAttribute("CommentText")
+                    If itemNode.HasAttribute("Format") Then .FormatIndex = CInt(itemNode.GetAttribute("Format"))
+                    If itemNode.HasAttribute("Image") Then .ImageIndex = CInt(itemNode.GetAttribute("Image"))
+                    If itemNode.HasAttribute("Merge") Then .MergeIndex = CInt(itemNode.GetAttribute("Merge"))
+                    If itemNode.HasAttribute("Border") Then .BorderIndex = CInt(itemNode.GetAttribute("Border"))
+                    If itemNode.HasAttribute("ErrorText") Then .ErrorText = itemNode.GetAttribute("ErrorText")
+                    If itemNode.HasAttribute("ToolTipText") Then .ToolTipText = itemNode.GetAttribute("ToolTipText")
+                    If itemNode.HasAttribute("CommentText") Then .CommentText = itemNode.GetAttribute("CommentText")
                     If itemNode.HasAttribute("Tag") Then .Description = itemNode.GetAttribute("Tag")
                 End With
             Next

@@ -1193,7 +1193,7 @@ Partial Public Class grdView
                 End If
             Next
         End If
-        ' Cells whose Padding equals defaultFormatIndex omit the Format attribute,
+        ' Cells whose FormatIndex equals defaultFormatIndex omit the Format attribute,
         ' so a reader must apply DEF to any cell without one.
         Dim defaultFormatIndex As Integer = GetDefaultFormatIndex()
         Dim lastIndex As Integer = UBound(_cellFormats)
@@ -1519,45 +1519,45 @@ Partial Public Class grdView
                         ' back into the cell before the test below, so the save also updates the
                         ' grid's in-memory texts.
                         If I2 >= _firstRow AndAlso I >= _firstColumn Then
-                            Dim E1 As New CellErrorTextNeededEventArgs(I2, I, _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Prefix)
+                            Dim E1 As New CellErrorTextNeededEventArgs(I2, I, _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ErrorText)
                             RaiseEvent CellErrorTextNeeded(Me, E1)
-                            _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Prefix = E1.ErrorText
-                            Dim E3 As New CellCommentTextNeededEventArgs(I2, I, _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Format)
+                            _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ErrorText = E1.ErrorText
+                            Dim E3 As New CellCommentTextNeededEventArgs(I2, I, _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).CommentText)
                             RaiseEvent CellCommentTextNeeded(Me, E3)
-                            _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Format = E3.CommentText
+                            _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).CommentText = E3.CommentText
                         End If
-                        Dim E2 As New CellToolTipTextNeededEventArgs(I2, I, _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Suffix)
+                        Dim E2 As New CellToolTipTextNeededEventArgs(I2, I, _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ToolTipText)
                         RaiseEvent CellToolTipTextNeeded(Me, E2)
-                        _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Suffix = E2.ToolTipText
+                        _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ToolTipText = E2.ToolTipText
                         ' A cell is written only if it carries something beyond defaults: any
-                        ' text, a format other than defaultFormatIndex, an image (Indent other
-                        ' than -1), a merge (Offset other than -1), or a non-zero Spacing. A cell
+                        ' text, a format other than defaultFormatIndex, an image (ImageIndex other
+                        ' than -1), a merge (MergeIndex other than -1), or a non-zero BorderIndex. A cell
                         ' with nothing set produces no element, so a reader must treat any missing
                         ' Row/Col pair as an empty default cell.
                         If Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Caption) > 0 _
-                            OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Prefix) > 0 _
-                            OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Suffix) > 0 _
-                            OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Format) > 0 _
+                            OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ErrorText) > 0 _
+                            OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ToolTipText) > 0 _
+                            OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).CommentText) > 0 _
                             OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Description) > 0 _
-                            OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Padding <> defaultFormatIndex _
-                            OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Indent <> -1 _
-                            OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Offset <> -1 _
-                            OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Spacing Then
+                            OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).FormatIndex <> defaultFormatIndex _
+                            OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ImageIndex <> -1 _
+                            OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).MergeIndex <> -1 _
+                            OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).BorderIndex Then
                             xmlChildAttrib = xmlDoc.CreateElement("Cell")
                             xmlChildAttrib.InnerText = _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Caption
                             xmlChildAttrib.SetAttribute("Row", I2)
                             xmlChildAttrib.SetAttribute("Col", I)
                             ' The member-to-attribute mapping is the file's contract and must
-                            ' match the loader: Padding goes to Format, Indent to Image, Offset to
-                            ' Merge, Spacing to Border, Prefix to ErrorText, Suffix to
-                            ' ToolTipText, Format to CommentText, and Description to Tag.
-                            If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Padding <> defaultFormatIndex Then xmlChildAttrib.SetAttribute("Format", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Padding)
-                            If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Indent <> -1 Then xmlChildAttrib.SetAttribute("Image", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Indent)
-                            If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Offset <> -1 Then xmlChildAttrib.SetAttribute("Merge", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Offset)
-                            If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Spacing Then xmlChildAttrib.SetAttribute("Border", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Spacing)
-                            If Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Prefix) > 0 Then xmlChildAttrib.SetAttribute("ErrorText", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Prefix)
-                            If Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Suffix) > 0 Then xmlChildAttrib.SetAttribute("ToolTipText", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Suffix)
-                            If Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Format) > 0 Then xmlChildAttrib.SetAttribute("CommentText", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Format)
+                            ' match the loader: FormatIndex goes to Format, ImageIndex to Image, MergeIndex to
+                            ' Merge, BorderIndex to Border, ErrorText to ErrorText, ToolTipText to
+                            ' ToolTipText, CommentText to CommentText, and Description to Tag.
+                            If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).FormatIndex <> defaultFormatIndex Then xmlChildAttrib.SetAttribute("Format", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).FormatIndex)
+                            If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ImageIndex <> -1 Then xmlChildAttrib.SetAttribute("Image", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ImageIndex)
+                            If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).MergeIndex <> -1 Then xmlChildAttrib.SetAttribute("Merge", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).MergeIndex)
+                            If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).BorderIndex Then xmlChildAttrib.SetAttribute("Border", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).BorderIndex)
+                            If Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ErrorText) > 0 Then xmlChildAttrib.SetAttribute("ErrorText", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ErrorText)
+                            If Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ToolTipText) > 0 Then xmlChildAttrib.SetAttribute("ToolTipText", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ToolTipText)
+                            If Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).CommentText) > 0 Then xmlChildAttrib.SetAttribute("CommentText", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).CommentText)
                             If Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Description) > 0 Then xmlChildAttrib.SetAttribute("Tag", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Description)
                             xmlNode.AppendChild(xmlChildAttrib)
                         End If
@@ -1570,15 +1570,15 @@ Partial Public Class grdView
                         ' value. They save the stored caption and the tooltip only, and no error
                         ' or comment text is requested for them.
                         If I2 < _firstRow Then
-                            Dim E2 As New CellToolTipTextNeededEventArgs(I2, I, _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Suffix)
+                            Dim E2 As New CellToolTipTextNeededEventArgs(I2, I, _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ToolTipText)
                             RaiseEvent CellToolTipTextNeeded(Me, E2)
-                            _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Suffix = E2.ToolTipText
+                            _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ToolTipText = E2.ToolTipText
                             If Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Caption) > 0 _
-                                OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Suffix) > 0 _
-                                OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Padding <> defaultFormatIndex _
-                                OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Indent <> -1 _
-                                OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Offset <> -1 _
-                                OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Spacing Then
+                                OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ToolTipText) > 0 _
+                                OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).FormatIndex <> defaultFormatIndex _
+                                OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ImageIndex <> -1 _
+                                OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).MergeIndex <> -1 _
+                                OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).BorderIndex Then
                                 HasData = True
                                 N = _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Caption
                             End If
@@ -1586,27 +1586,27 @@ Partial Public Class grdView
                             ' V can be Nothing. In that case N stays empty, and the cell is still
                             ' written if any other property qualifies it.
                             V = GetCellValue(I2, I)
-                            Dim E1 As New CellErrorTextNeededEventArgs(I2, I, _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Prefix)
+                            Dim E1 As New CellErrorTextNeededEventArgs(I2, I, _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ErrorText)
                             RaiseEvent CellErrorTextNeeded(Me, E1)
-                            _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Prefix = E1.ErrorText
-                            Dim E3 As New CellCommentTextNeededEventArgs(I2, I, _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Format)
+                            _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ErrorText = E1.ErrorText
+                            Dim E3 As New CellCommentTextNeededEventArgs(I2, I, _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).CommentText)
                             RaiseEvent CellCommentTextNeeded(Me, E3)
-                            _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Format = E3.CommentText
-                            Dim E2 As New CellToolTipTextNeededEventArgs(I2, I, _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Suffix)
+                            _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).CommentText = E3.CommentText
+                            Dim E2 As New CellToolTipTextNeededEventArgs(I2, I, _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ToolTipText)
                             RaiseEvent CellToolTipTextNeeded(Me, E2)
-                            _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Suffix = E2.ToolTipText
+                            _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ToolTipText = E2.ToolTipText
                             ' The first two terms group before the OrElse chain. V.ToString is
                             ' therefore evaluated only when V is not Nothing, so a missing value
                             ' cannot raise here.
                             If Not V Is Nothing AndAlso V.ToString.Length > 0 _
-                                OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Prefix) > 0 _
-                                    OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Suffix) > 0 _
-                                    OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Format) > 0 _
+                                OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ErrorText) > 0 _
+                                    OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ToolTipText) > 0 _
+                                    OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).CommentText) > 0 _
                                     OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Description) > 0 _
-                                    OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Padding <> defaultFormatIndex _
-                                    OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Indent <> -1 _
-                                    OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Offset <> -1 _
-                                    OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Spacing Then
+                                    OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).FormatIndex <> defaultFormatIndex _
+                                    OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ImageIndex <> -1 _
+                                    OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).MergeIndex <> -1 _
+                                    OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).BorderIndex Then
                                 HasData = True
                                 If Not V Is Nothing Then
                                     N = V.ToString
@@ -1618,13 +1618,13 @@ Partial Public Class grdView
                             xmlChildAttrib.InnerText = N
                             xmlChildAttrib.SetAttribute("Row", I2)
                             xmlChildAttrib.SetAttribute("Col", I)
-                            If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Padding <> defaultFormatIndex Then xmlChildAttrib.SetAttribute("Format", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Padding)
-                            If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Indent <> -1 Then xmlChildAttrib.SetAttribute("Image", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Indent)
-                            If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Offset <> -1 Then xmlChildAttrib.SetAttribute("Merge", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Offset)
-                            If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Spacing <> 0 Then xmlChildAttrib.SetAttribute("Border", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Spacing)
-                            If Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Prefix) > 0 Then xmlChildAttrib.SetAttribute("ErrorText", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Prefix)
-                            If Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Suffix) > 0 Then xmlChildAttrib.SetAttribute("ToolTipText", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Suffix)
-                            If Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Format) > 0 Then xmlChildAttrib.SetAttribute("CommentText", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Format)
+                            If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).FormatIndex <> defaultFormatIndex Then xmlChildAttrib.SetAttribute("Format", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).FormatIndex)
+                            If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ImageIndex <> -1 Then xmlChildAttrib.SetAttribute("Image", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ImageIndex)
+                            If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).MergeIndex <> -1 Then xmlChildAttrib.SetAttribute("Merge", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).MergeIndex)
+                            If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).BorderIndex <> 0 Then xmlChildAttrib.SetAttribute("Border", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).BorderIndex)
+                            If Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ErrorText) > 0 Then xmlChildAttrib.SetAttribute("ErrorText", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ErrorText)
+                            If Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ToolTipText) > 0 Then xmlChildAttrib.SetAttribute("ToolTipText", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ToolTipText)
+                            If Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).CommentText) > 0 Then xmlChildAttrib.SetAttribute("CommentText", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).CommentText)
                             If Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Description) > 0 Then xmlChildAttrib.SetAttribute("Tag", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Description)
                             xmlNode.AppendChild(xmlChildAttrib)
                         End If
@@ -1634,15 +1634,15 @@ Partial Public Class grdView
                         HasData = False
                         N = String.Empty
                         If I2 < _firstRow Then
-                            Dim E2 As New CellToolTipTextNeededEventArgs(I2, I, _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Suffix)
+                            Dim E2 As New CellToolTipTextNeededEventArgs(I2, I, _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ToolTipText)
                             RaiseEvent CellToolTipTextNeeded(Me, E2)
-                            _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Suffix = E2.ToolTipText
+                            _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ToolTipText = E2.ToolTipText
                             If Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Caption) > 0 _
-                                OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Suffix) > 0 _
-                                OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Padding <> defaultFormatIndex _
-                                OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Indent <> -1 _
-                                OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Offset <> -1 _
-                                OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Spacing Then
+                                OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ToolTipText) > 0 _
+                                OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).FormatIndex <> defaultFormatIndex _
+                                OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ImageIndex <> -1 _
+                                OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).MergeIndex <> -1 _
+                                OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).BorderIndex Then
                                 HasData = True
                                 N = _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Caption
                             End If
@@ -1653,24 +1653,24 @@ Partial Public Class grdView
                             Dim E4 As New CellValueEventArgs(I2, I)
                             RaiseEvent CellValueNeeded(Me, E4)
                             V = E4.Value
-                            Dim E1 As New CellErrorTextNeededEventArgs(I2, I, _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Prefix)
+                            Dim E1 As New CellErrorTextNeededEventArgs(I2, I, _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ErrorText)
                             RaiseEvent CellErrorTextNeeded(Me, E1)
-                            _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Prefix = E1.ErrorText
-                            Dim E3 As New CellCommentTextNeededEventArgs(I2, I, _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Format)
+                            _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ErrorText = E1.ErrorText
+                            Dim E3 As New CellCommentTextNeededEventArgs(I2, I, _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).CommentText)
                             RaiseEvent CellCommentTextNeeded(Me, E3)
-                            _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Format = E3.CommentText
-                            Dim E2 As New CellToolTipTextNeededEventArgs(I2, I, _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Suffix)
+                            _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).CommentText = E3.CommentText
+                            Dim E2 As New CellToolTipTextNeededEventArgs(I2, I, _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ToolTipText)
                             RaiseEvent CellToolTipTextNeeded(Me, E2)
-                            _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Suffix = E2.ToolTipText
+                            _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ToolTipText = E2.ToolTipText
                             If Not V Is Nothing AndAlso V.ToString.Length > 0 _
-                                OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Prefix) > 0 _
-                                    OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Suffix) > 0 _
-                                    OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Format) > 0 _
+                                OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ErrorText) > 0 _
+                                    OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ToolTipText) > 0 _
+                                    OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).CommentText) > 0 _
                                     OrElse Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Description) > 0 _
-                                    OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Padding <> defaultFormatIndex _
-                                    OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Indent <> -1 _
-                                    OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Offset <> -1 _
-                                    OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Spacing Then
+                                    OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).FormatIndex <> defaultFormatIndex _
+                                    OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ImageIndex <> -1 _
+                                    OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).MergeIndex <> -1 _
+                                    OrElse _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).BorderIndex Then
                                 HasData = True
                                 If Not V Is Nothing Then
                                     N = V.ToString
@@ -1682,13 +1682,13 @@ Partial Public Class grdView
                             xmlChildAttrib.InnerText = N
                             xmlChildAttrib.SetAttribute("Row", I2)
                             xmlChildAttrib.SetAttribute("Col", I)
-                            If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Padding <> defaultFormatIndex Then xmlChildAttrib.SetAttribute("Format", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Padding)
-                            If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Indent <> -1 Then xmlChildAttrib.SetAttribute("Image", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Indent)
-                            If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Offset <> -1 Then xmlChildAttrib.SetAttribute("Merge", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Offset)
-                            If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Spacing <> 0 Then xmlChildAttrib.SetAttribute("Border", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Spacing)
-                            If Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Prefix) > 0 Then xmlChildAttrib.SetAttribute("ErrorText", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Prefix)
-                            If Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Suffix) > 0 Then xmlChildAttrib.SetAttribute("ToolTipText", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Suffix)
-                            If Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Format) > 0 Then xmlChildAttrib.SetAttribute("CommentText", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Format)
+                            If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).FormatIndex <> defaultFormatIndex Then xmlChildAttrib.SetAttribute("Format", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).FormatIndex)
+                            If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ImageIndex <> -1 Then xmlChildAttrib.SetAttribute("Image", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ImageIndex)
+                            If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).MergeIndex <> -1 Then xmlChildAttrib.SetAttribute("Merge", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).MergeIndex)
+                            If _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).BorderIndex <> 0 Then xmlChildAttrib.SetAttribute("Border", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).BorderIndex)
+                            If Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ErrorText) > 0 Then xmlChildAttrib.SetAttribute("ErrorText", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ErrorText)
+                            If Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ToolTipText) > 0 Then xmlChildAttrib.SetAttribute("ToolTipText", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).ToolTipText)
+                            If Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).CommentText) > 0 Then xmlChildAttrib.SetAttribute("CommentText", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).CommentText)
                             If Len(_rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Description) > 0 Then xmlChildAttrib.SetAttribute("Tag", _rows(_rowOrder(I2)).CellDetails(_columnOrder(I)).Description)
                             xmlNode.AppendChild(xmlChildAttrib)
                         End If
@@ -1700,14 +1700,14 @@ Partial Public Class grdView
             For I = 0 To _rowCount - 1
                 For I2 = 0 To _columnCount - 1
                     If Len(_rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Caption) > 0 _
-                        OrElse Len(_rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Prefix) > 0 _
-                        OrElse Len(_rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Suffix) > 0 _
-                        OrElse Len(_rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Format) > 0 _
+                        OrElse Len(_rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).ErrorText) > 0 _
+                        OrElse Len(_rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).ToolTipText) > 0 _
+                        OrElse Len(_rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).CommentText) > 0 _
                         OrElse Len(_rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Description) > 0 _
-                        OrElse _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Padding <> defaultFormatIndex _
-                        OrElse _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Indent <> -1 _
-                        OrElse _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Offset <> -1 _
-                        OrElse _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Spacing Then
+                        OrElse _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).FormatIndex <> defaultFormatIndex _
+                        OrElse _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).ImageIndex <> -1 _
+                        OrElse _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).MergeIndex <> -1 _
+                        OrElse _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).BorderIndex Then
                         HasData = True
                         Exit For
                     End If
@@ -1724,25 +1724,25 @@ Partial Public Class grdView
                 For I = I To _rowCount - 1
                     For I2 = 0 To _columnCount - 1
                         If Len(_rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Caption) > 0 _
-                            OrElse Len(_rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Prefix) > 0 _
-                            OrElse Len(_rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Suffix) > 0 _
-                            OrElse Len(_rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Format) > 0 _
+                            OrElse Len(_rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).ErrorText) > 0 _
+                            OrElse Len(_rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).ToolTipText) > 0 _
+                            OrElse Len(_rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).CommentText) > 0 _
                             OrElse Len(_rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Description) > 0 _
-                            OrElse _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Padding <> defaultFormatIndex _
-                            OrElse _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Indent <> -1 _
-                            OrElse _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Offset <> -1 _
-                            OrElse _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Spacing Then
+                            OrElse _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).FormatIndex <> defaultFormatIndex _
+                            OrElse _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).ImageIndex <> -1 _
+                            OrElse _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).MergeIndex <> -1 _
+                            OrElse _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).BorderIndex Then
                             xmlChildAttrib = xmlDoc.CreateElement("Cell")
                             xmlChildAttrib.InnerText = _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Caption
                             xmlChildAttrib.SetAttribute("Row", I)
                             xmlChildAttrib.SetAttribute("Col", I2)
-                            If _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Padding <> defaultFormatIndex Then xmlChildAttrib.SetAttribute("Format", _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Padding)
-                            If _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Indent <> -1 Then xmlChildAttrib.SetAttribute("Image", _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Indent)
-                            If _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Offset <> -1 Then xmlChildAttrib.SetAttribute("Merge", _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Offset)
-                            If _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Spacing Then xmlChildAttrib.SetAttribute("Border", _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Spacing)
-                            If Len(_rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Prefix) > 0 Then xmlChildAttrib.SetAttribute("ErrorText", _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Prefix)
-                            If Len(_rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Suffix) > 0 Then xmlChildAttrib.SetAttribute("ToolTipText", _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Suffix)
-                            If Len(_rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Format) > 0 Then xmlChildAttrib.SetAttribute("CommentText", _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Format)
+                            If _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).FormatIndex <> defaultFormatIndex Then xmlChildAttrib.SetAttribute("Format", _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).FormatIndex)
+                            If _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).ImageIndex <> -1 Then xmlChildAttrib.SetAttribute("Image", _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).ImageIndex)
+                            If _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).MergeIndex <> -1 Then xmlChildAttrib.SetAttribute("Merge", _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).MergeIndex)
+                            If _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).BorderIndex Then xmlChildAttrib.SetAttribute("Border", _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).BorderIndex)
+                            If Len(_rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).ErrorText) > 0 Then xmlChildAttrib.SetAttribute("ErrorText", _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).ErrorText)
+                            If Len(_rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).ToolTipText) > 0 Then xmlChildAttrib.SetAttribute("ToolTipText", _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).ToolTipText)
+                            If Len(_rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).CommentText) > 0 Then xmlChildAttrib.SetAttribute("CommentText", _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).CommentText)
                             If Len(_rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Description) > 0 Then xmlChildAttrib.SetAttribute("Tag", _rows(_rowOrder(I)).CellDetails(_columnOrder(I2)).Description)
                             xmlNode.AppendChild(xmlChildAttrib)
                         End If

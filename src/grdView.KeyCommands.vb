@@ -349,9 +349,9 @@ Partial Public Class grdView
                         ' The -1 checks keep _rowOrder and _columnOrder from being indexed when
                         ' there is no current cell. From a merged cell the step starts after the
                         ' block, so a block spanning columns 2 to 4 moves to column 5.
-                        If _currentRow > -1 AndAlso _currentColumn > -1 AndAlso _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset > -1 Then
-                            If _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).Range.EndColumn < _columnCount - 1 Then
-                                target = _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).Range.EndColumn + 1
+                        If _currentRow > -1 AndAlso _currentColumn > -1 AndAlso _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex > -1 Then
+                            If _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).Range.EndColumn < _columnCount - 1 Then
+                                target = _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).Range.EndColumn + 1
                                 ' With horizontal scrolling off, a target past the right visible
                                 ' column is pulled back to the current column. That leaves the
                                 ' cell unchanged, and the move ends at the same-cell check.
@@ -501,9 +501,9 @@ Partial Public Class grdView
                         ' Mirrors the column case: a block spanning rows 2 to 4 moves to row 5.
                         ' With vertical scrolling off, a target past the bottom visible row leaves
                         ' the cell unchanged.
-                        If _currentRow > -1 AndAlso _currentColumn > -1 AndAlso _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset > -1 Then
-                            If _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).Range.EndRow < _rowCount - 1 Then
-                                target = _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).Range.EndRow + 1
+                        If _currentRow > -1 AndAlso _currentColumn > -1 AndAlso _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex > -1 Then
+                            If _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).Range.EndRow < _rowCount - 1 Then
+                                target = _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).Range.EndRow + 1
                                 If Not VerticalScrollEnabled Then
                                     If target > GetLastVisibleRow() Then
                                         target = _currentRow
@@ -868,11 +868,11 @@ Partial Public Class grdView
                                 ' touched.
                                 If IsSelectedCell(row, col) Then
                                     changed = False
-                                    ' The cell's Padding value indexes _cellFormats. A check box
+                                    ' The cell's FormatIndex value indexes _cellFormats. A check box
                                     ' cell is cleared by turning "True" (in any case) into
                                     ' "False", and other cells lose their caption. Cells already
                                     ' empty or unchecked raise no CellValueChanged.
-                                    If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).Kind = CellType.CheckBox Then
+                                    If _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).Kind = CellType.CheckBox Then
                                         If String.Equals(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Caption, "True", StringComparison.OrdinalIgnoreCase) Then
                                             _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Caption = "False"
                                             changed = True

@@ -81,13 +81,13 @@ Partial Public Class grdView
 			targetRow = edgeRange.StartRow - 1
 		Else
 			targetRow = fromRow - 1
-			' Offset above -1 means the cell belongs to a merged range and indexes
+			' MergeIndex above -1 means the cell belongs to a merged range and indexes
 			' _mergedRanges. The step then jumps to the row above the whole merge. A merge
 			' starting at the first row has nothing above it, so the view goes to the top and
 			' the move ends.
-			If _rows(_rowOrder(fromRow)).CellDetails(_columnOrder(oldCol)).Offset > -1 Then
-				If _mergedRanges(_rows(_rowOrder(fromRow)).CellDetails(_columnOrder(oldCol)).Offset).range.StartRow > _firstRow Then
-					targetRow = _mergedRanges(_rows(_rowOrder(fromRow)).CellDetails(_columnOrder(oldCol)).Offset).range.StartRow - 1
+			If _rows(_rowOrder(fromRow)).CellDetails(_columnOrder(oldCol)).MergeIndex > -1 Then
+				If _mergedRanges(_rows(_rowOrder(fromRow)).CellDetails(_columnOrder(oldCol)).MergeIndex).range.StartRow > _firstRow Then
+					targetRow = _mergedRanges(_rows(_rowOrder(fromRow)).CellDetails(_columnOrder(oldCol)).MergeIndex).range.StartRow - 1
 				Else
 					If VerticalScrollEnabled Then
 						_verticalScrollBar.Value = _verticalScrollBar.Mininum
@@ -210,9 +210,9 @@ Partial Public Class grdView
 			targetRow = fromRow + 1
 			' As in MoveUp, a merged cell makes the step jump past the whole merge. A merge
 			' that reaches the last row ends the move with the view at the bottom.
-			If _rows(_rowOrder(fromRow)).CellDetails(_columnOrder(oldCol)).Offset > -1 Then
-				If _mergedRanges(_rows(_rowOrder(fromRow)).CellDetails(_columnOrder(oldCol)).Offset).range.EndRow < _rowCount - 1 Then
-					targetRow = _mergedRanges(_rows(_rowOrder(fromRow)).CellDetails(_columnOrder(oldCol)).Offset).range.EndRow + 1
+			If _rows(_rowOrder(fromRow)).CellDetails(_columnOrder(oldCol)).MergeIndex > -1 Then
+				If _mergedRanges(_rows(_rowOrder(fromRow)).CellDetails(_columnOrder(oldCol)).MergeIndex).range.EndRow < _rowCount - 1 Then
+					targetRow = _mergedRanges(_rows(_rowOrder(fromRow)).CellDetails(_columnOrder(oldCol)).MergeIndex).range.EndRow + 1
 				Else
 					If VerticalScrollEnabled Then
 						_verticalScrollBar.Value = _verticalScrollBar.Maxinum

@@ -291,8 +291,8 @@ Partial Public Class grdView
         Dim i As Integer
         Dim x, y, w, h As Integer
 
-        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset <> -1 Then
-            With _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range
+        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex <> -1 Then
+            With _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range
                 firstRow = .StartRow : lastRow = .EndRow
                 firstCol = .StartColumn : lastCol = .EndColumn
             End With
@@ -364,7 +364,7 @@ Partial Public Class grdView
     ''' <summary>The cell's font: from its format when unbound, from its column when bound.</summary>
     Private Function CellFontOf(ByVal row As Integer, ByVal col As Integer) As Font
         If _currencyManager Is Nothing Then
-            Return _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont
+            Return _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont
         End If
         Return _columns(_columnOrder(col)).CellFont
     End Function
@@ -461,7 +461,7 @@ Partial Public Class grdView
                             colClip = RectangleF.FromLTRB(frozenRight, 0, ClientBounds.Right, 0)
                         End If
 
-                        offset = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset
+                        offset = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex
                         paintRow = row
                         paintCol = col
                         If offset = -1 Then
@@ -564,11 +564,11 @@ Partial Public Class grdView
         cellText = HeaderText(row, col)
         textColor = HeaderForeColor(row, col)
         If _currencyManager Is Nothing Then
-            picAlign = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).PictureAlign
-            imageIndex = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Indent
+            picAlign = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).PictureAlign
+            imageIndex = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).ImageIndex
         Else
             picAlign = _columns(_columnOrder(col)).PictureAlign
-            imageIndex = CInt(IIf(_autoGenerateColumns, _columns(_columnOrder(col)).Indent, _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Indent))
+            imageIndex = CInt(IIf(_autoGenerateColumns, _columns(_columnOrder(col)).Indent, _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).ImageIndex))
         End If
 
         _textBounds = RectangleF.FromLTRB(_headerBounds.Left + _cellMargin, _headerBounds.Top + _cellMargin, _headerBounds.Right - _gridLineWidth - _cellMargin, _headerBounds.Bottom - _gridLineWidth - _cellMargin)
@@ -706,7 +706,7 @@ Partial Public Class grdView
         If Not _applySelectionToImageValue AndAlso row >= _firstRow AndAlso col >= _firstColumn AndAlso
            ((row = _currentRow AndAlso col = _currentColumn) OrElse IsSelectedCell(row, col)) Then
             If _currencyManager Is Nothing Then
-                ownBackColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).BackColor
+                ownBackColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).BackColor
             Else
                 ownBackColor = _columns(_columnOrder(col)).BackColor
             End If
@@ -862,7 +862,7 @@ Partial Public Class grdView
                 col = cols(c)
                 If _columns(_columnOrder(col)).IsHidden OrElse _columns(_columnOrder(col)).Height = 0 Then Continue For
 
-                offset = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset
+                offset = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex
                 If offset = -1 Then
                     bounds = New RectangleF(x + colX(c), y + rowY(r), _columns(_columnOrder(col)).Height * zoomFactor, _rows(_rowOrder(row)).Width * zoomFactor)
                 Else

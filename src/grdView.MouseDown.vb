@@ -52,15 +52,15 @@ Partial Public Class grdView
 
         ' A click inside the cell being edited keeps the editor
         If _isEditing AndAlso mouseRow >= _firstRow AndAlso mouseCol >= _firstColumn Then
-            ' A cell whose Offset is -1 is not part of any merged range; any other Offset
+            ' A cell whose MergeIndex is -1 is not part of any merged range; any other MergeIndex
             ' indexes _mergedRanges. When both the clicked cell and the cell being edited are
             ' unmerged and they are the same cell, the click is swallowed so the editor stays
             ' open. Base MouseDown is skipped as well.
-            If _rows(_rowOrder(mouseRow)).CellDetails(_columnOrder(mouseCol)).Offset = -1 Then
-                If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset = -1 Then
+            If _rows(_rowOrder(mouseRow)).CellDetails(_columnOrder(mouseCol)).MergeIndex = -1 Then
+                If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).MergeIndex = -1 Then
                     If mouseRow = _currentCell.Width AndAlso mouseCol = _currentCell.Height Then Exit Sub
                 End If
-            ElseIf _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset <> -1 AndAlso _rows(_rowOrder(mouseRow)).CellDetails(_columnOrder(mouseCol)).Offset = _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset Then
+            ElseIf _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).MergeIndex <> -1 AndAlso _rows(_rowOrder(mouseRow)).CellDetails(_columnOrder(mouseCol)).MergeIndex = _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).MergeIndex Then
                 Exit Sub
             End If
         End If
@@ -475,9 +475,9 @@ Partial Public Class grdView
                                     sel.EndColumn = mouseCol
                                     ' If the pressed header cell is merged, the selection
                                     ' grows to every column of that merged range.
-                                    If _rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset <> -1 Then
-                                        sel.StartColumn = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset).range.StartColumn
-                                        sel.EndColumn = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset).range.EndColumn
+                                    If _rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex <> -1 Then
+                                        sel.StartColumn = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex).range.StartColumn
+                                        sel.EndColumn = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex).range.EndColumn
                                     End If
                                 ElseIf _currentColumn < mouseCol Then
                                     sel.StartColumn = _currentColumn
@@ -489,9 +489,9 @@ Partial Public Class grdView
                             ElseIf Not rowColArgs.Cancel Then
                                 sel.StartColumn = mouseCol
                                 sel.EndColumn = mouseCol
-                                If _rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset <> -1 Then
-                                    sel.StartColumn = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset).range.StartColumn
-                                    sel.EndColumn = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset).range.EndColumn
+                                If _rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex <> -1 Then
+                                    sel.StartColumn = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex).range.StartColumn
+                                    sel.EndColumn = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex).range.EndColumn
                                 End If
                             Else
                                 ' With the move cancelled, the selection falls back to the
@@ -526,9 +526,9 @@ Partial Public Class grdView
                                     sel.EndRow = _rowCount - 1
                                     sel.StartColumn = mouseCol
                                     sel.EndColumn = mouseCol
-                                    If _rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset <> -1 Then
-                                        sel.StartColumn = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset).range.StartColumn
-                                        sel.EndColumn = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset).range.EndColumn
+                                    If _rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex <> -1 Then
+                                        sel.StartColumn = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex).range.StartColumn
+                                        sel.EndColumn = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex).range.EndColumn
                                     End If
                                 Else
                                     If _currentColumn < mouseCol Then
@@ -549,9 +549,9 @@ Partial Public Class grdView
                                 sel.EndRow = oldRow
                                 sel.StartColumn = mouseCol
                                 sel.EndColumn = mouseCol
-                                If _rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset <> -1 Then
-                                    sel.StartColumn = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset).range.StartColumn
-                                    sel.EndColumn = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset).range.EndColumn
+                                If _rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex <> -1 Then
+                                    sel.StartColumn = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex).range.StartColumn
+                                    sel.EndColumn = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex).range.EndColumn
                                 End If
                             Else
                                 ' On cancel, the column span is kept and rows run from the
@@ -627,18 +627,18 @@ Partial Public Class grdView
                         sel.EndColumn = mouseCol
                         ' A merged header widens the column selection to every column of its
                         ' merged range.
-                        If _rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset <> -1 Then
-                            sel.StartColumn = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset).range.StartColumn
-                            sel.EndColumn = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset).range.EndColumn
+                        If _rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex <> -1 Then
+                            sel.StartColumn = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex).range.StartColumn
+                            sel.EndColumn = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex).range.EndColumn
                         End If
                     Else
                         sel.StartRow = mouseRow
                         sel.EndRow = mouseRow
                         sel.StartColumn = mouseCol
                         sel.EndColumn = mouseCol
-                        If _rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset <> -1 Then
-                            sel.StartColumn = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset).range.StartColumn
-                            sel.EndColumn = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset).range.EndColumn
+                        If _rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex <> -1 Then
+                            sel.StartColumn = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex).range.StartColumn
+                            sel.EndColumn = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex).range.EndColumn
                         End If
                     End If
                     If mouseRow <> oldRow OrElse mouseCol <> oldCol Then
@@ -755,9 +755,9 @@ Partial Public Class grdView
                         mouseCol = oldCol
                         sel.StartRow = mouseRow
                         sel.EndRow = mouseRow
-                        If _rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset <> -1 Then
-                            sel.StartRow = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset).range.StartRow
-                            sel.EndRow = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset).range.EndRow
+                        If _rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex <> -1 Then
+                            sel.StartRow = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex).range.StartRow
+                            sel.EndRow = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex).range.EndRow
                         End If
                         sel.StartColumn = _firstColumn
                         sel.EndColumn = _columnCount - 1
@@ -1017,9 +1017,9 @@ Partial Public Class grdView
                                     sel.EndRow = mouseRow
                                     ' A merged pressed cell widens the row selection to every
                                     ' row of that merged range.
-                                    If _rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset <> -1 Then
-                                        sel.StartRow = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset).range.StartRow
-                                        sel.EndRow = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset).range.EndRow
+                                    If _rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex <> -1 Then
+                                        sel.StartRow = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex).range.StartRow
+                                        sel.EndRow = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex).range.EndRow
                                     End If
                                 ElseIf _currentRow < mouseRow Then
                                     sel.StartRow = _currentRow
@@ -1031,9 +1031,9 @@ Partial Public Class grdView
                             ElseIf Not rowColArgs.Cancel Then
                                 sel.StartRow = mouseRow
                                 sel.EndRow = mouseRow
-                                If _rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset <> -1 Then
-                                    sel.StartRow = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset).range.StartRow
-                                    sel.EndRow = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset).range.EndRow
+                                If _rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex <> -1 Then
+                                    sel.StartRow = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex).range.StartRow
+                                    sel.EndRow = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex).range.EndRow
                                 End If
                             Else
                                 sel.StartRow = oldRow
@@ -1081,9 +1081,9 @@ Partial Public Class grdView
                                     sel.EndRow = mouseRow
                                     sel.StartColumn = _firstColumn
                                     sel.EndColumn = _columnCount - 1
-                                    If _rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset <> -1 Then
-                                        sel.StartRow = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset).range.StartRow
-                                        sel.EndRow = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset).range.EndRow
+                                    If _rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex <> -1 Then
+                                        sel.StartRow = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex).range.StartRow
+                                        sel.EndRow = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex).range.EndRow
                                     End If
                                 Else
                                     If _currentRow < mouseRow Then
@@ -1103,9 +1103,9 @@ Partial Public Class grdView
                                 sel.EndRow = mouseRow
                                 sel.StartColumn = oldCol
                                 sel.EndColumn = oldCol
-                                If _rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset <> -1 Then
-                                    sel.StartRow = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset).range.StartRow
-                                    sel.EndRow = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset).range.EndRow
+                                If _rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex <> -1 Then
+                                    sel.StartRow = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex).range.StartRow
+                                    sel.EndRow = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex).range.EndRow
                                 End If
                             Else
                                 If _currentRow < mouseRow Then
@@ -1174,9 +1174,9 @@ Partial Public Class grdView
                         sel.EndRow = mouseRow
                         sel.StartColumn = _firstColumn
                         sel.EndColumn = _columnCount - 1
-                        If _rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset <> -1 Then
-                            sel.StartRow = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset).range.StartRow
-                            sel.EndRow = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset).range.EndRow
+                        If _rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex <> -1 Then
+                            sel.StartRow = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex).range.StartRow
+                            sel.EndRow = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex).range.EndRow
                         End If
                     ElseIf _selectionMode = RenteTia.SelectionMode.ByColumn Then
                         sel.StartRow = _firstRow
@@ -1188,9 +1188,9 @@ Partial Public Class grdView
                         sel.EndRow = mouseRow
                         sel.StartColumn = _currentColumn
                         sel.EndColumn = _currentColumn
-                        If _rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset <> -1 Then
-                            sel.StartRow = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset).range.StartRow
-                            sel.EndRow = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).Offset).range.EndRow
+                        If _rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex <> -1 Then
+                            sel.StartRow = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex).range.StartRow
+                            sel.EndRow = _mergedRanges(_rows(_rowOrder(clickedCell.Width)).CellDetails(_columnOrder(clickedCell.Height)).MergeIndex).range.EndRow
                         End If
                     End If
                     If mouseRow <> oldRow OrElse mouseCol <> oldCol Then
@@ -1301,9 +1301,9 @@ Partial Public Class grdView
                 ' range's top-left cell.
                 _singleClickEdit = False
                 If Not shift AndAlso Not ctrl Then
-                    If _rows(_rowOrder(mouseRow)).CellDetails(_columnOrder(mouseCol)).Offset <> -1 Then
-                        If _currentRow <> -1 AndAlso _currentColumn <> -1 AndAlso _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset <> -1 Then
-                            If _rows(_rowOrder(mouseRow)).CellDetails(_columnOrder(mouseCol)).Offset = _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset AndAlso CanEditCell(_mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartRow, _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).range.StartColumn) Then
+                    If _rows(_rowOrder(mouseRow)).CellDetails(_columnOrder(mouseCol)).MergeIndex <> -1 Then
+                        If _currentRow <> -1 AndAlso _currentColumn <> -1 AndAlso _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex <> -1 Then
+                            If _rows(_rowOrder(mouseRow)).CellDetails(_columnOrder(mouseCol)).MergeIndex = _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex AndAlso CanEditCell(_mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartRow, _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).range.StartColumn) Then
                                 _singleClickEdit = True
                             End If
                         End If
@@ -1491,11 +1491,11 @@ Partial Public Class grdView
                         sel.EndColumn = mouseCol
                         ' In Free mode, a click on a merged cell selects the whole merged
                         ' range.
-                        If _rows(_rowOrder(mouseRow)).CellDetails(_columnOrder(mouseCol)).Offset <> -1 Then
-                            sel.StartRow = _mergedRanges(_rows(_rowOrder(mouseRow)).CellDetails(_columnOrder(mouseCol)).Offset).range.StartRow
-                            sel.EndRow = _mergedRanges(_rows(_rowOrder(mouseRow)).CellDetails(_columnOrder(mouseCol)).Offset).range.EndRow
-                            sel.StartColumn = _mergedRanges(_rows(_rowOrder(mouseRow)).CellDetails(_columnOrder(mouseCol)).Offset).range.StartColumn
-                            sel.EndColumn = _mergedRanges(_rows(_rowOrder(mouseRow)).CellDetails(_columnOrder(mouseCol)).Offset).range.EndColumn
+                        If _rows(_rowOrder(mouseRow)).CellDetails(_columnOrder(mouseCol)).MergeIndex <> -1 Then
+                            sel.StartRow = _mergedRanges(_rows(_rowOrder(mouseRow)).CellDetails(_columnOrder(mouseCol)).MergeIndex).range.StartRow
+                            sel.EndRow = _mergedRanges(_rows(_rowOrder(mouseRow)).CellDetails(_columnOrder(mouseCol)).MergeIndex).range.EndRow
+                            sel.StartColumn = _mergedRanges(_rows(_rowOrder(mouseRow)).CellDetails(_columnOrder(mouseCol)).MergeIndex).range.StartColumn
+                            sel.EndColumn = _mergedRanges(_rows(_rowOrder(mouseRow)).CellDetails(_columnOrder(mouseCol)).MergeIndex).range.EndColumn
                         End If
                     End If
                     If mouseRow <> oldRow OrElse mouseCol <> oldCol Then

@@ -48,17 +48,17 @@ Partial Public Class grdView
         intColumn = GetColumnAt(e.X)
         ' While editing, a move that stays inside the edited cell returns before
         ' MyBase.OnMouseMove. So does a move into another cell of the edited cell's merged
-        ' range. In both cases no MouseMove, cell events or hover updates happen. An Offset of
-        ' -1 means the cell is not merged; any other Offset indexes _mergedRanges.
+        ' range. In both cases no MouseMove, cell events or hover updates happen. An MergeIndex of
+        ' -1 means the cell is not merged; any other MergeIndex indexes _mergedRanges.
         If _isEditing AndAlso intRow >= _firstRow AndAlso intColumn >= _firstColumn Then
-            If _rows(_rowOrder(intRow)).CellDetails(_columnOrder(intColumn)).Offset = -1 Then
-                If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset = -1 Then
+            If _rows(_rowOrder(intRow)).CellDetails(_columnOrder(intColumn)).MergeIndex = -1 Then
+                If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).MergeIndex = -1 Then
                     If intRow = _currentCell.Width AndAlso intColumn = _currentCell.Height Then
                         Return
                     End If
                 End If
-            ElseIf _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset <> -1 Then
-                If _rows(_rowOrder(intRow)).CellDetails(_columnOrder(intColumn)).Offset = _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset Then Return
+            ElseIf _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).MergeIndex <> -1 Then
+                If _rows(_rowOrder(intRow)).CellDetails(_columnOrder(intColumn)).MergeIndex = _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).MergeIndex Then Return
             End If
         End If
         ' The base MouseMove is raised only after the early return above, so moves inside the
@@ -109,9 +109,9 @@ Partial Public Class grdView
             If intRow <> _emptyIndex AndAlso intColumn <> _emptyIndex Then
                 ' A merged cell is resolved to its top-left anchor, so sizes, texts and hover
                 ' state are always those of the anchor.
-                If (_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intColumn)).Offset <> -1) Then
-                    intOriRow = _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intColumn)).Offset).Range.StartRow
-                    intOriColumn = _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intColumn)).Offset).Range.StartColumn
+                If (_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intColumn)).MergeIndex <> -1) Then
+                    intOriRow = _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intColumn)).MergeIndex).Range.StartRow
+                    intOriColumn = _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intColumn)).MergeIndex).Range.StartColumn
                 Else
                     intOriRow = intRow
                     intOriColumn = intColumn
@@ -145,13 +145,13 @@ Partial Public Class grdView
                     If intOriRow >= _firstRow AndAlso intOriColumn >= _firstColumn Then
                         If ShowCommentIndicators Then
                             If _currencyManager IsNot Nothing OrElse IsVirtualMode Then
-                                ' Comment text lives in the cell's Format. It is read again by
+                                ' Comment text lives in the cell's CommentText. It is read again by
                                 ' the comment-triangle hit test.
-                                Dim eCommentEvent As New CellCommentTextNeededEventArgs(intOriRow, intOriColumn, _rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).Format)
+                                Dim eCommentEvent As New CellCommentTextNeededEventArgs(intOriRow, intOriColumn, _rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).CommentText)
 
                                 RaiseEvent CellCommentTextNeeded(Me, eCommentEvent)
 
-                                _rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).Format = eCommentEvent.CommentText
+                                _rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).CommentText = eCommentEvent.CommentText
                             End If
                         End If
                     End If
@@ -159,26 +159,26 @@ Partial Public Class grdView
                     If intOriRow >= _firstRow AndAlso intOriColumn >= _firstColumn Then
                         If ShowErrorIndicators Then
                             If _currencyManager IsNot Nothing OrElse IsVirtualMode Then
-                                ' Error text lives in the cell's Prefix. It is read again by
+                                ' Error text lives in the cell's ErrorText. It is read again by
                                 ' the error-icon hit test.
-                                Dim ErrorEventArgs As New CellErrorTextNeededEventArgs(intOriRow, intOriColumn, _rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).Prefix)
+                                Dim ErrorEventArgs As New CellErrorTextNeededEventArgs(intOriRow, intOriColumn, _rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).ErrorText)
 
                                 RaiseEvent CellErrorTextNeeded(Me, ErrorEventArgs)
 
-                                _rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).Prefix = ErrorEventArgs.ErrorText
+                                _rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).ErrorText = ErrorEventArgs.ErrorText
                             End If
                         End If
                     End If
 
                     ' Unlike comments and errors, tooltip text is asked for fixed cells too.
-                    ' It is stored in Suffix.
+                    ' It is stored in ToolTipText.
                     If ShowToolTips Then
                         If _currencyManager IsNot Nothing OrElse IsVirtualMode Then
-                            Dim ToolTipEventArgs As New CellToolTipTextNeededEventArgs(intOriRow, intOriColumn, _rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).Suffix)
+                            Dim ToolTipEventArgs As New CellToolTipTextNeededEventArgs(intOriRow, intOriColumn, _rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).ToolTipText)
 
                             RaiseEvent CellToolTipTextNeeded(Me, ToolTipEventArgs)
 
-                            _rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).Suffix = ToolTipEventArgs.ToolTipText
+                            _rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).ToolTipText = ToolTipEventArgs.ToolTipText
                         End If
                     End If
                 End If
@@ -244,9 +244,9 @@ Partial Public Class grdView
                 ' hovered anchor changes. Stopping first makes StartTimer begin a fresh
                 ' interval.
                 If _hoverCell.Width <> intRow OrElse _hoverCell.Height <> intResizeColumn Then
-                    If (_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intResizeColumn)).Offset <> -1) Then
-                        _hoverCell.Width = _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intResizeColumn)).Offset).Range.StartRow
-                        _hoverCell.Height = _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intResizeColumn)).Offset).Range.StartColumn
+                    If (_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intResizeColumn)).MergeIndex <> -1) Then
+                        _hoverCell.Width = _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intResizeColumn)).MergeIndex).Range.StartRow
+                        _hoverCell.Height = _mergedRanges(_rows(_rowOrder(intRow)).CellDetails(_columnOrder(intResizeColumn)).MergeIndex).Range.StartColumn
                     Else
                         _hoverCell.Width = intRow
                         _hoverCell.Height = intResizeColumn
@@ -273,9 +273,9 @@ Partial Public Class grdView
                 If UseWaitCursor = False Then Cursor = Cursors.HSplit
 
                 If _hoverCell.Width <> intResizeRow OrElse _hoverCell.Height <> intColumn Then
-                    If (_rows(_rowOrder(intResizeRow)).CellDetails(_columnOrder(intColumn)).Offset <> -1) Then
-                        _hoverCell.Width = _mergedRanges(_rows(_rowOrder(intResizeRow)).CellDetails(_columnOrder(intColumn)).Offset).Range.StartRow
-                        _hoverCell.Height = _mergedRanges(_rows(_rowOrder(intResizeRow)).CellDetails(_columnOrder(intColumn)).Offset).Range.StartColumn
+                    If (_rows(_rowOrder(intResizeRow)).CellDetails(_columnOrder(intColumn)).MergeIndex <> -1) Then
+                        _hoverCell.Width = _mergedRanges(_rows(_rowOrder(intResizeRow)).CellDetails(_columnOrder(intColumn)).MergeIndex).Range.StartRow
+                        _hoverCell.Height = _mergedRanges(_rows(_rowOrder(intResizeRow)).CellDetails(_columnOrder(intColumn)).MergeIndex).Range.StartColumn
                     Else
                         _hoverCell.Width = intResizeRow
                         _hoverCell.Height = intColumn
@@ -311,11 +311,11 @@ Partial Public Class grdView
                 ' A header error icon hit earlier wins over any tooltip.
                 If hoverKind <> HeaderKind.Row Then
                     If ShowToolTips Then
-                        If Len(Trim(_rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).Suffix)) > 0 Then
+                        If Len(Trim(_rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).ToolTipText)) > 0 Then
 
                             hoverKind = HeaderKind.Cell2
 
-                            HoverText = _rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).Suffix
+                            HoverText = _rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).ToolTipText
                         Else
 
                             ' Value source: fixed cells, and non-virtual columns whose
@@ -338,7 +338,7 @@ Partial Public Class grdView
                                 ' WordWrap comes from the cell style when unbound and from the
                                 ' column when bound.
                                 If _currencyManager Is Nothing Then
-                                    blnArrowVisible = _cellFormats(_rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).Padding).WordWrap
+                                    blnArrowVisible = _cellFormats(_rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).FormatIndex).WordWrap
                                 Else
                                     blnArrowVisible = _columns(_columnOrder(intOriColumn)).WordWrap
                                 End If
@@ -378,7 +378,7 @@ Partial Public Class grdView
                     ' Cell kind comes from the cell style when unbound and from the column
                     ' when bound.
                     If _currencyManager Is Nothing Then
-                        cellKind = _cellFormats(_rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).Padding).Kind
+                        cellKind = _cellFormats(_rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).FormatIndex).Kind
                     Else
                         cellKind = _columns(_columnOrder(intOriColumn)).Kind
                     End If
@@ -462,7 +462,7 @@ Partial Public Class grdView
                     ' Comment triangle in the top-right corner, tested only when the cell is
                     ' at least CommentIndicatorSize3 in both directions. For example, size 6,
                     ' X 100, width 50, Y 20 gives the points (144,20), (150,20) and (150,26).
-                    If ShowCommentIndicators AndAlso intCX >= CommentIndicatorSize3 AndAlso intCY >= CommentIndicatorSize3 AndAlso Len(Trim(_rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).Format)) > 0 Then
+                    If ShowCommentIndicators AndAlso intCX >= CommentIndicatorSize3 AndAlso intCY >= CommentIndicatorSize3 AndAlso Len(Trim(_rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).CommentText)) > 0 Then
                         '-----------------------------------------------------
                         'Check comment descending area to see challenge happen
                         '-----------------------------------------------------
@@ -474,7 +474,7 @@ Partial Public Class grdView
                         If CommentArea.IsVisible(e.X, e.Y) Then
                             hoverKind = HeaderKind.Column
 
-                            HoverText = _rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).Format
+                            HoverText = _rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).CommentText
                         End If
                         CommentArea.Dispose()
                     End If
@@ -482,7 +482,7 @@ Partial Public Class grdView
                     ' The error icon is tested only when the comment triangle was not hit and
                     ' the cell is at least 18x18. Its 12 px circle starts 16 px in from the
                     ' right edge. With intCY 20 it sits at Y + 3.
-                    If ShowErrorIndicators AndAlso hoverKind = HeaderKind.None AndAlso intCX >= 18 AndAlso intCY >= 18 AndAlso Len(Trim(_rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).Prefix)) > 0 Then
+                    If ShowErrorIndicators AndAlso hoverKind = HeaderKind.None AndAlso intCX >= 18 AndAlso intCY >= 18 AndAlso Len(Trim(_rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).ErrorText)) > 0 Then
                         '-----------------------------------------------------
                         'Check error descending area to see challenge happen
                         '-----------------------------------------------------
@@ -491,18 +491,18 @@ Partial Public Class grdView
                         If SymbolArea.IsVisible(e.X, e.Y) Then
                             hoverKind = HeaderKind.Row
 
-                            HoverText = _rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).Prefix
+                            HoverText = _rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).ErrorText
                         End If
                         SymbolArea.Dispose()
                     End If
 
                     ' A tooltip is used only when neither indicator was hit.
                     If hoverKind = HeaderKind.None AndAlso ShowToolTips Then
-                        If Len(Trim(_rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).Suffix)) > 0 Then
+                        If Len(Trim(_rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).ToolTipText)) > 0 Then
 
                             hoverKind = HeaderKind.Cell2
 
-                            HoverText = _rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).Suffix
+                            HoverText = _rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).ToolTipText
                         Else
                             If (intOriRow < _firstRow OrElse intOriColumn < _firstColumn OrElse (_columns(_columnOrder(intOriColumn)).IsSelected = False AndAlso IsVirtualMode = False)) Then
 
@@ -522,7 +522,7 @@ Partial Public Class grdView
 
                             If objValue IsNot Nothing AndAlso objValue.ToString.Length > 0 Then
                                 If _currencyManager Is Nothing Then
-                                    blnArrowVisible = _cellFormats(_rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).Padding).WordWrap
+                                    blnArrowVisible = _cellFormats(_rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).FormatIndex).WordWrap
                                 Else
                                     blnArrowVisible = _columns(_columnOrder(intOriColumn)).WordWrap
                                 End If
@@ -559,11 +559,11 @@ Partial Public Class grdView
                     ' No hover timer inside the edited cell, or inside any cell of its merged
                     ' range.
                     If _isEditing Then
-                        If (_rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).Offset = -1) Then
-                            If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset = -1 AndAlso intOriRow = _currentCell.Width AndAlso intOriColumn = _currentCell.Height Then
+                        If (_rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).MergeIndex = -1) Then
+                            If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).MergeIndex = -1 AndAlso intOriRow = _currentCell.Width AndAlso intOriColumn = _currentCell.Height Then
                                 blnInEditCell = True
                             End If
-                        ElseIf _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset <> -1 AndAlso _rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).Offset = _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset Then
+                        ElseIf _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).MergeIndex <> -1 AndAlso _rows(_rowOrder(intOriRow)).CellDetails(_columnOrder(intOriColumn)).MergeIndex = _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).MergeIndex Then
                             blnInEditCell = True
                         End If
                     End If

@@ -40,20 +40,20 @@ Partial Public Class grdView
 
         ' While an editor is open, a release on the edited cell returns before any event or drag
         ' handling, and so does a release on any cell of the same merged range. The editor keeps
-        ' the mouse. Offset is -1 for a cell outside merged ranges; otherwise it indexes
+        ' the mouse. MergeIndex is -1 for a cell outside merged ranges; otherwise it indexes
         ' _mergedRanges.
         If _isEditing Then
             If hitRow >= _firstRow AndAlso hitCol >= _firstColumn Then
-                If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).Offset = -1 Then
-                    If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset = -1 Then
+                If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).MergeIndex = -1 Then
+                    If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).MergeIndex = -1 Then
                         If hitRow = _currentCell.Width AndAlso hitCol = _currentCell.Height Then
 
                             Return
                         End If
                     End If
                 Else
-                    If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset <> -1 Then
-                        If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).Offset = _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset Then
+                    If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).MergeIndex <> -1 Then
+                        If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).MergeIndex = _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).MergeIndex Then
                             Return
                         End If
                     End If
@@ -487,16 +487,16 @@ Partial Public Class grdView
 
         If _isEditing Then
             If hitRow >= _firstRow AndAlso hitCol >= _firstColumn Then
-                If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).Offset = -1 Then
-                    If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset = -1 Then
+                If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).MergeIndex = -1 Then
+                    If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).MergeIndex = -1 Then
                         If hitRow = _currentCell.Width AndAlso hitCol = _currentCell.Height Then
 
                             Return
                         End If
                     End If
                 Else
-                    If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset <> -1 Then
-                        If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).Offset = _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset Then
+                    If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).MergeIndex <> -1 Then
+                        If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).MergeIndex = _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).MergeIndex Then
                             Return
                         End If
                     End If
@@ -537,16 +537,16 @@ Partial Public Class grdView
         If _isEditing Then
 
             If hitRow >= _firstRow AndAlso hitCol >= _firstColumn Then
-                If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).Offset = -1 Then
-                    If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset = -1 Then
+                If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).MergeIndex = -1 Then
+                    If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).MergeIndex = -1 Then
                         If hitRow = _currentCell.Width AndAlso hitCol = _currentCell.Height Then
 
                             Return
                         End If
                     End If
                 Else
-                    If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset <> -1 Then
-                        If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).Offset = _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset Then
+                    If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).MergeIndex <> -1 Then
+                        If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).MergeIndex = _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).MergeIndex Then
                             Return
                         End If
                     End If
@@ -580,9 +580,9 @@ Partial Public Class grdView
                     ' A cell of a merged range acts through the range's top-left cell. That cell
                     ' is scrolled into view only if editable, only if it lies above or left of the
                     ' scroll position, and only if it lies outside the fixed rows and columns.
-                    If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).Offset <> -1 Then
-                        targetRow = _mergedRanges(_rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).Offset).Range.StartRow
-                        targetColumn = _mergedRanges(_rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).Offset).Range.StartColumn
+                    If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).MergeIndex <> -1 Then
+                        targetRow = _mergedRanges(_rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).MergeIndex).Range.StartRow
+                        targetColumn = _mergedRanges(_rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).MergeIndex).Range.StartColumn
                         If CanEditCell(targetRow, targetColumn) Then
                             If targetRow < _scrollTopRow Then
                                 If targetRow >= (_firstRow + _fixedRowCount) Then
@@ -606,10 +606,10 @@ Partial Public Class grdView
                     End If
                     ' An editor opens only on the cell that is already current, or on any cell of
                     ' the current cell's merged range. A double-click elsewhere opens nothing.
-                    If _rows(_rowOrder(targetRow)).CellDetails(_columnOrder(targetColumn)).Offset <> -1 Then
+                    If _rows(_rowOrder(targetRow)).CellDetails(_columnOrder(targetColumn)).MergeIndex <> -1 Then
                         If _currentRow <> -1 AndAlso _currentColumn <> -1 Then
-                            If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset <> -1 Then
-                                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset = _rows(_rowOrder(targetRow)).CellDetails(_columnOrder(targetColumn)).Offset Then
+                            If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex <> -1 Then
+                                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex = _rows(_rowOrder(targetRow)).CellDetails(_columnOrder(targetColumn)).MergeIndex Then
                                     excMvCurrent = True
                                 End If
                             End If
@@ -624,11 +624,11 @@ Partial Public Class grdView
                         If CanEditCell(targetRow, targetColumn) Then
 
                             ' Unbound grids take the type from the cell's format, indexed by
-                            ' Padding. A grid bound through _currencyManager takes it from the
+                            ' FormatIndex. A grid bound through _currencyManager takes it from the
                             ' column.
                             If _currencyManager Is Nothing Then
 
-                                tpe = _cellFormats(_rows(_rowOrder(targetRow)).CellDetails(_columnOrder(targetColumn)).Padding).Kind
+                                tpe = _cellFormats(_rows(_rowOrder(targetRow)).CellDetails(_columnOrder(targetColumn)).FormatIndex).Kind
                             Else
                                 tpe = _columns(_columnOrder(targetColumn)).Kind
                             End If
@@ -723,15 +723,15 @@ Partial Public Class grdView
 
             If hitRow >= _firstRow AndAlso hitCol >= _firstColumn Then
 
-                If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).Offset = -1 Then
-                    If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset = -1 Then
+                If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).MergeIndex = -1 Then
+                    If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).MergeIndex = -1 Then
                         If hitRow = _currentCell.Width AndAlso hitCol = _currentCell.Height Then
                             Return
                         End If
                     End If
                 Else
-                    If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset <> -1 Then
-                        If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).Offset = _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset Then
+                    If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).MergeIndex <> -1 Then
+                        If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).MergeIndex = _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).MergeIndex Then
                             Return
                         End If
                     End If
@@ -760,15 +760,15 @@ Partial Public Class grdView
 
             If hitRow >= _firstRow AndAlso hitCol >= _firstColumn Then
 
-                If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).Offset = -1 Then
-                    If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset = -1 Then
+                If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).MergeIndex = -1 Then
+                    If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).MergeIndex = -1 Then
                         If hitRow = _currentCell.Width AndAlso hitCol = _currentCell.Height Then
                             Return
                         End If
                     End If
                 Else
-                    If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset <> -1 Then
-                        If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).Offset = _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset Then
+                    If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).MergeIndex <> -1 Then
+                        If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).MergeIndex = _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).MergeIndex Then
                             Return
                         End If
                     End If
@@ -808,15 +808,15 @@ Partial Public Class grdView
 
             If hitRow >= _firstRow AndAlso hitCol >= _firstColumn Then
 
-                If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).Offset = -1 Then
-                    If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset = -1 Then
+                If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).MergeIndex = -1 Then
+                    If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).MergeIndex = -1 Then
                         If hitRow = _currentCell.Width AndAlso hitCol = _currentCell.Height Then
                             Return
                         End If
                     End If
                 Else
-                    If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset <> -1 Then
-                        If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).Offset = _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Offset Then
+                    If _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).MergeIndex <> -1 Then
+                        If _rows(_rowOrder(hitRow)).CellDetails(_columnOrder(hitCol)).MergeIndex = _rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).MergeIndex Then
                             Return
                         End If
                     End If

@@ -48,14 +48,14 @@ Partial Public Class grdView
     Private _leftHeaderImage As Image
     Private Structure GridCell
         Public Caption As String
-        Public Indent As Integer
-        Public Padding As Integer
-        Public Offset As Integer
-        Public Spacing As Integer
+        Public ImageIndex As Integer
+        Public FormatIndex As Integer
+        Public MergeIndex As Integer
+        Public BorderIndex As Integer
         Public IsVisible As Boolean
-        Public Prefix As String
-        Public Suffix As String
-        Public Format As String
+        Public ErrorText As String
+        Public ToolTipText As String
+        Public CommentText As String
         Public Description As String
     End Structure
     Private Structure CellPosition

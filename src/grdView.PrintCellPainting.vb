@@ -55,10 +55,10 @@ Partial Public Class grdView
             cellText = HeaderText(row, col)
             textAlign = _columns(_columnOrder(col)).Alignment
             If _currencyManager Is Nothing Then
-                picAlign = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).PictureAlign
-                formatString = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).Format
-                wordWrapOn = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).WordWrap
-                imageIndex = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Indent
+                picAlign = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).PictureAlign
+                formatString = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).Format
+                wordWrapOn = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).WordWrap
+                imageIndex = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).ImageIndex
             Else
                 picAlign = _columns(_columnOrder(col)).PictureAlign
                 formatString = _columns(_columnOrder(col)).Format
@@ -66,7 +66,7 @@ Partial Public Class grdView
                 If _autoGenerateColumns Then
                     imageIndex = _columns(_columnOrder(col)).Indent
                 Else
-                    imageIndex = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Indent
+                    imageIndex = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).ImageIndex
                 End If
             End If
         Else
@@ -83,7 +83,7 @@ Partial Public Class grdView
                     If row < _firstRow + _printTitleRows OrElse col < _firstColumn + _printTitleColumns Then
                         cellForeColor = _frozenForeColor
                     Else
-                        cellForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).ForeColor
+                        cellForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).ForeColor
                     End If
                 Else
                     cellForeColor = _columns(_columnOrder(col)).ForeColor
@@ -91,18 +91,18 @@ Partial Public Class grdView
             ElseIf _currencyManager Is Nothing Then
                 If row < _firstRow + _printTitleRows OrElse col < _firstColumn + _printTitleColumns Then
                     If _frozenBackColor = _defaultFrozenBackColor Then
-                        cellBackColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).BackColor
+                        cellBackColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).BackColor
                     Else
                         cellBackColor = _frozenBackColor
                     End If
                     If _frozenForeColor = _defaultFrozenForeColor Then
-                        cellForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).ForeColor
+                        cellForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).ForeColor
                     Else
                         cellForeColor = _frozenForeColor
                     End If
                 Else
-                    cellBackColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).BackColor
-                    cellForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).ForeColor
+                    cellBackColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).BackColor
+                    cellForeColor = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).ForeColor
                 End If
             Else
                 cellBackColor = _columns(_columnOrder(col)).BackColor
@@ -118,12 +118,12 @@ Partial Public Class grdView
                 cellText = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Caption
             End If
             If _currencyManager Is Nothing Then
-                textAlign = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).TextAlign
-                picAlign = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).PictureAlign
-                formatString = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).Format
-                wordWrapOn = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).WordWrap
-                imageIndex = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Indent
-                cellKind = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).Kind
+                textAlign = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).TextAlign
+                picAlign = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).PictureAlign
+                formatString = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).Format
+                wordWrapOn = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).WordWrap
+                imageIndex = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).ImageIndex
+                cellKind = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).Kind
             Else
                 textAlign = _columns(_columnOrder(col)).TextAlign
                 picAlign = _columns(_columnOrder(col)).PictureAlign
@@ -205,7 +205,7 @@ Partial Public Class grdView
                 End If
 
                 If Not cellText Is Nothing AndAlso cellText.ToString.Length > 0 AndAlso _textClip.Width > 0 AndAlso _textClip.Height > 0 Then
-                    cellFont = CType(IIf(_currencyManager Is Nothing, New Font(_cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Name, _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.SizeInPoints * zoomFactor, _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).CellFont.Style), New Font(_columns(_columnOrder(col)).CellFont.Name, _columns(_columnOrder(col)).CellFont.SizeInPoints * zoomFactor, _columns(_columnOrder(col)).CellFont.Style)), Font)
+                    cellFont = CType(IIf(_currencyManager Is Nothing, New Font(_cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.Name, _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.SizeInPoints * zoomFactor, _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).CellFont.Style), New Font(_columns(_columnOrder(col)).CellFont.Name, _columns(_columnOrder(col)).CellFont.SizeInPoints * zoomFactor, _columns(_columnOrder(col)).CellFont.Style)), Font)
                     textFormat = New StringFormat
                     If wordWrapOn Then
                         Select Case textAlign
@@ -361,7 +361,7 @@ Partial Public Class grdView
             thickWidth = 4 * zoomFactor
         End If
 
-        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset = -1 Then
+        If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex = -1 Then
             If area = 3 OrElse area = 2 Then
                 For nextRow = row + 1 To _pageBounds(pageIndex).Bottom
                     If nextRow = _firstRow + _printTitleRows Then
@@ -396,12 +396,12 @@ Partial Public Class grdView
             bottomStyle = LineStyle.None
             bottomLineColor = Color.Black
             bottomLineSize = 0
-            If CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).RightStyle <> LineStyle.None Then
-                bottomStyle = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).RightStyle
-                If Not _blackAndWhite Then bottomLineColor = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).RightColor
-            ElseIf nextRow <> -1 AndAlso CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(col)).Spacing).BottomStyle <> LineStyle.None Then
-                bottomStyle = CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(col)).Spacing).BottomStyle
-                If Not _blackAndWhite Then bottomLineColor = CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(col)).Spacing).BottomColor
+            If CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).RightStyle <> LineStyle.None Then
+                bottomStyle = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).RightStyle
+                If Not _blackAndWhite Then bottomLineColor = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).RightColor
+            ElseIf nextRow <> -1 AndAlso CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(col)).BorderIndex).BottomStyle <> LineStyle.None Then
+                bottomStyle = CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(col)).BorderIndex).BottomStyle
+                If Not _blackAndWhite Then bottomLineColor = CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(col)).BorderIndex).BottomColor
             End If
 
             Select Case bottomStyle
@@ -422,12 +422,12 @@ Partial Public Class grdView
 
             rightStyle = LineStyle.None
             rightLineColor = Color.Black
-            If CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).LeftStyle <> LineStyle.None Then
-                rightStyle = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).LeftStyle
-                If Not _blackAndWhite Then rightLineColor = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).LeftColor
-            ElseIf nextCol <> -1 AndAlso CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(nextCol)).Spacing).TopStyle <> LineStyle.None Then
-                rightStyle = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(nextCol)).Spacing).TopStyle
-                If Not _blackAndWhite Then rightLineColor = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(nextCol)).Spacing).TopColor
+            If CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).LeftStyle <> LineStyle.None Then
+                rightStyle = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).LeftStyle
+                If Not _blackAndWhite Then rightLineColor = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).LeftColor
+            ElseIf nextCol <> -1 AndAlso CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(nextCol)).BorderIndex).TopStyle <> LineStyle.None Then
+                rightStyle = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(nextCol)).BorderIndex).TopStyle
+                If Not _blackAndWhite Then rightLineColor = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(nextCol)).BorderIndex).TopColor
             End If
 
             Select Case rightStyle
@@ -446,14 +446,14 @@ Partial Public Class grdView
             If nextRow <> -1 AndAlso nextCol <> -1 Then
                 posX = 0
                 posY = 0
-                If CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(nextCol)).Spacing).BottomStyle <> LineStyle.None Then
-                    If CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(nextCol)).Spacing).BottomStyle = LineStyle.Thick Then
+                If CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(nextCol)).BorderIndex).BottomStyle <> LineStyle.None Then
+                    If CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(nextCol)).BorderIndex).BottomStyle = LineStyle.Thick Then
                         posY = thickWidth / 2
                     Else
                         posY = 1
                     End If
-                ElseIf CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(nextCol)).Spacing).RightStyle <> LineStyle.None Then
-                    If CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(nextCol)).Spacing).RightStyle = LineStyle.Thick Then
+                ElseIf CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(nextCol)).BorderIndex).RightStyle <> LineStyle.None Then
+                    If CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(nextCol)).BorderIndex).RightStyle = LineStyle.Thick Then
                         posY = thickWidth / 2
                     Else
                         posY = 1
@@ -461,26 +461,26 @@ Partial Public Class grdView
                 End If
 
                 edgeColor = Color.Black
-                If CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(nextCol)).Spacing).TopStyle <> LineStyle.None Then
-                    If CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(nextCol)).Spacing).TopStyle = LineStyle.Thick Then
+                If CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(nextCol)).BorderIndex).TopStyle <> LineStyle.None Then
+                    If CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(nextCol)).BorderIndex).TopStyle = LineStyle.Thick Then
                         posX = thickWidth / 2
                     Else
                         posX = 1
                     End If
-                    If Not _blackAndWhite Then edgeColor = CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(nextCol)).Spacing).TopColor
-                ElseIf CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(col)).Spacing).LeftStyle <> LineStyle.None Then
-                    If CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(col)).Spacing).LeftStyle = LineStyle.Thick Then
+                    If Not _blackAndWhite Then edgeColor = CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(nextCol)).BorderIndex).TopColor
+                ElseIf CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(col)).BorderIndex).LeftStyle <> LineStyle.None Then
+                    If CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(col)).BorderIndex).LeftStyle = LineStyle.Thick Then
                         posX = thickWidth / 2
                     Else
                         posX = 1
                     End If
-                    If Not _blackAndWhite Then edgeColor = CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(col)).Spacing).LeftColor
+                    If Not _blackAndWhite Then edgeColor = CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(col)).BorderIndex).LeftColor
                 End If
                 If posX > 0 AndAlso posY > 0 Then g.FillRectangle(New SolidBrush(edgeColor), New RectangleF(_headerBounds.Right - posX, _headerBounds.Bottom - posY, posX, posY))
             End If
         Else
             If area = 3 OrElse area = 2 Then
-                For nextRow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow + 1 To _pageBounds(pageIndex).Bottom
+                For nextRow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndRow + 1 To _pageBounds(pageIndex).Bottom
                     If nextRow = _firstRow + _printTitleRows Then
                         nextRow = _pageBounds(pageIndex).Top
                         If nextRow > _pageBounds(pageIndex).Bottom Then Exit For
@@ -489,13 +489,13 @@ Partial Public Class grdView
                 Next nextRow
                 If nextRow > _pageBounds(pageIndex).Bottom Then nextRow = -1
             Else
-                For nextRow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow + 1 To CInt(IIf(HasNewRow, _rowCount - 2, _rowCount - 1))
+                For nextRow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndRow + 1 To CInt(IIf(HasNewRow, _rowCount - 2, _rowCount - 1))
                     If Not _rows(_rowOrder(nextRow)).IsHidden Then Exit For
                 Next nextRow
                 If nextRow >= IIf(HasNewRow, _rowCount - 1, _rowCount) Then nextRow = -1
             End If
             If area = 3 OrElse area = 1 Then
-                For nextCol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn + 1 To _pageBounds(pageIndex).Right
+                For nextCol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndColumn + 1 To _pageBounds(pageIndex).Right
                     If nextCol = _firstColumn + _printTitleColumns Then
                         nextCol = _pageBounds(pageIndex).Left
                         If nextCol > _pageBounds(pageIndex).Right Then Exit For
@@ -504,7 +504,7 @@ Partial Public Class grdView
                 Next nextCol
                 If nextCol > _pageBounds(pageIndex).Right Then nextCol = -1
             Else
-                For nextCol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn + 1 To _columnCount - 1
+                For nextCol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndColumn + 1 To _columnCount - 1
                     If Not _columns(_columnOrder(nextCol)).IsHidden Then Exit For
                 Next nextCol
                 If nextCol >= _columnCount Then nextCol = -1
@@ -513,22 +513,22 @@ Partial Public Class grdView
             If nextRow <> -1 Then
                 posX = _headerBounds.Left
                 prevCol = -1
-                lastCol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn
+                lastCol = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndColumn
                 If area = 3 OrElse area = 1 Then
                     If lastCol > _pageBounds(pageIndex).Right Then lastCol = _pageBounds(pageIndex).Right
                 End If
-                For colIndex = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartColumn To lastCol
+                For colIndex = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartColumn To lastCol
                     If Not _columns(_columnOrder(colIndex)).IsHidden AndAlso _columns(_columnOrder(colIndex)).Height <> 0 Then
                         colGap = 0
                         If prevCol >= 0 Then
-                            If CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(colIndex)).Spacing).TopStyle <> LineStyle.None Then
-                                If CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(colIndex)).Spacing).TopStyle = LineStyle.Thick Then
+                            If CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(colIndex)).BorderIndex).TopStyle <> LineStyle.None Then
+                                If CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(colIndex)).BorderIndex).TopStyle = LineStyle.Thick Then
                                     colGap = thickWidth / 2
                                 Else
                                     colGap = 1
                                 End If
-                            ElseIf CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(prevCol)).Spacing).LeftStyle <> LineStyle.None Then
-                                If CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(prevCol)).Spacing).LeftStyle = LineStyle.Thick Then
+                            ElseIf CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(prevCol)).BorderIndex).LeftStyle <> LineStyle.None Then
+                                If CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(prevCol)).BorderIndex).LeftStyle = LineStyle.Thick Then
                                     colGap = thickWidth / 2
                                 Else
                                     colGap = 1
@@ -541,16 +541,16 @@ Partial Public Class grdView
                         bottomLineColor = Color.Black
                         bottomLineSize = 0
 
-                        For rowIndex = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartRow Step -1
+                        For rowIndex = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartRow Step -1
                             If Not _rows(_rowOrder(rowIndex)).IsHidden Then Exit For
                         Next rowIndex
 
-                        If CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Spacing).RightStyle <> LineStyle.None Then
-                            bottomStyle = CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Spacing).RightStyle
-                            If Not _blackAndWhite Then bottomLineColor = CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Spacing).RightColor
-                        ElseIf CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(colIndex)).Spacing).BottomStyle <> LineStyle.None Then
-                            bottomStyle = CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(colIndex)).Spacing).BottomStyle
-                            If Not _blackAndWhite Then bottomLineColor = CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(colIndex)).Spacing).BottomColor
+                        If CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).BorderIndex).RightStyle <> LineStyle.None Then
+                            bottomStyle = CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).BorderIndex).RightStyle
+                            If Not _blackAndWhite Then bottomLineColor = CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).BorderIndex).RightColor
+                        ElseIf CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(colIndex)).BorderIndex).BottomStyle <> LineStyle.None Then
+                            bottomStyle = CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(colIndex)).BorderIndex).BottomStyle
+                            If Not _blackAndWhite Then bottomLineColor = CellStyles(_rows(_rowOrder(nextRow)).CellDetails(_columnOrder(colIndex)).BorderIndex).BottomColor
                         End If
 
                         Select Case bottomStyle
@@ -572,19 +572,19 @@ Partial Public Class grdView
                     End If
                 Next colIndex
             Else
-                For rowIndex = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartRow Step -1
+                For rowIndex = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartRow Step -1
                     If Not _rows(_rowOrder(rowIndex)).IsHidden Then Exit For
                 Next rowIndex
                 posX = _headerBounds.Left
-                For colIndex = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn
+                For colIndex = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndColumn
                     If Not _columns(_columnOrder(colIndex)).IsHidden And Not (_columns(_columnOrder(colIndex)).Height = 0) Then
-                        If CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Spacing).RightStyle <> LineStyle.None Then
+                        If CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).BorderIndex).RightStyle <> LineStyle.None Then
                             If _blackAndWhite Then
                                 bottomLineColor = Color.Black
                             Else
-                                bottomLineColor = CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Spacing).RightColor
+                                bottomLineColor = CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).BorderIndex).RightColor
                             End If
-                            Select Case CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Spacing).RightStyle
+                            Select Case CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).BorderIndex).RightStyle
                                 Case LineStyle.Thin
                                     bottomLineSize = 1
                                     g.DrawLine(New Pen(bottomLineColor, 2), posX, _headerBounds.Bottom, posX + _columns(_columnOrder(colIndex)).Height * zoomFactor, _headerBounds.Bottom)
@@ -608,22 +608,22 @@ Partial Public Class grdView
             If nextCol <> -1 Then
                 posY = _headerBounds.Top
                 prevRow = -1
-                lastRow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow
+                lastRow = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndRow
                 If area = 3 OrElse area = 2 Then
                     If lastRow > _pageBounds(pageIndex).Bottom Then lastRow = _pageBounds(pageIndex).Bottom
                 End If
-                For rowIndex = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartRow To lastRow
+                For rowIndex = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartRow To lastRow
                     If Not _rows(_rowOrder(rowIndex)).IsHidden AndAlso _rows(_rowOrder(rowIndex)).Width <> 0 Then
                         rowGap = 0
                         If prevRow >= 0 Then
-                            If CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(nextCol)).Spacing).BottomStyle <> LineStyle.None Then
-                                If CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(nextCol)).Spacing).BottomStyle = LineStyle.Thick Then
+                            If CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(nextCol)).BorderIndex).BottomStyle <> LineStyle.None Then
+                                If CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(nextCol)).BorderIndex).BottomStyle = LineStyle.Thick Then
                                     rowGap = thickWidth / 2
                                 Else
                                     rowGap = 1
                                 End If
-                            ElseIf CellStyles(_rows(_rowOrder(prevRow)).CellDetails(_columnOrder(nextCol)).Spacing).RightStyle <> LineStyle.None Then
-                                If CellStyles(_rows(_rowOrder(prevRow)).CellDetails(_columnOrder(nextCol)).Spacing).RightStyle = LineStyle.Thick Then
+                            ElseIf CellStyles(_rows(_rowOrder(prevRow)).CellDetails(_columnOrder(nextCol)).BorderIndex).RightStyle <> LineStyle.None Then
+                                If CellStyles(_rows(_rowOrder(prevRow)).CellDetails(_columnOrder(nextCol)).BorderIndex).RightStyle = LineStyle.Thick Then
                                     rowGap = thickWidth / 2
                                 Else
                                     rowGap = 1
@@ -635,16 +635,16 @@ Partial Public Class grdView
                         rightStyle = LineStyle.None
                         rightLineColor = Color.Black
 
-                        For colIndex = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartColumn Step -1
+                        For colIndex = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartColumn Step -1
                             If Not _columns(_columnOrder(colIndex)).IsHidden Then Exit For
                         Next colIndex
 
-                        If CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Spacing).LeftStyle <> LineStyle.None Then
-                            rightStyle = CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Spacing).LeftStyle
-                            If Not _blackAndWhite Then rightLineColor = CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Spacing).LeftColor
-                        ElseIf CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(nextCol)).Spacing).TopStyle <> LineStyle.None Then
-                            rightStyle = CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(nextCol)).Spacing).TopStyle
-                            If Not _blackAndWhite Then rightLineColor = CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(nextCol)).Spacing).TopColor
+                        If CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).BorderIndex).LeftStyle <> LineStyle.None Then
+                            rightStyle = CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).BorderIndex).LeftStyle
+                            If Not _blackAndWhite Then rightLineColor = CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).BorderIndex).LeftColor
+                        ElseIf CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(nextCol)).BorderIndex).TopStyle <> LineStyle.None Then
+                            rightStyle = CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(nextCol)).BorderIndex).TopStyle
+                            If Not _blackAndWhite Then rightLineColor = CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(nextCol)).BorderIndex).TopColor
                         End If
 
                         Select Case rightStyle
@@ -657,7 +657,7 @@ Partial Public Class grdView
                             Case LineStyle.None
                                 If _printGridLines Then
                                     If _gridLines = RenteTia.GridLines.Both OrElse _gridLines = RenteTia.GridLines.Vertical Then
-                                        If rowIndex = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow Then
+                                        If rowIndex = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndRow Then
                                             g.DrawLine(New Pen(gridPenColor, 2), _headerBounds.Right, posY, _headerBounds.Right, posY + _rows(_rowOrder(rowIndex)).Width * zoomFactor - bottomLineSize)
                                         Else
                                             g.DrawLine(New Pen(gridPenColor, 2), _headerBounds.Right, posY, _headerBounds.Right, posY + _rows(_rowOrder(rowIndex)).Width * zoomFactor)
@@ -669,19 +669,19 @@ Partial Public Class grdView
                     End If
                 Next rowIndex
             Else
-                For colIndex = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartColumn Step -1
+                For colIndex = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartColumn Step -1
                     If Not _columns(_columnOrder(colIndex)).IsHidden Then Exit For
                 Next colIndex
                 posY = _headerBounds.Top
-                For rowIndex = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow
+                For rowIndex = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndRow
                     If Not _rows(_rowOrder(rowIndex)).IsHidden And Not (_rows(_rowOrder(rowIndex)).Width = 0) Then
-                        If CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Spacing).LeftStyle <> LineStyle.None Then
+                        If CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).BorderIndex).LeftStyle <> LineStyle.None Then
                             If _blackAndWhite Then
                                 rightLineColor = Color.Black
                             Else
-                                rightLineColor = CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Spacing).LeftColor
+                                rightLineColor = CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).BorderIndex).LeftColor
                             End If
-                            Select Case CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Spacing).LeftStyle
+                            Select Case CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).BorderIndex).LeftStyle
                                 Case LineStyle.Thin
                                     g.DrawLine(New Pen(rightLineColor, 2), _headerBounds.Right, posY, _headerBounds.Right, posY + _rows(_rowOrder(rowIndex)).Width * zoomFactor)
                                 Case LineStyle.Thick
@@ -700,13 +700,13 @@ Partial Public Class grdView
             End If
         End If
 
-        If CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).InnerHorizontalStyle <> LineStyle.None Then
+        If CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).InnerHorizontalStyle <> LineStyle.None Then
             If _blackAndWhite Then
                 diagUpColor = Color.Black
             Else
-                diagUpColor = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).HorizontalColor
+                diagUpColor = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).HorizontalColor
             End If
-            Select Case CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).InnerHorizontalStyle
+            Select Case CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).InnerHorizontalStyle
                 Case LineStyle.Thin
                     g.DrawLine(New Pen(diagUpColor, 1), _headerBounds.Left, _headerBounds.Bottom - 1, _headerBounds.Right - 1, _headerBounds.Top)
                 Case LineStyle.Thick
@@ -715,13 +715,13 @@ Partial Public Class grdView
                     DrawDashedLine(g, _headerBounds.Left, _headerBounds.Bottom - 1, _headerBounds.Right - 1, _headerBounds.Top, diagUpColor)
             End Select
         End If
-        If CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).InnerVerticalStyle <> LineStyle.None Then
+        If CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).InnerVerticalStyle <> LineStyle.None Then
             If _blackAndWhite Then
                 diagDownColor = Color.Black
             Else
-                diagDownColor = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).VerticalColor
+                diagDownColor = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).VerticalColor
             End If
-            Select Case CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).InnerVerticalStyle
+            Select Case CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).InnerVerticalStyle
                 Case LineStyle.Thin
                     g.DrawLine(New Pen(diagDownColor, 1), _headerBounds.Left, _headerBounds.Top, _headerBounds.Right - 1, _headerBounds.Bottom - 1)
                 Case LineStyle.Thick
@@ -732,14 +732,14 @@ Partial Public Class grdView
         End If
 
         If (sides And BorderSides.PrintPreview) = BorderSides.PrintPreview Then
-            If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset = -1 Then
-                If CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).TopStyle <> LineStyle.None Then
+            If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex = -1 Then
+                If CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).TopStyle <> LineStyle.None Then
                     If _blackAndWhite Then
                         edgeColor = Color.Black
                     Else
-                        edgeColor = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).TopColor
+                        edgeColor = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).TopColor
                     End If
-                    Select Case CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).TopStyle
+                    Select Case CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).TopStyle
                         Case LineStyle.Thin
                             g.DrawLine(New Pen(edgeColor, 2), _headerBounds.Left, _headerBounds.Top, _headerBounds.Left, _headerBounds.Bottom)
                         Case LineStyle.Thick
@@ -753,17 +753,17 @@ Partial Public Class grdView
                     End If
                 End If
             Else
-                colIndex = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartColumn
+                colIndex = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartColumn
                 posY = _headerBounds.Top
-                For rowIndex = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndRow
+                For rowIndex = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartRow To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndRow
                     If Not _rows(_rowOrder(rowIndex)).IsHidden And Not (_rows(_rowOrder(rowIndex)).Width = 0) Then
-                        If CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Spacing).TopStyle <> LineStyle.None Then
+                        If CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).BorderIndex).TopStyle <> LineStyle.None Then
                             If _blackAndWhite Then
                                 edgeColor = Color.Black
                             Else
-                                edgeColor = CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Spacing).TopColor
+                                edgeColor = CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).BorderIndex).TopColor
                             End If
-                            Select Case CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Spacing).TopStyle
+                            Select Case CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).BorderIndex).TopStyle
                                 Case LineStyle.Thin
                                     g.DrawLine(New Pen(edgeColor, 2), _headerBounds.Left, posY, _headerBounds.Left, posY + _rows(_rowOrder(rowIndex)).Width * zoomFactor)
                                 Case LineStyle.Thick
@@ -783,14 +783,14 @@ Partial Public Class grdView
         End If
 
         If (sides And BorderSides.Print) = BorderSides.Print Then
-            If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset = -1 Then
-                If CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).BottomStyle <> LineStyle.None Then
+            If _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex = -1 Then
+                If CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).BottomStyle <> LineStyle.None Then
                     If _blackAndWhite Then
                         topLineColor = Color.Black
                     Else
-                        topLineColor = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).BottomColor
+                        topLineColor = CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).BottomColor
                     End If
-                    Select Case CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing).BottomStyle
+                    Select Case CellStyles(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex).BottomStyle
                         Case LineStyle.Thin
                             g.DrawLine(New Pen(topLineColor, 2), _headerBounds.Left, _headerBounds.Top, _headerBounds.Right, _headerBounds.Top)
                         Case LineStyle.Thick
@@ -804,17 +804,17 @@ Partial Public Class grdView
                     End If
                 End If
             Else
-                rowIndex = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartRow
+                rowIndex = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartRow
                 posX = _headerBounds.Left
-                For colIndex = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset).Range.EndColumn
+                For colIndex = _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.StartColumn To _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex).Range.EndColumn
                     If Not _columns(_columnOrder(colIndex)).IsHidden And Not (_columns(_columnOrder(colIndex)).Height = 0) Then
-                        If CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Spacing).BottomStyle <> LineStyle.None Then
+                        If CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).BorderIndex).BottomStyle <> LineStyle.None Then
                             If _blackAndWhite Then
                                 topLineColor = Color.Black
                             Else
-                                topLineColor = CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Spacing).BottomColor
+                                topLineColor = CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).BorderIndex).BottomColor
                             End If
-                            Select Case CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).Spacing).BottomStyle
+                            Select Case CellStyles(_rows(_rowOrder(rowIndex)).CellDetails(_columnOrder(colIndex)).BorderIndex).BottomStyle
                                 Case LineStyle.Thin
                                     g.DrawLine(New Pen(topLineColor, 2), posX, _headerBounds.Top, posX + _columns(_columnOrder(colIndex)).Height * zoomFactor, _headerBounds.Top)
                                 Case LineStyle.Thick
@@ -868,7 +868,7 @@ Partial Public Class grdView
     ''' <summary>Text color of a fixed (header) cell: FixedForeColor, or the cell's own while it is the default.</summary>
     Private Function HeaderForeColor(ByVal row As Integer, ByVal col As Integer) As Color
         If _fixedForeColor = _defaultFixedForeColor Then
-            Return CType(IIf(_currencyManager Is Nothing, _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).ForeColor, _columns(_columnOrder(col)).ForeColor), Color)
+            Return CType(IIf(_currencyManager Is Nothing, _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).ForeColor, _columns(_columnOrder(col)).ForeColor), Color)
         Else
             Return _fixedForeColor
         End If

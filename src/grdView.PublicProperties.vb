@@ -945,12 +945,12 @@ Public Property VirtualMode() As Boolean
             Dim result As Cell
             If _currentRow > -1 AndAlso _currentColumn > -1 Then
 
-                ' Offset indexes _mergedRanges and is -1 for a cell that is not merged. A merged
+                ' MergeIndex indexes _mergedRanges and is -1 for a cell that is not merged. A merged
                 ' current cell yields the block's top-left cell.
-                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset > -1 Then
+                If _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex > -1 Then
 
                     result = New Cell()
-                    result.Bind(Me, _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).Range.StartRow, _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset).Range.StartColumn)
+                    result.Bind(Me, _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).Range.StartRow, _mergedRanges(_rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex).Range.StartColumn)
                 Else
                     result = New Cell()
                     result.Bind(Me, _currentRow, _currentColumn)
@@ -1022,18 +1022,18 @@ Public Property VirtualMode() As Boolean
 
         ' Cells before _firstRow or _firstColumn are ignored without an error event.
         If _firstRow <= lRow AndAlso _firstColumn <= lCol Then
-            If _rows(_rowOrder(lRow)).CellDetails(_columnOrder(lCol)).Offset <> -1 Then
+            If _rows(_rowOrder(lRow)).CellDetails(_columnOrder(lCol)).MergeIndex <> -1 Then
                 ' Picking another cell of the block that already holds the current cell changes
                 ' nothing.
                 If _currentRow <> -1 AndAlso _currentColumn <> -1 AndAlso _
-                    _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset <> -1 AndAlso _
-                    _rows(_rowOrder(lRow)).CellDetails(_columnOrder(lCol)).Offset = _
-                    _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).Offset Then Exit Sub
+                    _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex <> -1 AndAlso _
+                    _rows(_rowOrder(lRow)).CellDetails(_columnOrder(lCol)).MergeIndex = _
+                    _rows(_rowOrder(_currentRow)).CellDetails(_columnOrder(_currentColumn)).MergeIndex Then Exit Sub
 
                 ' The cell lies in a merged block, so the target moves to the block's top-left
                 ' cell. lRow and lCol are ByRef, so the caller also sees the moved position.
-                mergedRow = _mergedRanges(_rows(_rowOrder(lRow)).CellDetails(_columnOrder(lCol)).Offset).Range.StartRow
-                mergedCol = _mergedRanges(_rows(_rowOrder(lRow)).CellDetails(_columnOrder(lCol)).Offset).Range.StartColumn
+                mergedRow = _mergedRanges(_rows(_rowOrder(lRow)).CellDetails(_columnOrder(lCol)).MergeIndex).Range.StartRow
+                mergedCol = _mergedRanges(_rows(_rowOrder(lRow)).CellDetails(_columnOrder(lCol)).MergeIndex).Range.StartColumn
                 lRow = mergedRow
                 lCol = mergedCol
             Else
@@ -1084,11 +1084,11 @@ Public Property VirtualMode() As Boolean
                 newRange.StartColumn = lCol
                 newRange.EndColumn = lCol
 
-                If _rows(_rowOrder(iRowBegin)).CellDetails(_columnOrder(lCol)).Offset <> -1 Then
-                    newRange.StartRow = _mergedRanges(_rows(_rowOrder(iRowBegin)).CellDetails(_columnOrder(lCol)).Offset).Range.StartRow
-                    newRange.EndRow = _mergedRanges(_rows(_rowOrder(iRowBegin)).CellDetails(_columnOrder(lCol)).Offset).Range.EndRow
-                    newRange.StartColumn = _mergedRanges(_rows(_rowOrder(iRowBegin)).CellDetails(_columnOrder(lCol)).Offset).Range.StartColumn
-                    newRange.EndColumn = _mergedRanges(_rows(_rowOrder(iRowBegin)).CellDetails(_columnOrder(lCol)).Offset).Range.EndColumn
+                If _rows(_rowOrder(iRowBegin)).CellDetails(_columnOrder(lCol)).MergeIndex <> -1 Then
+                    newRange.StartRow = _mergedRanges(_rows(_rowOrder(iRowBegin)).CellDetails(_columnOrder(lCol)).MergeIndex).Range.StartRow
+                    newRange.EndRow = _mergedRanges(_rows(_rowOrder(iRowBegin)).CellDetails(_columnOrder(lCol)).MergeIndex).Range.EndRow
+                    newRange.StartColumn = _mergedRanges(_rows(_rowOrder(iRowBegin)).CellDetails(_columnOrder(lCol)).MergeIndex).Range.StartColumn
+                    newRange.EndColumn = _mergedRanges(_rows(_rowOrder(iRowBegin)).CellDetails(_columnOrder(lCol)).MergeIndex).Range.EndColumn
                 End If
             End If
 

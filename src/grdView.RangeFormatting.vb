@@ -92,7 +92,7 @@ Partial Public Class grdView
         Dim i As Integer
 
         If prop < BorderEdge.Start Then
-            oldIndex = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding
+            oldIndex = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex
             Dim fmt As CellStyle = _cellFormats(oldIndex)
             Select Case prop
                 Case 0 : fmt.TextAlign = CType(value, TextAlignment)
@@ -138,9 +138,9 @@ Partial Public Class grdView
             End If
             _cellFormats(oldIndex).BorderWeight -= 1
             _cellFormats(newIndex).BorderWeight += 1
-            _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding = newIndex
+            _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex = newIndex
         Else
-            oldIndex = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing
+            oldIndex = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex
             Dim border As BorderStyles = CellStyles(oldIndex)
             ' The BorderStyles fields keep the names of the file's Borders section in another
             ' order: TopStyle is the left line, BottomStyle the top, LeftStyle the right,
@@ -192,7 +192,7 @@ Partial Public Class grdView
             End If
             If oldIndex <> 0 Then CellStyles(oldIndex).Weight -= 1
             If newIndex <> 0 Then CellStyles(newIndex).Weight += 1
-            _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Spacing = newIndex
+            _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).BorderIndex = newIndex
         End If
     End Sub
 
@@ -350,7 +350,7 @@ Partial Public Class grdView
 
     ''' <summary>
     ''' The selection that the cell at row, col makes, widened as the selection mode wants: the
-    ''' row (ByRow, ListBox), the column (ByColumn) or else the cell's merged range. Offset -1
+    ''' row (ByRow, ListBox), the column (ByColumn) or else the cell's merged range. MergeIndex -1
     ''' marks a cell outside any merge; any other value indexes _mergedRanges, so part of a merge
     ''' is never selected alone.
     ''' </summary>
@@ -373,7 +373,7 @@ Partial Public Class grdView
             area.EndRow = row
             area.StartColumn = col
             area.EndColumn = col
-            merge = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset
+            merge = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex
             If merge <> -1 Then area = _mergedRanges(merge).Range
         End If
         Return area
@@ -442,7 +442,7 @@ Partial Public Class grdView
 
         For row = startRow To endRow
             For col = startCol To endCol
-                _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset = slot
+                _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex = slot
                 _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).IsVisible = True
             Next
         Next
@@ -451,14 +451,14 @@ Partial Public Class grdView
 
     ''' <summary>Releases the merged range that holds the cell at row, col; an unmerged cell changes nothing.</summary>
     Private Sub UnMergeRange(ByVal row As Integer, ByVal col As Integer)
-        Dim merge As Integer = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset
+        Dim merge As Integer = _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex
         Dim r As Integer
         Dim c As Integer
 
         If merge = -1 Then Return
         For r = _mergedRanges(merge).Range.StartRow To _mergedRanges(merge).Range.EndRow
             For c = _mergedRanges(merge).Range.StartColumn To _mergedRanges(merge).Range.EndColumn
-                _rows(_rowOrder(r)).CellDetails(_columnOrder(c)).Offset = -1
+                _rows(_rowOrder(r)).CellDetails(_columnOrder(c)).MergeIndex = -1
                 _rows(_rowOrder(r)).CellDetails(_columnOrder(c)).IsVisible = True
             Next
         Next
@@ -620,7 +620,7 @@ Partial Public Class grdView
         Dim widest As Single
 
         For row = 0 To _rowCount - 1
-            If Not _rows(_rowOrder(row)).IsHidden AndAlso _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset = -1 Then
+            If Not _rows(_rowOrder(row)).IsHidden AndAlso _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex = -1 Then
                 value = Items(row, col)
                 If value IsNot Nothing AndAlso Len(value.ToString) > 0 Then
                     widest = Math.Max(widest, MeasureText(value, row, col, True).Width)
@@ -645,13 +645,13 @@ Partial Public Class grdView
         Dim wraps As Boolean
 
         For col = 0 To _columnCount - 1
-            If Not _columns(_columnOrder(col)).IsHidden AndAlso _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset = -1 Then
+            If Not _columns(_columnOrder(col)).IsHidden AndAlso _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex = -1 Then
                 value = Items(row, col)
                 If value IsNot Nothing AndAlso Len(value.ToString) > 0 Then
                     ' Word wrap comes from the cell's format unbound and from the column bound, as
                     ' PaintCell reads it.
                     If _currencyManager Is Nothing Then
-                        wraps = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Padding).WordWrap
+                        wraps = _cellFormats(_rows(_rowOrder(row)).CellDetails(_columnOrder(col)).FormatIndex).WordWrap
                     Else
                         wraps = _columns(_columnOrder(col)).WordWrap
                     End If

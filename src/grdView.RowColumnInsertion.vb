@@ -52,15 +52,15 @@ Partial Public Class grdView
 
     ' Storage.
     ''' <summary>
-    ''' BorderWeight counts the cells that reference each entry through Padding.
+    ''' BorderWeight counts the cells that reference each entry through FormatIndex.
     ''' </summary>
     Private _cellFormats() As CellStyle
     ''' <summary>
-    ''' A cell's Offset holds an index into this array, or -1 when the cell is not merged.
+    ''' A cell's MergeIndex holds an index into this array, or -1 when the cell is not merged.
     ''' </summary>
     Private _mergedRanges() As MergedRange
     ''' <summary>
-    ''' Weight counts the cells that reference each entry through Spacing; index 0 means none.
+    ''' Weight counts the cells that reference each entry through BorderIndex; index 0 means none.
     ''' </summary>
     Private CellStyles() As BorderStyles
 
@@ -172,18 +172,18 @@ Partial Public Class grdView
             ' ReDim without Preserve discards whatever details a reused physical slot still held.
             ReDim _rows(_rowOrder(Pos)).CellDetails(_columnCount)
             For Col = 0 To _columnCount - 1
-                _rows(_rowOrder(Pos)).CellDetails(Col).Offset = -1
-                _rows(_rowOrder(Pos)).CellDetails(Col).Indent = -1
-                Idx = _rows(_rowOrder(Pos - 1)).CellDetails(Col).Padding
-                _rows(_rowOrder(Pos)).CellDetails(Col).Padding = Idx
-                ' BorderWeight counts the cells that use a format through Padding. Every increment
+                _rows(_rowOrder(Pos)).CellDetails(Col).MergeIndex = -1
+                _rows(_rowOrder(Pos)).CellDetails(Col).ImageIndex = -1
+                Idx = _rows(_rowOrder(Pos - 1)).CellDetails(Col).FormatIndex
+                _rows(_rowOrder(Pos)).CellDetails(Col).FormatIndex = Idx
+                ' BorderWeight counts the cells that use a format through FormatIndex. Every increment
                 ' here must be matched by the decrement in RemoveRow.
                 _cellFormats(Idx).BorderWeight = _cellFormats(Idx).BorderWeight + 1
-                Idx = _rows(_rowOrder(Pos - 1)).CellDetails(Col).Spacing
-                ' Spacing 0 means no border style and is not counted; a fresh CellDetails array
+                Idx = _rows(_rowOrder(Pos - 1)).CellDetails(Col).BorderIndex
+                ' BorderIndex 0 means no border style and is not counted; a fresh CellDetails array
                 ' already holds 0.
                 If Idx <> 0 Then
-                    _rows(_rowOrder(Pos)).CellDetails(Col).Spacing = Idx
+                    _rows(_rowOrder(Pos)).CellDetails(Col).BorderIndex = Idx
                     CellStyles(Idx).Weight = CellStyles(Idx).Weight + 1
                 End If
             Next Col
@@ -196,9 +196,9 @@ Partial Public Class grdView
             Idx = GetDefaultFormatIndex()
             ReDim _rows(_rowOrder(Pos)).CellDetails(_columnCount)
             For Col = 0 To _columnCount - 1
-                _rows(_rowOrder(Pos)).CellDetails(Col).Offset = -1
-                _rows(_rowOrder(Pos)).CellDetails(Col).Indent = -1
-                _rows(_rowOrder(Pos)).CellDetails(Col).Padding = Idx
+                _rows(_rowOrder(Pos)).CellDetails(Col).MergeIndex = -1
+                _rows(_rowOrder(Pos)).CellDetails(Col).ImageIndex = -1
+                _rows(_rowOrder(Pos)).CellDetails(Col).FormatIndex = Idx
                 _cellFormats(Idx).BorderWeight = _cellFormats(Idx).BorderWeight + 1
             Next Col
         End If
@@ -220,7 +220,7 @@ Partial Public Class grdView
             If _mergedRanges(Idx).IsAnchored Then
                 ' Ranges hold display positions. An insert at or above a range's first row moves
                 ' the range down. An insert inside it, below the first row, lengthens it and joins
-                ' the new cells to the merge by setting Offset to the range index. An insert just
+                ' the new cells to the merge by setting MergeIndex to the range index. An insert just
                 ' below the last row stays outside.
                 If Pos <= _mergedRanges(Idx).Range.StartRow Then
                     _mergedRanges(Idx).Range.StartRow = _mergedRanges(Idx).Range.StartRow + 1
@@ -228,7 +228,7 @@ Partial Public Class grdView
                 ElseIf Pos > _mergedRanges(Idx).Range.StartRow AndAlso Pos <= _mergedRanges(Idx).Range.EndRow Then
                     _mergedRanges(Idx).Range.EndRow = _mergedRanges(Idx).Range.EndRow + 1
                     For Col = _mergedRanges(Idx).Range.StartColumn To _mergedRanges(Idx).Range.EndColumn
-                        _rows(_rowOrder(Pos)).CellDetails(_columnOrder(Col)).Offset = Idx
+                        _rows(_rowOrder(Pos)).CellDetails(_columnOrder(Col)).MergeIndex = Idx
                     Next Col
                 End If
             End If
@@ -371,9 +371,9 @@ Partial Public Class grdView
         For Col = 0 To _columnCount - 1
             ' This row's references to formats and border styles are released before its slot is
             ' overwritten.
-            _cellFormats(_rows(RowIdx).CellDetails(Col).Padding).BorderWeight = _cellFormats(_rows(RowIdx).CellDetails(Col).Padding).BorderWeight - 1
-            If _rows(RowIdx).CellDetails(Col).Spacing <> 0 Then
-                CellStyles(_rows(RowIdx).CellDetails(Col).Spacing).Weight = CellStyles(_rows(RowIdx).CellDetails(Col).Spacing).Weight - 1
+            _cellFormats(_rows(RowIdx).CellDetails(Col).FormatIndex).BorderWeight = _cellFormats(_rows(RowIdx).CellDetails(Col).FormatIndex).BorderWeight - 1
+            If _rows(RowIdx).CellDetails(Col).BorderIndex <> 0 Then
+                CellStyles(_rows(RowIdx).CellDetails(Col).BorderIndex).Weight = CellStyles(_rows(RowIdx).CellDetails(Col).BorderIndex).Weight - 1
             End If
         Next Col
 
@@ -386,11 +386,11 @@ Partial Public Class grdView
                     _mergedRanges(Idx).Range.EndRow = _mergedRanges(Idx).Range.EndRow - 1
                 ElseIf position = _mergedRanges(Idx).Range.StartRow Then
                     ' Removing a range's first row dissolves it: the range is unanchored and every
-                    ' cell's Offset is reset while the rows are still in place.
+                    ' cell's MergeIndex is reset while the rows are still in place.
                     _mergedRanges(Idx).IsAnchored = False
                     For Row = _mergedRanges(Idx).Range.StartRow To _mergedRanges(Idx).Range.EndRow
                         For Col = _mergedRanges(Idx).Range.StartColumn To _mergedRanges(Idx).Range.EndColumn
-                            _rows(_rowOrder(Row)).CellDetails(_columnOrder(Col)).Offset = -1
+                            _rows(_rowOrder(Row)).CellDetails(_columnOrder(Col)).MergeIndex = -1
                         Next Col
                     Next Row
                 ElseIf position > _mergedRanges(Idx).Range.StartRow AndAlso position <= _mergedRanges(Idx).Range.EndRow Then
@@ -670,20 +670,20 @@ Partial Public Class grdView
             ' So, modify rows.
             For Row = 0 To _rowCount - 1
                 _rows(Row).CellDetails(_columnOrder(Pos)).Caption = ""
-                _rows(Row).CellDetails(_columnOrder(Pos)).Prefix = ""
-                _rows(Row).CellDetails(_columnOrder(Pos)).Suffix = ""
-                _rows(Row).CellDetails(_columnOrder(Pos)).Format = ""
+                _rows(Row).CellDetails(_columnOrder(Pos)).ErrorText = ""
+                _rows(Row).CellDetails(_columnOrder(Pos)).ToolTipText = ""
+                _rows(Row).CellDetails(_columnOrder(Pos)).CommentText = ""
                 _rows(Row).CellDetails(_columnOrder(Pos)).Description = ""
-                _rows(Row).CellDetails(_columnOrder(Pos)).Offset = -1
-                _rows(Row).CellDetails(_columnOrder(Pos)).Indent = -1
+                _rows(Row).CellDetails(_columnOrder(Pos)).MergeIndex = -1
+                _rows(Row).CellDetails(_columnOrder(Pos)).ImageIndex = -1
                 ' Each new cell shares its left neighbour's format and border style, and each new
                 ' reference is counted.
-                Idx = _rows(Row).CellDetails(_columnOrder(Pos - 1)).Padding
-                _rows(Row).CellDetails(_columnOrder(Pos)).Padding = Idx
+                Idx = _rows(Row).CellDetails(_columnOrder(Pos - 1)).FormatIndex
+                _rows(Row).CellDetails(_columnOrder(Pos)).FormatIndex = Idx
                 _cellFormats(Idx).BorderWeight = _cellFormats(Idx).BorderWeight + 1
-                Idx = _rows(Row).CellDetails(_columnOrder(Pos - 1)).Spacing
+                Idx = _rows(Row).CellDetails(_columnOrder(Pos - 1)).BorderIndex
                 If Idx <> 0 Then
-                    _rows(Row).CellDetails(_columnOrder(Pos)).Spacing = Idx
+                    _rows(Row).CellDetails(_columnOrder(Pos)).BorderIndex = Idx
                     CellStyles(Idx).Weight = CellStyles(Idx).Weight + 1
                 End If
             Next Row
@@ -717,13 +717,13 @@ Partial Public Class grdView
             Idx = GetDefaultFormatIndex()
             For Row = 0 To _rowCount - 1
                 _rows(Row).CellDetails(_columnOrder(Pos)).Caption = ""
-                _rows(Row).CellDetails(_columnOrder(Pos)).Prefix = ""
-                _rows(Row).CellDetails(_columnOrder(Pos)).Suffix = ""
-                _rows(Row).CellDetails(_columnOrder(Pos)).Format = ""
+                _rows(Row).CellDetails(_columnOrder(Pos)).ErrorText = ""
+                _rows(Row).CellDetails(_columnOrder(Pos)).ToolTipText = ""
+                _rows(Row).CellDetails(_columnOrder(Pos)).CommentText = ""
                 _rows(Row).CellDetails(_columnOrder(Pos)).Description = ""
-                _rows(Row).CellDetails(_columnOrder(Pos)).Offset = -1
-                _rows(Row).CellDetails(_columnOrder(Pos)).Indent = -1
-                _rows(Row).CellDetails(_columnOrder(Pos)).Padding = Idx
+                _rows(Row).CellDetails(_columnOrder(Pos)).MergeIndex = -1
+                _rows(Row).CellDetails(_columnOrder(Pos)).ImageIndex = -1
+                _rows(Row).CellDetails(_columnOrder(Pos)).FormatIndex = Idx
                 _cellFormats(Idx).BorderWeight = _cellFormats(Idx).BorderWeight + 1
             Next Row
         End If
@@ -739,7 +739,7 @@ Partial Public Class grdView
                 ElseIf Pos > _mergedRanges(Idx).Range.StartColumn AndAlso Pos <= _mergedRanges(Idx).Range.EndColumn Then
                     _mergedRanges(Idx).Range.EndColumn = _mergedRanges(Idx).Range.EndColumn + 1
                     For Row = _mergedRanges(Idx).Range.StartRow To _mergedRanges(Idx).Range.EndRow
-                        _rows(_rowOrder(Row)).CellDetails(_columnOrder(Pos)).Offset = Idx
+                        _rows(_rowOrder(Row)).CellDetails(_columnOrder(Pos)).MergeIndex = Idx
                     Next Row
                 End If
             End If

@@ -37,11 +37,11 @@ Partial Public Class grdView
         ' CellDetails.
         physicalCol = _columnOrder(index)
 
-        ' Cells point into shared style tables through Padding and Spacing, and each entry's count
-        ' is lowered before the cells go. Padding is always counted; Spacing only when nonzero.
+        ' Cells point into shared style tables through FormatIndex and BorderIndex, and each entry's count
+        ' is lowered before the cells go. FormatIndex is always counted; BorderIndex only when nonzero.
         For row = 0 To _rowCount - 1
-            _cellFormats(_rows(row).CellDetails(physicalCol).Padding).BorderWeight -= 1
-            If _rows(row).CellDetails(physicalCol).Spacing <> 0 Then CellStyles(_rows(row).CellDetails(physicalCol).Spacing).Weight -= 1
+            _cellFormats(_rows(row).CellDetails(physicalCol).FormatIndex).BorderWeight -= 1
+            If _rows(row).CellDetails(physicalCol).BorderIndex <> 0 Then CellStyles(_rows(row).CellDetails(physicalCol).BorderIndex).Weight -= 1
         Next
 
         Dim resetScroll As Boolean
@@ -67,9 +67,9 @@ Partial Public Class grdView
         End If
 
         ' Merged bounds are display positions. This loop must run before _columnOrder is
-        ' compacted, because dissolving a range clears Offset through the old mapping. A range to
+        ' compacted, because dissolving a range clears MergeIndex through the old mapping. A range to
         ' the right shifts left. A range starting at the removed column is dissolved and all its
-        ' cells get Offset -1. A range spanning the column loses one column.
+        ' cells get MergeIndex -1. A range spanning the column loses one column.
         For merge = 0 To UBound(_mergedRanges, 1)
             If _mergedRanges(merge).IsAnchored = True Then
                 If index < _mergedRanges(merge).Range.StartColumn Then
@@ -79,7 +79,7 @@ Partial Public Class grdView
                     _mergedRanges(merge).IsAnchored = False
                     For row = _mergedRanges(merge).Range.StartRow To _mergedRanges(merge).Range.EndRow
                         For col = _mergedRanges(merge).Range.StartColumn To _mergedRanges(merge).Range.EndColumn
-                            _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset = -1
+                            _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex = -1
                         Next
                     Next
                 ElseIf index > _mergedRanges(merge).Range.StartColumn AndAlso index <= _mergedRanges(merge).Range.EndColumn Then
@@ -105,12 +105,12 @@ Partial Public Class grdView
                         Dim candidate As Integer
                         candidate = _emptyIndex
                         ' Walks up from the row above _firstRow, skipping hidden rows, to the
-                        ' nearest row whose cell in this column is not merged (Offset -1). The
+                        ' nearest row whose cell in this column is not merged (MergeIndex -1). The
                         ' first visible merged row met on the way is kept in candidate, and its
                         ' merge start is used if no unmerged row exists.
                         For row = _firstRow - 1 To 0 Step -1
                             If _rows(_rowOrder(row)).IsHidden = False Then
-                                If _rows(_rowOrder(row)).CellDetails(_columnOrder(_cursorState.MinWidth)).Offset = -1 Then
+                                If _rows(_rowOrder(row)).CellDetails(_columnOrder(_cursorState.MinWidth)).MergeIndex = -1 Then
                                     Exit For
                                 Else
                                     If candidate = _emptyIndex Then candidate = row
@@ -125,8 +125,8 @@ Partial Public Class grdView
                             _cursorState.MinSize.Height = _cursorState.MinWidth
                         Else
                             If candidate <> _emptyIndex Then
-                                _cursorState.MinSize.Width = _mergedRanges(_rows(_rowOrder(candidate)).CellDetails(_columnOrder(_cursorState.MinWidth)).Offset).Range.StartRow
-                                _cursorState.MinSize.Height = _mergedRanges(_rows(_rowOrder(candidate)).CellDetails(_columnOrder(_cursorState.MinWidth)).Offset).Range.StartColumn
+                                _cursorState.MinSize.Width = _mergedRanges(_rows(_rowOrder(candidate)).CellDetails(_columnOrder(_cursorState.MinWidth)).MergeIndex).Range.StartRow
+                                _cursorState.MinSize.Height = _mergedRanges(_rows(_rowOrder(candidate)).CellDetails(_columnOrder(_cursorState.MinWidth)).MergeIndex).Range.StartColumn
                             End If
                         End If
                     End If
@@ -151,7 +151,7 @@ Partial Public Class grdView
                         candidate = _emptyIndex
                         For row = _firstRow - 1 To 0 Step -1
                             If _rows(_rowOrder(row)).IsHidden = False Then
-                                If _rows(_rowOrder(row)).CellDetails(_columnOrder(_cursorState.MinHeight)).Offset = -1 Then
+                                If _rows(_rowOrder(row)).CellDetails(_columnOrder(_cursorState.MinHeight)).MergeIndex = -1 Then
                                     Exit For
                                 Else
                                     If candidate = _emptyIndex Then candidate = row
@@ -164,8 +164,8 @@ Partial Public Class grdView
                             _cursorState.MaxSize.Height = _cursorState.MinHeight
                         Else
                             If candidate <> _emptyIndex Then
-                                _cursorState.MaxSize.Width = _mergedRanges(_rows(_rowOrder(candidate)).CellDetails(_columnOrder(_cursorState.MinHeight)).Offset).Range.StartRow
-                                _cursorState.MaxSize.Height = _mergedRanges(_rows(_rowOrder(candidate)).CellDetails(_columnOrder(_cursorState.MinHeight)).Offset).Range.StartColumn
+                                _cursorState.MaxSize.Width = _mergedRanges(_rows(_rowOrder(candidate)).CellDetails(_columnOrder(_cursorState.MinHeight)).MergeIndex).Range.StartRow
+                                _cursorState.MaxSize.Height = _mergedRanges(_rows(_rowOrder(candidate)).CellDetails(_columnOrder(_cursorState.MinHeight)).MergeIndex).Range.StartColumn
 
                                 ' A recomputed MaxSize equal to MinSize is cleared, so the same
                                 ' cell is not held in both.
@@ -432,7 +432,7 @@ Partial Public Class grdView
 
                     For row = _mergedRanges(idx).Range.StartRow To _mergedRanges(idx).Range.EndRow
                         For col = _mergedRanges(idx).Range.StartColumn To _mergedRanges(idx).Range.EndColumn
-                            _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).Offset = -1
+                            _rows(_rowOrder(row)).CellDetails(_columnOrder(col)).MergeIndex = -1
                         Next
                     Next
                 ElseIf start > _mergedRanges(idx).Range.StartRow AndAlso start + count <= _mergedRanges(idx).Range.EndRow Then
@@ -452,8 +452,8 @@ Partial Public Class grdView
         For row = 0 To count - 1
             physicalRow = _rowOrder(start + row)
             For col = 0 To _columnCount - 1
-                _cellFormats(_rows(physicalRow).CellDetails(col).Padding).BorderWeight -= 1
-                If _rows(physicalRow).CellDetails(col).Spacing <> 0 Then CellStyles(_rows(physicalRow).CellDetails(col).Spacing).Weight -= 1
+                _cellFormats(_rows(physicalRow).CellDetails(col).FormatIndex).BorderWeight -= 1
+                If _rows(physicalRow).CellDetails(col).BorderIndex <> 0 Then CellStyles(_rows(physicalRow).CellDetails(col).BorderIndex).Weight -= 1
             Next
 
             If physicalRow < _rowCount - 1 - row Then

@@ -302,11 +302,11 @@ Partial Public Class grdView
                 End If
             Next
             ' The selection is one merged area only when there is exactly one range and both its
-            ' corner cells carry the same merged-range Offset other than -1. Display positions go
+            ' corner cells carry the same merged-range MergeIndex other than -1. Display positions go
             ' through _rowOrder and _columnOrder before indexing _rows, so a reordered grid is
             ' still tested on the cells the user sees. For example, corners at (2,3) and (4,5)
-            ' that both have Offset 7 give True, and an empty selection gives False.
-            If _selectedRanges.Count = 1 AndAlso _rows(_rowOrder(CInt(_selectedRanges(1).FirstRow))).CellDetails(_columnOrder(CInt(_selectedRanges(1).FirstCol))).Offset > -1 AndAlso _rows(_rowOrder(CInt(_selectedRanges(1).LastRow))).CellDetails(_columnOrder(CInt(_selectedRanges(1).LastCol))).Offset > -1 AndAlso _rows(_rowOrder(CInt(_selectedRanges(1).FirstRow))).CellDetails(_columnOrder(CInt(_selectedRanges(1).FirstCol))).Offset = _rows(_rowOrder(CInt(_selectedRanges(1).LastRow))).CellDetails(_columnOrder(CInt(_selectedRanges(1).LastCol))).Offset Then
+            ' that both have MergeIndex 7 give True, and an empty selection gives False.
+            If _selectedRanges.Count = 1 AndAlso _rows(_rowOrder(CInt(_selectedRanges(1).FirstRow))).CellDetails(_columnOrder(CInt(_selectedRanges(1).FirstCol))).MergeIndex > -1 AndAlso _rows(_rowOrder(CInt(_selectedRanges(1).LastRow))).CellDetails(_columnOrder(CInt(_selectedRanges(1).LastCol))).MergeIndex > -1 AndAlso _rows(_rowOrder(CInt(_selectedRanges(1).FirstRow))).CellDetails(_columnOrder(CInt(_selectedRanges(1).FirstCol))).MergeIndex = _rows(_rowOrder(CInt(_selectedRanges(1).LastRow))).CellDetails(_columnOrder(CInt(_selectedRanges(1).LastCol))).MergeIndex Then
                 Return True
             End If
             Return False
@@ -484,7 +484,7 @@ Partial Public Class grdView
                         ' reaches _firstRow + value or beyond, because that range would straddle
                         ' the boundary. With _firstRow 2 and value 3, row 4 is checked, and a
                         ' merge ending on row 5 blocks it.
-                        If _rows(_rowOrder(_firstRow + value - 1)).CellDetails(_columnOrder(col)).Offset <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_firstRow + value - 1)).CellDetails(_columnOrder(col)).Offset).range.EndRow >= _firstRow + value Then
+                        If _rows(_rowOrder(_firstRow + value - 1)).CellDetails(_columnOrder(col)).MergeIndex <> -1 AndAlso _mergedRanges(_rows(_rowOrder(_firstRow + value - 1)).CellDetails(_columnOrder(col)).MergeIndex).range.EndRow >= _firstRow + value Then
                             Return
                         End If
                     Next
@@ -510,7 +510,7 @@ Partial Public Class grdView
                         ' Column _firstColumn + value - 1 is checked down every row. The value is
                         ' refused when a merged range there has an EndColumn of _firstColumn +
                         ' value or more. A value of 0 skips this scan.
-                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(_firstColumn + value - 1)).Offset > -1 AndAlso _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(_firstColumn + value - 1)).Offset).range.EndColumn >= _firstColumn + value Then
+                        If _rows(_rowOrder(row)).CellDetails(_columnOrder(_firstColumn + value - 1)).MergeIndex > -1 AndAlso _mergedRanges(_rows(_rowOrder(row)).CellDetails(_columnOrder(_firstColumn + value - 1)).MergeIndex).range.EndColumn >= _firstColumn + value Then
                             Return
                         End If
                     Next

@@ -24,9 +24,9 @@ Partial Public Class grdView
 
     For i As Int32 = _firstRow To _rowCount - 1
       For j As Int32 = 0 To _columnCount - 1
-        ' Any body cell that belongs to a merged range (Offset other than -1) stops the sort
+        ' Any body cell that belongs to a merged range (MergeIndex other than -1) stops the sort
         ' without an error, because moving rows would split the merge.
-        If _rows(_rowOrder(i)).CellDetails(_columnOrder(j)).Offset <> -1 Then Exit Sub
+        If _rows(_rowOrder(i)).CellDetails(_columnOrder(j)).MergeIndex <> -1 Then Exit Sub
       Next j
     Next i
 
@@ -107,7 +107,7 @@ Partial Public Class grdView
           ' until a visible cell in this column is not merged. That row gets the sort marker.
           Do While i >= 0
             If Not _rows(_rowOrder(i)).IsHidden Then
-              If _rows(_rowOrder(i)).CellDetails(_columnOrder(Column)).Offset = -1 Then Exit Do
+              If _rows(_rowOrder(i)).CellDetails(_columnOrder(Column)).MergeIndex = -1 Then Exit Do
               If mergedRow = _emptyIndex Then mergedRow = i
             End If
             i -= 1
@@ -115,7 +115,7 @@ Partial Public Class grdView
           If i >= 0 Then
             _cursorState.MinSize.Width = i : _cursorState.MinSize.Height = Column
           ElseIf mergedRow <> _emptyIndex Then
-            _cursorState.MinSize.Width = _mergedRanges(_rows(_rowOrder(mergedRow)).CellDetails(_columnOrder(Column)).Offset).Range.StartRow : _cursorState.MinSize.Height = _mergedRanges(_rows(_rowOrder(mergedRow)).CellDetails(_columnOrder(Column)).Offset).Range.StartColumn
+            _cursorState.MinSize.Width = _mergedRanges(_rows(_rowOrder(mergedRow)).CellDetails(_columnOrder(Column)).MergeIndex).Range.StartRow : _cursorState.MinSize.Height = _mergedRanges(_rows(_rowOrder(mergedRow)).CellDetails(_columnOrder(Column)).MergeIndex).Range.StartColumn
           End If
         End If
         If SubColumn <> _emptyIndex Then
@@ -123,7 +123,7 @@ Partial Public Class grdView
           Dim i As Int32 = _firstRow - 1
           Do While i >= 0
             If Not _rows(_rowOrder(i)).IsHidden Then
-              If _rows(_rowOrder(i)).CellDetails(_columnOrder(SubColumn)).Offset = -1 Then Exit Do
+              If _rows(_rowOrder(i)).CellDetails(_columnOrder(SubColumn)).MergeIndex = -1 Then Exit Do
               If mergedRow = _emptyIndex Then mergedRow = i
             End If
             i -= 1
@@ -131,7 +131,7 @@ Partial Public Class grdView
           If i >= 0 Then
             _cursorState.MaxSize.Width = i : _cursorState.MaxSize.Height = SubColumn
           ElseIf mergedRow <> _emptyIndex Then
-            _cursorState.MaxSize.Width = _mergedRanges(_rows(_rowOrder(mergedRow)).CellDetails(_columnOrder(SubColumn)).Offset).Range.StartRow : _cursorState.MaxSize.Height = _mergedRanges(_rows(_rowOrder(mergedRow)).CellDetails(_columnOrder(SubColumn)).Offset).Range.StartColumn
+            _cursorState.MaxSize.Width = _mergedRanges(_rows(_rowOrder(mergedRow)).CellDetails(_columnOrder(SubColumn)).MergeIndex).Range.StartRow : _cursorState.MaxSize.Height = _mergedRanges(_rows(_rowOrder(mergedRow)).CellDetails(_columnOrder(SubColumn)).MergeIndex).Range.StartColumn
             ' When both columns share one merged header cell, the second marker is dropped so
             ' that cell shows only one.
             If _cursorState.MinSize.Width = _cursorState.MaxSize.Width AndAlso _cursorState.MinSize.Height = _cursorState.MaxSize.Height Then

@@ -73,7 +73,7 @@ Partial Public Class grdView
                 ' -1 means no picture alignment is waiting. Any other value is written back to the
                 ' current cell's style before the reset.
                 If _pendingPictureAlignment <> -1 Then
-                    _cellFormats(_rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).Padding).PictureAlign = CType(_pendingPictureAlignment, PictureAlignment)
+                    _cellFormats(_rows(_rowOrder(_currentCell.Width)).CellDetails(_columnOrder(_currentCell.Height)).FormatIndex).PictureAlign = CType(_pendingPictureAlignment, PictureAlignment)
                     _pendingPictureAlignment = -1
                 End If
 
@@ -608,14 +608,14 @@ Partial Public Class grdView
                     selection.EndRow = newRow
                     selection.StartColumn = newColumn
                     selection.EndColumn = newColumn
-                    ' In Free mode an Offset other than -1 indexes _mergedRanges. The selection
+                    ' In Free mode an MergeIndex other than -1 indexes _mergedRanges. The selection
                     ' then widens to the whole merged block.
-                    If Me._rows(_rowOrder(newRow)).CellDetails(_columnOrder(newColumn)).Offset <> -1 Then
+                    If Me._rows(_rowOrder(newRow)).CellDetails(_columnOrder(newColumn)).MergeIndex <> -1 Then
 
-                        selection.StartRow = _mergedRanges(Me._rows(_rowOrder(newRow)).CellDetails(_columnOrder(newColumn)).Offset).Range.StartRow
-                        selection.EndRow = _mergedRanges(Me._rows(_rowOrder(newRow)).CellDetails(_columnOrder(newColumn)).Offset).Range.EndRow
-                        selection.StartColumn = _mergedRanges(Me._rows(_rowOrder(newRow)).CellDetails(_columnOrder(newColumn)).Offset).Range.StartColumn
-                        selection.EndColumn = _mergedRanges(Me._rows(_rowOrder(newRow)).CellDetails(_columnOrder(newColumn)).Offset).Range.EndColumn
+                        selection.StartRow = _mergedRanges(Me._rows(_rowOrder(newRow)).CellDetails(_columnOrder(newColumn)).MergeIndex).Range.StartRow
+                        selection.EndRow = _mergedRanges(Me._rows(_rowOrder(newRow)).CellDetails(_columnOrder(newColumn)).MergeIndex).Range.EndRow
+                        selection.StartColumn = _mergedRanges(Me._rows(_rowOrder(newRow)).CellDetails(_columnOrder(newColumn)).MergeIndex).Range.StartColumn
+                        selection.EndColumn = _mergedRanges(Me._rows(_rowOrder(newRow)).CellDetails(_columnOrder(newColumn)).MergeIndex).Range.EndColumn
 
                     End If
 
