@@ -392,10 +392,15 @@ Partial Public Class grdView
         If DragBuffer Is Nothing Then Exit Sub
         PaintGrid(DragBuffer.Graphics, redrawAll, Rectangle.Empty)
         If IsHandleCreated Then
-            Using screenGraphics As Graphics = CreateGraphics()
-                DragBuffer.Render(screenGraphics)
-            End Using
+            RenderDragBuffer()
         End If
+    End Sub
+
+    ''' <summary>Shows DragBuffer on the control through a Graphics of its own, released at once.</summary>
+    Private Sub RenderDragBuffer()
+        Using screenGraphics As Graphics = CreateGraphics()
+            DragBuffer.Render(screenGraphics)
+        End Using
     End Sub
 
     ''' <summary>

@@ -119,9 +119,7 @@ Partial Public Class grdView
                     ' the control in one step.
                     DrawVerticalDashes(DragBuffer.Graphics, ColumnResizeEdge - 1, 0, ResizeLimit.Y, True, True, False)
                     DrawHorizontalDashes(DragBuffer.Graphics, ColumnResizeEdge + _columns(_columnOrder(ColumnResizeStart)).Height - 1, 0, ResizeLimit.Y, True, True, False)
-                    Using g As System.Drawing.Graphics = CreateGraphics()
-                        DragBuffer.Render(g)
-                    End Using
+                    RenderDragBuffer()
                     If IsNotifyingResize Then
                         ResizeMousePosition = MousePosition
                         ShowHelperTooltip("ResizeColumn", ColumnResizeDelta)
@@ -146,9 +144,7 @@ Partial Public Class grdView
                     RowResizeDelta = _rows(_rowOrder(RowResizeStart)).Width
                     DrawVerticalDashes(DragBuffer.Graphics, 0, RowResizeEdge - 1, ResizeLimit.X, False, True, False)
                     DrawHorizontalDashes(DragBuffer.Graphics, 0, RowResizeEdge + _rows(_rowOrder(RowResizeStart)).Width - 1, ResizeLimit.X, False, True, False)
-                    Using g As System.Drawing.Graphics = CreateGraphics()
-                        DragBuffer.Render(g)
-                    End Using
+                    RenderDragBuffer()
                     If IsNotifyingResize Then
                         ResizeMousePosition = MousePosition
                         ShowHelperTooltip("ResizeRow", RowResizeDelta)

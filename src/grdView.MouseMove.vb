@@ -605,9 +605,7 @@ Partial Public Class grdView
                                 DrawHorizontalDashes(DragBuffer.Graphics, ClientBounds.Right - 1, 0, ResizeLimit.Y, True, False, False)
                                 ColumnResizeDelta = ClientBounds.Right - ColumnResizeEdge
                             End If
-                            Using gfx As Graphics = CreateGraphics()
-                                DragBuffer.Render(gfx)
-                            End Using
+                            RenderDragBuffer()
                             If IsNotifyingResize Then
                                 ResizeMousePosition.X = -1
                                 ' Shows the current delta while resizing, if resize
@@ -631,9 +629,7 @@ Partial Public Class grdView
                                 DrawHorizontalDashes(DragBuffer.Graphics, 0, ClientBounds.Bottom - 1, ResizeLimit.X, False, False, False)
                                 RowResizeDelta = ClientBounds.Bottom - RowResizeEdge
                             End If
-                            Using gfx As Graphics = CreateGraphics()
-                                DragBuffer.Render(gfx)
-                            End Using
+                            RenderDragBuffer()
                             If IsNotifyingResize Then
                                 ResizeMousePosition.Y = -1
                                 ShowHelperTooltip("ResizeRow", RowResizeDelta)
@@ -733,9 +729,7 @@ Partial Public Class grdView
                                         SplitTargetCell.Height = intColumn
                                     End If
                                 End If
-                                Using gfx As Graphics = CreateGraphics()
-                                    DragBuffer.Render(gfx)
-                                End Using
+                                RenderDragBuffer()
                             End If
                         ElseIf DragMode = DragKind.RowHeaderDrag AndAlso throttled = False Then
                             ' Row reorder mirrors the column reorder above, using Y, the
@@ -802,9 +796,7 @@ Partial Public Class grdView
                                         SplitTargetCell.Width = intRow
                                     End If
                                 End If
-                                Using gfx As Graphics = CreateGraphics()
-                                    DragBuffer.Render(gfx)
-                                End Using
+                                RenderDragBuffer()
                             End If
                         End If
                     Else

@@ -78,9 +78,7 @@ Partial Public Class grdView
                 ' width changes.
                 DrawVerticalDashes(DragBuffer.Graphics, e.X, 0, ResizeLimit.Y, True, False, True)
                 DrawHorizontalDashes(DragBuffer.Graphics, e.X, 0, ResizeLimit.Y, True, False, True)
-                Using gfx As Graphics = CreateGraphics()
-                    DragBuffer.Render(gfx)
-                End Using
+                RenderDragBuffer()
                 ' If the width is unchanged, no width is written and nothing is redrawn, but
                 ' AfterUserResize is still raised.
                 If ColumnResizeDelta <> _columns(_columnOrder(ColumnResizeStart)).Height Then
@@ -112,9 +110,7 @@ Partial Public Class grdView
             ElseIf DragMode = DragKind.RowResize AndAlso RowResizeStart <> _emptyIndex Then
                 DrawVerticalDashes(DragBuffer.Graphics, 0, e.Y, ResizeLimit.X, False, False, True)
                 DrawHorizontalDashes(DragBuffer.Graphics, 0, e.Y, ResizeLimit.X, False, False, True)
-                Using gfx As Graphics = CreateGraphics()
-                    DragBuffer.Render(gfx)
-                End Using
+                RenderDragBuffer()
                 If RowResizeDelta <> _rows(_rowOrder(RowResizeStart)).Width Then
                     ' BothUniform gives every row the new height, whatever is selected.
                     If ResizeBehavior = ResizeMode.BothUniform Then
@@ -159,9 +155,7 @@ Partial Public Class grdView
             ElseIf IsMouseDown Then
                 If DragMode = DragKind.ColumnHeaderDrag Then
                     DrawColumnDropMarker(DragBuffer.Graphics, 0, 0, 0, 0, False, True)
-                    Using gfx As Graphics = CreateGraphics()
-                        DragBuffer.Render(gfx)
-                    End Using
+                    RenderDragBuffer()
 
                     ' Keeps the drop position in case the handler returns one outside the grid.
                     _previousIndex = SplitTargetCell.Height
@@ -231,9 +225,7 @@ Partial Public Class grdView
                     RaiseEvent AfterMoveColumn(Me, New AfterMoveColumnEventArgs(CurrentCell.Height, SplitTargetCell.Height))
                 ElseIf DragMode = DragKind.RowHeaderDrag Then
                     DrawRowDropMarker(DragBuffer.Graphics, 0, 0, 0, 0, False, True)
-                    Using gfx As Graphics = CreateGraphics()
-                        DragBuffer.Render(gfx)
-                    End Using
+                    RenderDragBuffer()
                     _previousIndex = SplitTargetCell.Width
                     Dim e6 As New BeforeMoveRowEventArgs(CurrentCell.Width, SplitTargetCell.Width)
                     RaiseEvent BeforeMoveRow(Me, e6)
@@ -674,9 +666,7 @@ Partial Public Class grdView
                 DrawVerticalDashes(DragBuffer.Graphics, e.X, 0, ResizeLimit.Y, True, False, True)
                 DrawHorizontalDashes(DragBuffer.Graphics, e.X, 0, ResizeLimit.Y, True, False, True)
 
-                Using gfx As Graphics = CreateGraphics()
-                    DragBuffer.Render(gfx)
-                End Using
+                RenderDragBuffer()
                 If ResizeBehavior = ResizeMode.Both OrElse ResizeBehavior = ResizeMode.Columns OrElse ResizeBehavior = ResizeMode.BothUniform Then
                     AutoFitColumn(ColumnResizeStart)
                     If UseWaitCursor = False Then
@@ -686,9 +676,7 @@ Partial Public Class grdView
             ElseIf RowResizeStart <> _emptyIndex AndAlso hitCol >= 0 AndAlso hitCol < _firstColumn Then 'rowheightatauto
                 DrawVerticalDashes(DragBuffer.Graphics, 0, e.Y, ResizeLimit.X, False, False, True)
                 DrawHorizontalDashes(DragBuffer.Graphics, 0, e.Y, ResizeLimit.X, False, False, True)
-                Using gfx As Graphics = CreateGraphics()
-                    DragBuffer.Render(gfx)
-                End Using
+                RenderDragBuffer()
                 If ResizeBehavior = ResizeMode.Both OrElse ResizeBehavior = ResizeMode.Rows OrElse ResizeBehavior = ResizeMode.BothUniform Then
                     AutoFitRow(RowResizeStart)
                     If UseWaitCursor = False Then

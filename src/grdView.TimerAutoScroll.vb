@@ -254,9 +254,7 @@ Partial Public Class grdView
 
                     End If
 
-                    Using target As Graphics = CreateGraphics()
-                        DragBuffer.Render(target)
-                    End Using
+                    RenderDragBuffer()
 
                     ' The drag cursor is loaded from an embedded resource next to this type. It is
                     ' skipped while the wait cursor is shown so that one stays visible.
