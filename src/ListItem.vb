@@ -19,11 +19,11 @@ Friend Class ListItem
         End Set
     End Property
 
-    Public Property ImageIndex As String
+    Public Property ImageIndex As Integer
         Get
             Return Me.m_ImageIndex
         End Get
-        Set(value As String)
+        Set(value As Integer)
             Me.m_ImageIndex = value
         End Set
     End Property

@@ -517,12 +517,13 @@ Partial Public Class grdView
                 ' MinWidth and stops at the first cell with MergeIndex -1, which becomes MinSize
                 ' (Width holds the row, Height the column). If nothing stops the loop, aRow ends
                 ' at -1 and the merged range of the nearest visible merged cell supplies its
-                ' anchor instead. If no visible row exists, MinSize stays empty.
+                ' anchor instead. If no visible row exists, MinSize stays empty. _columnOrder is
+                ' compacted only below, so the column still sits at MinWidth + Count in it.
                 If _firstRow > 0 Then
                     lCol = _emptyIndex
                     For aRow = _firstRow - 1 To 0 Step -1
                         If Not _rows(_rowOrder(aRow)).IsHidden Then
-                            If _rows(_rowOrder(aRow)).CellDetails(_columnOrder(_cursorState.MinWidth)).MergeIndex = -1 Then
+                            If _rows(_rowOrder(aRow)).CellDetails(_columnOrder(_cursorState.MinWidth + Count)).MergeIndex = -1 Then
                                 Exit For
                             Else
                                 If lCol = _emptyIndex Then lCol = aRow
@@ -534,8 +535,8 @@ Partial Public Class grdView
                         _cursorState.MinSize.Height = _cursorState.MinWidth
                     Else
                         If lCol <> _emptyIndex Then
-                            _cursorState.MinSize.Width = _mergedRanges(_rows(_rowOrder(lCol)).CellDetails(_columnOrder(_cursorState.MinWidth)).MergeIndex).Range.StartRow
-                            _cursorState.MinSize.Height = _mergedRanges(_rows(_rowOrder(lCol)).CellDetails(_columnOrder(_cursorState.MinWidth)).MergeIndex).Range.StartColumn
+                            _cursorState.MinSize.Width = _mergedRanges(_rows(_rowOrder(lCol)).CellDetails(_columnOrder(_cursorState.MinWidth + Count)).MergeIndex).Range.StartRow
+                            _cursorState.MinSize.Height = _mergedRanges(_rows(_rowOrder(lCol)).CellDetails(_columnOrder(_cursorState.MinWidth + Count)).MergeIndex).Range.StartColumn
                         End If
                     End If
                 End If
@@ -558,7 +559,7 @@ Partial Public Class grdView
                     lCol = _emptyIndex
                     For aRow = _firstRow - 1 To 0 Step -1
                         If Not _rows(_rowOrder(aRow)).IsHidden Then
-                            If _rows(_rowOrder(aRow)).CellDetails(_columnOrder(_cursorState.MinHeight)).MergeIndex = -1 Then
+                            If _rows(_rowOrder(aRow)).CellDetails(_columnOrder(_cursorState.MinHeight + Count)).MergeIndex = -1 Then
                                 Exit For
                             Else
                                 If lCol = _emptyIndex Then lCol = aRow
@@ -570,8 +571,8 @@ Partial Public Class grdView
                         _cursorState.MaxSize.Height = _cursorState.MinHeight
                     Else
                         If lCol <> _emptyIndex Then
-                            _cursorState.MaxSize.Width = _mergedRanges(_rows(_rowOrder(lCol)).CellDetails(_columnOrder(_cursorState.MinHeight)).MergeIndex).Range.StartRow
-                            _cursorState.MaxSize.Height = _mergedRanges(_rows(_rowOrder(lCol)).CellDetails(_columnOrder(_cursorState.MinHeight)).MergeIndex).Range.StartColumn
+                            _cursorState.MaxSize.Width = _mergedRanges(_rows(_rowOrder(lCol)).CellDetails(_columnOrder(_cursorState.MinHeight + Count)).MergeIndex).Range.StartRow
+                            _cursorState.MaxSize.Height = _mergedRanges(_rows(_rowOrder(lCol)).CellDetails(_columnOrder(_cursorState.MinHeight + Count)).MergeIndex).Range.StartColumn
                             ' Keeps MaxSize from naming the same merged anchor as MinSize.
                             If _cursorState.MinSize.Width = _cursorState.MaxSize.Width AndAlso _
                                _cursorState.MinSize.Height = _cursorState.MaxSize.Height Then

@@ -76,8 +76,8 @@ Partial Public Class grdView
                         End If
 
                         ' Embedded quotes are doubled inside the added quotes, so a"b becomes
-                        ' "a""b".
-                        If (InStr(1, text, ",") > 0) Then
+                        ' "a""b". A line break is quoted too, so it stays inside its record.
+                        If (InStr(1, text, ",") > 0) OrElse (InStr(1, text, vbCr) > 0) OrElse (InStr(1, text, vbLf) > 0) Then
                             text = """" & Replace(text, """", """""") & """"
                         ElseIf (InStr(1, text, """") > 0) Then
                             text = """" & Replace(text, """", """""") & """"

@@ -720,6 +720,7 @@ Partial Public Class grdView
                 BindColumn(_columns(_columnOrder(j)))
                 If _autoGenerateColumns AndAlso Not _columns(_columnOrder(j)).IsSelected Then
                     RemoveColumn(j, True, False)
+                    j -= 1
                 End If
             End If
             j += 1

@@ -417,7 +417,6 @@ Partial Public Class grdView
             Else
                 ms = New MemoryStream(Convert.FromBase64String(itemNode.InnerText))
                 _leftHeaderImage = New Bitmap(ms)
-                ms.Close()
             End If
             itemNode = sectionNode.SelectSingleNode("CenterHeaderImage")
             If itemNode Is Nothing Then
@@ -425,7 +424,6 @@ Partial Public Class grdView
             Else
                 ms = New MemoryStream(Convert.FromBase64String(itemNode.InnerText))
                 _centerHeaderImage = New Bitmap(ms)
-                ms.Close()
             End If
             itemNode = sectionNode.SelectSingleNode("RightHeaderImage")
             If itemNode Is Nothing Then
@@ -433,7 +431,6 @@ Partial Public Class grdView
             Else
                 ms = New MemoryStream(Convert.FromBase64String(itemNode.InnerText))
                 _rightHeaderImage = New Bitmap(ms)
-                ms.Close()
             End If
             itemNode = sectionNode.SelectSingleNode("LeftFooterImage")
             If itemNode Is Nothing Then
@@ -441,7 +438,6 @@ Partial Public Class grdView
             Else
                 ms = New MemoryStream(Convert.FromBase64String(itemNode.InnerText))
                 _leftFooterImage = New Bitmap(ms)
-                ms.Close()
             End If
             itemNode = sectionNode.SelectSingleNode("CenterFooterImage")
             If itemNode Is Nothing Then
@@ -449,7 +445,6 @@ Partial Public Class grdView
             Else
                 ms = New MemoryStream(Convert.FromBase64String(itemNode.InnerText))
                 _centerFooterImage = New Bitmap(ms)
-                ms.Close()
             End If
             itemNode = sectionNode.SelectSingleNode("RightFooterImage")
             If itemNode Is Nothing Then
@@ -457,7 +452,6 @@ Partial Public Class grdView
             Else
                 ms = New MemoryStream(Convert.FromBase64String(itemNode.InnerText))
                 _rightFooterImage = New Bitmap(ms)
-                ms.Close()
             End If
             fontStyleFlags = FontStyle.Regular
             itemNode = sectionNode.SelectSingleNode("LeftHeaderFont")
@@ -784,7 +778,6 @@ Partial Public Class grdView
                         Dim ms As MemoryStream
                         ms = New MemoryStream(Convert.FromBase64String(itemNode.InnerText))
                         _imageList.Images.Add(New Bitmap(ms), Color.Black)
-                        ms.Close()
                     Next
                 End If
             End If

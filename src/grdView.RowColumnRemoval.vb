@@ -107,10 +107,11 @@ Partial Public Class grdView
                         ' Walks up from the row above _firstRow, skipping hidden rows, to the
                         ' nearest row whose cell in this column is not merged (MergeIndex -1). The
                         ' first visible merged row met on the way is kept in candidate, and its
-                        ' merge start is used if no unmerged row exists.
+                        ' merge start is used if no unmerged row exists. _columnOrder is compacted
+                        ' only below, so the column still sits at MinWidth + 1 in it.
                         For row = _firstRow - 1 To 0 Step -1
                             If _rows(_rowOrder(row)).IsHidden = False Then
-                                If _rows(_rowOrder(row)).CellDetails(_columnOrder(_cursorState.MinWidth)).MergeIndex = -1 Then
+                                If _rows(_rowOrder(row)).CellDetails(_columnOrder(_cursorState.MinWidth + 1)).MergeIndex = -1 Then
                                     Exit For
                                 Else
                                     If candidate = _emptyIndex Then candidate = row
@@ -125,8 +126,8 @@ Partial Public Class grdView
                             _cursorState.MinSize.Height = _cursorState.MinWidth
                         Else
                             If candidate <> _emptyIndex Then
-                                _cursorState.MinSize.Width = _mergedRanges(_rows(_rowOrder(candidate)).CellDetails(_columnOrder(_cursorState.MinWidth)).MergeIndex).Range.StartRow
-                                _cursorState.MinSize.Height = _mergedRanges(_rows(_rowOrder(candidate)).CellDetails(_columnOrder(_cursorState.MinWidth)).MergeIndex).Range.StartColumn
+                                _cursorState.MinSize.Width = _mergedRanges(_rows(_rowOrder(candidate)).CellDetails(_columnOrder(_cursorState.MinWidth + 1)).MergeIndex).Range.StartRow
+                                _cursorState.MinSize.Height = _mergedRanges(_rows(_rowOrder(candidate)).CellDetails(_columnOrder(_cursorState.MinWidth + 1)).MergeIndex).Range.StartColumn
                             End If
                         End If
                     End If
@@ -151,7 +152,7 @@ Partial Public Class grdView
                         candidate = _emptyIndex
                         For row = _firstRow - 1 To 0 Step -1
                             If _rows(_rowOrder(row)).IsHidden = False Then
-                                If _rows(_rowOrder(row)).CellDetails(_columnOrder(_cursorState.MinHeight)).MergeIndex = -1 Then
+                                If _rows(_rowOrder(row)).CellDetails(_columnOrder(_cursorState.MinHeight + 1)).MergeIndex = -1 Then
                                     Exit For
                                 Else
                                     If candidate = _emptyIndex Then candidate = row
@@ -164,8 +165,8 @@ Partial Public Class grdView
                             _cursorState.MaxSize.Height = _cursorState.MinHeight
                         Else
                             If candidate <> _emptyIndex Then
-                                _cursorState.MaxSize.Width = _mergedRanges(_rows(_rowOrder(candidate)).CellDetails(_columnOrder(_cursorState.MinHeight)).MergeIndex).Range.StartRow
-                                _cursorState.MaxSize.Height = _mergedRanges(_rows(_rowOrder(candidate)).CellDetails(_columnOrder(_cursorState.MinHeight)).MergeIndex).Range.StartColumn
+                                _cursorState.MaxSize.Width = _mergedRanges(_rows(_rowOrder(candidate)).CellDetails(_columnOrder(_cursorState.MinHeight + 1)).MergeIndex).Range.StartRow
+                                _cursorState.MaxSize.Height = _mergedRanges(_rows(_rowOrder(candidate)).CellDetails(_columnOrder(_cursorState.MinHeight + 1)).MergeIndex).Range.StartColumn
 
                                 ' A recomputed MaxSize equal to MinSize is cleared, so the same
                                 ' cell is not held in both.

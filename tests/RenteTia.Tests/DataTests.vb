@@ -381,6 +381,10 @@ Public Class DataTests
             grid.Cell(3, 2).Value = "many"
             Assert.Contains("error 3,2", log)
             Assert.Equal(3, table.Rows(2)("Qty"))
+
+            ' Fields gone from the list take their columns along, side by side ones too.
+            table.Columns.Clear()
+            Assert.Equal(1, ColCount(grid))
         End Using
     End Sub
 
@@ -825,6 +829,18 @@ Public Class DataTests
             Assert.Equal("4,1:4,1", BlockAt(grid, 4, 1))
             Assert.Equal("4,2:4,2", BlockAt(grid, 4, 2))
 
+            ' Deleting columns left of the sorted one moves its marker along, out of the header
+            ' block that the deletion cut short.
+            Dim wide As grdView = SmallGrid(form, 2, 5)
+            wide.MergeCells(0, 1, 0, 2)
+            wide.MergeCells(0, 3, 0, 4)
+            wide.Sort(4, SortOrder.Ascending)
+            Dim marker As Object = Field(wide, "_cursorState").MinSize
+            Assert.Equal("0,3", marker.Row & "," & marker.Column)
+            wide.DeleteCols(2, 2)
+            marker = Field(wide, "_cursorState").MinSize
+            Assert.Equal("0,2", marker.Row & "," & marker.Column)
+
             ' A bound grid takes no merges.
             grid.DataSource = Fruit()
             grid.MergeCells(1, 1, 2, 1)
@@ -926,12 +942,12 @@ Public Class DataTests
             Try
                 ' Hidden rows and columns come along only when asked; the new-entry row never does.
                 Assert.True(grid.ExportToCSV(file, False, False, True))
-                Assert.Equal("""a,b"",""say """"hi"""""",plain" & vbCrLf & """""""x"""",y"",two" & vbLf & "lines," & vbCrLf &
+                Assert.Equal("""a,b"",""say """"hi"""""",plain" & vbCrLf & """""""x"""",y"",""two" & vbLf & "lines""," & vbCrLf &
                              "keep,me,out" & vbCrLf & "end,,", System.IO.File.ReadAllText(file))
-                ' Commas and quotes get quotes (inner quotes doubled); line breaks do not. The
-                ' shorter export replaces the file whole.
+                ' Commas, quotes and line breaks get quotes (inner quotes doubled). The shorter
+                ' export replaces the file whole.
                 Assert.True(grid.ExportToCSV(file))
-                Assert.Equal("""a,b"",""say """"hi""""""" & vbCrLf & """""""x"""",y"",two" & vbLf & "lines" & vbCrLf & "end,", System.IO.File.ReadAllText(file))
+                Assert.Equal("""a,b"",""say """"hi""""""" & vbCrLf & """""""x"""",y"",""two" & vbLf & "lines""" & vbCrLf & "end,", System.IO.File.ReadAllText(file))
             Finally
                 System.IO.File.Delete(file)
             End Try

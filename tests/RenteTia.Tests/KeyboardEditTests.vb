@@ -717,6 +717,11 @@ Public Class KeyboardEditTests
             Type(combo.EditBox, "p")
             Assert.Equal("ap", combo.Text)
             Assert.Equal(0, combo.SelectionLength)
+
+            ' An item's image index is its value, a number.
+            combo.AddItemWithImage("plum", 2)
+            combo.ListIndex = combo.ListCount - 1
+            Assert.Equal(CObj(2), combo.SelectedValue)
         End Using
     End Sub
 
