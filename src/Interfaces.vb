@@ -29,7 +29,6 @@ Public Delegate Sub CellToolTipTextNeededEventHandler(ByVal sender As Object, By
 Public Delegate Sub CellValueEventHandler(ByVal sender As Object, ByVal e As CellValueEventArgs)
 Public Delegate Sub DataErrorEventHandler(ByVal sender As Object, ByVal e As DataErrorEventArgs)
 Public Delegate Sub ErrorInfoEventHandler(ByVal sender As Object, ByVal e As ErrorInfoEventArgs)
-Public Delegate Sub HyperlinkClickEventHandler(ByVal sender As Object, ByVal e As HyperlinkClickEventArgs)
 Public Delegate Sub KeyEditEventHandler(ByVal sender As Object, ByVal e As KeyEditEventArgs)
 Public Delegate Sub KeyPressEditEventHandler(ByVal sender As Object, ByVal e As KeyPressEditEventArgs)
 Public Delegate Sub NewRowNeededEventHandler(ByVal sender As Object, ByVal e As EventArgs)
